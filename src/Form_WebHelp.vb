@@ -47,7 +47,7 @@ Public Class Form_WebHelp
       MyForm.Window = New Win32Window(MyForm.Handle)
       MyForm.HelpPortalAddress = sHelpPortalAddress
 
-      For Each pForm As Form In (From pForm_Test As Form In Application.OpenForms.Cast(Of Form)() Where pForm_Test.Handle.ToInt32().Equals(owner.Handle.ToInt32()))
+      For Each pForm As Form In (From pForm_Test As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)() Where pForm_Test.Handle.ToInt32().Equals(owner.Handle.ToInt32()))
         MyForm.Owner = pForm
         Exit For
       Next

@@ -19,7 +19,6 @@ Imports System.Diagnostics
 
 <Guid("C8026D28-DDCF-4BFF-964B-2494724287CC")> _
 <ProgId("VELVATEC.EVVALIN.DORDEZO.clsCmdConvertHEMtoNHD")> _
-<ComClass(clsCmdConvertHEMtoNHD.ClassId, clsCmdConvertHEMtoNHD.InterfaceId, clsCmdConvertHEMtoNHD.EventsId)> _
 Public NotInheritable Class clsCmdConvertHEMtoNHD
     Inherits BaseCommand
 

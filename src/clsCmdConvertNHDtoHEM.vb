@@ -22,8 +22,7 @@ Imports System.Windows.Forms
 ''' classes in the same workspace.
 ''' </summary>
 <Guid("D1F057CB-BB49-4F28-A626-F354354E0A3C"), _
- ProgId("VELVATEC.EVVALIN.DORDEZO.clsCmdConvertNHDtoHEM"), _
- ComClass(clsCmdConvertNHDtoHEM.ClassId, clsCmdConvertNHDtoHEM.InterfaceId, clsCmdConvertNHDtoHEM.EventsId)> _
+ ProgId("VELVATEC.EVVALIN.DORDEZO.clsCmdConvertNHDtoHEM")> _
 Public NotInheritable Class clsCmdConvertNHDtoHEM
     Inherits BaseCommand
 

@@ -21,8 +21,7 @@ Imports System.Windows.Forms
 ''' Toolbar control that shows the EditTarget combo box. The framework reads its window through hWnd
 ''' and polls Enabled to decide whether to grey it out.
 ''' </summary>
-<Guid("674EFC4E-4E11-4E9F-AC1A-4E5D337D2F23"), _
- ComClass(clsCmdEditTarget.ClassId, clsCmdEditTarget.InterfaceId, clsCmdEditTarget.EventsId)> _
+<Guid("674EFC4E-4E11-4E9F-AC1A-4E5D337D2F23")> _
 Public Class clsCmdEditTarget
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
     Implements ESRI.ArcGIS.SystemUI.IToolControl

@@ -19,8 +19,7 @@ Imports System.Windows.Forms
 ''' Toolbar control that shows the EditTask combo box. The framework reads its window through hWnd
 ''' and polls Enabled to decide whether to grey it out.
 ''' </summary>
-<Guid("8204F3FD-09A8-4BB9-80BB-FF312D8711A0"), _
- ComClass(clsCmdEditTask.ClassId, clsCmdEditTask.InterfaceId, clsCmdEditTask.EventsId)> _
+<Guid("8204F3FD-09A8-4BB9-80BB-FF312D8711A0")> _
 Public Class clsCmdEditTask
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
     Implements ESRI.ArcGIS.SystemUI.IToolControl

@@ -794,7 +794,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
 
             ' Pending window messages are processed so the selection drawn above shows before the
             ' final refreshes.
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
             pAV.PartialRefresh(esriViewDrawPhase.esriViewGeoSelection, Nothing, Nothing)
             pAV.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Nothing)
 

@@ -299,6 +299,13 @@ Partial Public Class clsEditEvents
 #End Region
 
 #Region "General Subs and Functions"
+    ''' <summary>
+    ''' Hooks the editor's save event, so that OnStopEditing knows the edits were saved.
+    ''' </summary>
+    Private Sub SetupEvents()
+        EditorEvents2 = DirectCast(_pEditor, Editor)
+        AddHandler EditorEvents2.OnSaveEdits, AddressOf OnSaveEdits
+    End Sub
     Private Sub OnSaveEdits()
         'Set bSaved to True in the Save button Sub
         Try

@@ -402,7 +402,7 @@ Public NotInheritable Class clsImportAreas
 										iPassCount = iPassCount + 1
 
 										If bLinkFlds Then
-											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc(strFromLinkField), pAtTabTgt(strToLinkField))
+											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
 										End If
 
 									End If
@@ -424,7 +424,7 @@ Public NotInheritable Class clsImportAreas
 								iPassCount = iPassCount + 1
 
 								If bLinkFlds Then
-									CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc(strFromLinkField), pAtTabTgt(strToLinkField))
+									CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
 								End If
 
 							End If
@@ -493,7 +493,7 @@ Public NotInheritable Class clsImportAreas
 										iPassCount = iPassCount + 1
 
 										If bLinkFlds Then
-											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc(strFromLinkField), pAtTabTgt(strToLinkField))
+											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
 										End If
 
 									End If
@@ -504,7 +504,7 @@ Public NotInheritable Class clsImportAreas
 
 									If bLinkFlds Then
 
-										CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc(strFromLinkField), pAtTabTgt(strToLinkField))
+										CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
 
 									End If
 

@@ -31,8 +31,7 @@ Imports VELVATEC.EVVALIN.DORDEZO.DataObjects
 ''' snapping each point to the flowlines.
 ''' </summary>
 <Guid("B755A3F0-E9AE-4290-9396-1435C275F9D2"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(clsImportPoints.ClassId, clsImportPoints.InterfaceId, clsImportPoints.EventsId)> _
+ClassInterface(ClassInterfaceType.None)> _
 Public Class clsImportPoints
     Inherits BaseCommand
 

@@ -15,7 +15,7 @@ Imports System.IO
 ''' Editor extension and sketch tool. It handles HEM editing tasks itself and forwards everything
 ''' else to the standard sketch tool captured in OnCreate.
 ''' </summary>
-<Runtime.InteropServices.Guid("B0E8238A-8FBD-4669-9CE1-D705A26A5834"), Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), Runtime.InteropServices.ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher"), ComClass(clsToolHEMSketcher.ClassId, clsToolHEMSketcher.InterfaceId, clsToolHEMSketcher.EventsId)> _
+<Runtime.InteropServices.Guid("B0E8238A-8FBD-4669-9CE1-D705A26A5834"), Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), Runtime.InteropServices.ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher")> _
 Public Class clsToolHEMSketcher
     Implements ESRI.ArcGIS.esriSystem.IExtension, ISketchTool, ICommand, ITool
 

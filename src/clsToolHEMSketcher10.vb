@@ -26,7 +26,6 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 <Guid("300AC81F-32C8-4908-89AD-ED05025E5AF9"), _
 ClassInterface(ClassInterfaceType.None), _
-ComClass(clsToolHEMSketcher10.ClassId, clsToolHEMSketcher10.InterfaceId, clsToolHEMSketcher10.EventsId), _
 ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable Class clsToolHEMSketcher10
     Inherits BaseTool
     Implements IShapeConstructorTool, ISketchTool
@@ -39,6 +38,9 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
     Public Const InterfaceId As String = "A2CD1B58-361C-4879-B857-56808518FA9B"
     Public Const EventsId As String = "10F712C3-F2F6-47A9-898A-A05F9B7A79AF"
 #End Region
+
+    ' The left mouse button as ITool's mouse events report it
+    Private Const vbLeftButton As Integer = 1
 
 #Region "Class Instance Declarations"
     Dim _pApplication As IApplication

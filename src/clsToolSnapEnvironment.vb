@@ -8,7 +8,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.esriSystem
 Imports System.Runtime.InteropServices
 
-<Guid("10edeb61-44aa-4cca-8e43-b9eb178410da")> <ComClass(clsToolSnapEnvironment.ClassId, clsToolSnapEnvironment.InterfaceId, clsToolSnapEnvironment.EventsId)> <ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolSnapEnvironment")> _
+<Guid("10edeb61-44aa-4cca-8e43-b9eb178410da")> <ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolSnapEnvironment")> _
 Public Class clsToolSnapEnvironment
     Inherits BaseCommand
 

@@ -15,7 +15,7 @@ Imports ESRI.ArcGIS.ADF.Connection.Local
 Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.esriSystem
 
-<Guid("61375806-523d-4391-8f1c-715fd8b63010")> <ComClass(clsToolSyncEvents.ClassId, clsToolSyncEvents.InterfaceId, clsToolSyncEvents.EventsId)> <ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolSyncEvents")> _
+<Guid("61375806-523d-4391-8f1c-715fd8b63010")> <ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolSyncEvents")> _
 Public Class clsToolSyncEvents
     Inherits BaseCommand
 

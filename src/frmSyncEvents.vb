@@ -1431,7 +1431,7 @@ Public Class frmSyncEvents
                             Return pFeatureClass
                         End If
                     ElseIf UCase(pType) = "ROUTE" Then
-                        If UCase(Right(pDataset.BrowseName, 8)) = UCase("FLOWLINE") Then
+                        If UCase(Strings.Right(pDataset.BrowseName, 8)) = UCase("FLOWLINE") Then
                             pFeatureClass = pFeatClass
                             Return pFeatureClass
                         End If

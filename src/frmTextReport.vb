@@ -23,6 +23,15 @@ Public Class frmTextReport
         Me.Hide()
     End Sub
 
+    Private Sub cmdSaveText_Click_1(ByVal sender As Object, ByVal e As EventArgs)
+        'Save the report to a text file the user picks
+        Using pSaveDialog As New SaveFileDialog With {.Filter = "Text files (*.txt)|*.txt|All files (*.*)|*.*", .DefaultExt = "txt"}
+            If pSaveDialog.ShowDialog(Me) = DialogResult.OK Then
+                txtTextReport.SaveFile(pSaveDialog.FileName, RichTextBoxStreamType.PlainText)
+            End If
+        End Using
+    End Sub
+
 
     Public Sub SetRTBTextProp(ByVal pRTB As RichTextBox, ByVal pTxt As String, ByVal pColor As System.Drawing.Color, _
                                    ByVal bBold As Boolean, ByVal bItalics As Boolean, ByVal bUnderline As Boolean)

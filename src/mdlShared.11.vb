@@ -30,7 +30,6 @@ Imports ESRI.ArcGIS.ArcCatalog
 Partial Public Module mdlShared
 
 #Region "Properties"
-    Public Property ValidateAreaEvents As Boolean
 
 #End Region
 

@@ -215,7 +215,7 @@ Partial Public Module mdlShared
   End Function
 
 
-  Public Sub MakeAware(pGeom As IGeometry, bMAware As Boolean, bZAware As Boolean)
+  Public Sub MakeAware(pGeom As IGeometry, Optional bMAware As Boolean = False, Optional bZAware As Boolean = False)
     Try
 
       If pGeom Is Nothing Then Throw New NullReferenceException("The input geometry is null.")

@@ -20,16 +20,7 @@ Imports ESRI.ArcGIS.ADF
 Partial Public Module mdlShared
 
     'Metadata
-    Public Property CurrentMetaProcIDList As System.Collections.ArrayList
-    Public Property Table_Metadata As ESRI.ArcGIS.Geodatabase.ITable
-    Public Property Table_FeatureToMetadata As ESRI.ArcGIS.Geodatabase.ITable
-    Public Property Table_SourceCitation As ESRI.ArcGIS.Geodatabase.ITable
-    Public Property ImportQCIsOn As Boolean
-    Public Property SyncQCIsOn As Boolean
-    Public Property Application As ESRI.ArcGIS.Framework.IApplication
-    Public Property UpdateAreaEventClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
     Public Property UpdateWholeReachFeature As Boolean
-    Public Property Workspace_Edit As ESRI.ArcGIS.Geodatabase.IWorkspace
     Public Property metadataSessionOn As Boolean
 
     ''' <summary>

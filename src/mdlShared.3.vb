@@ -137,7 +137,6 @@ Partial Public Module mdlShared
 
     End Function
 
-    Friend WithEvents Dialog_ImportToEventsQC As frmImportToEventsQC
 
     ' Solve NHDTrace
     ' pType

@@ -16,13 +16,11 @@ Imports ESRI.ArcGIS.DataSourcesFile
 Imports ESRI.ArcGIS.NetworkAnalysis
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Catalog.ISearchFolder
 Imports ESRI.ArcGIS.ArcCatalog
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports ESRI.ArcGIS.CartoUI
 Imports System.Runtime.InteropServices.Marshal
-Imports ESRI.ArcGIS.esriSystem.UnitConverter
 
 Partial Public Module mdlShared
 

@@ -71,7 +71,7 @@ Public Class WebHelp
       ' Web Browser control to load a fresh version of the HTML file.
       rowHelp = dtTable.[Select]((String.Format("Name = '{0}'", If(sHelpTopic, String.Empty).Replace("'", "''"))))
 
-      Dim bAppOpen As Boolean = Application.OpenForms.Cast(Of Form)().Any(Function(pForm_Test) pForm_Test.Handle.ToInt32().Equals(owner.Handle.ToInt32()))
+      Dim bAppOpen As Boolean = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Any(Function(pForm_Test) pForm_Test.Handle.ToInt32().Equals(owner.Handle.ToInt32()))
 
       Dim bOwnerIsAppWindow As Boolean = Not bAppOpen
 
