@@ -316,14 +316,15 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
     ''' <param name="pFeatWorkspace">Workspace containing feature classes.</param>
     ''' <returns>True on completion.</returns>
     Public Function ConvertHEMToNHD(ByVal pFeatWorkspace As IFeatureWorkspace) As Boolean
+        Dim pWorkspaceEdit As IWorkspaceEdit = Nothing
         Try
             Dim pWorkspace2 As IWorkspace2 = CType(pFeatWorkspace, IWorkspace2)
-            Dim pWorkspaceEdit As IWorkspaceEdit = CType(pFeatWorkspace, IWorkspaceEdit)
             m_pWorkspace = CType(pFeatWorkspace, IWorkspace)
             ' All three classes and their date stamps share one edit session and one edit
             ' operation. The changes are saved only by StopEditing(True), after every class has
-            ' succeeded.
-            pWorkspaceEdit.StartEditing(True)
+            ' succeeded; the Finally discards them after an early return or an error.
+            CType(pFeatWorkspace, IWorkspaceEdit).StartEditing(True)
+            pWorkspaceEdit = CType(pFeatWorkspace, IWorkspaceEdit)
             pWorkspaceEdit.StartEditOperation()
 
             'Set the hard-coded information to vars
@@ -361,7 +362,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
                             sGeomType = "area"
                     End Select
 
-                    If MoveDataFromHEMToNHD(pFC_HEM, pFC_NHD, kvp.Key, sGeomType) = False Then
+                    If MoveDataFromHEMToNHD(pFC_HEM, pFC_NHD, kvp.Value, sGeomType) = False Then
                         Return False
                     End If
                 Else
@@ -383,9 +384,14 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
             Return False
+        Finally
+            If pWorkspaceEdit IsNot Nothing AndAlso pWorkspaceEdit.IsBeingEdited() Then
+                pWorkspaceEdit.AbortEditOperation()
+                pWorkspaceEdit.StopEditing(False)
+            End If
         End Try
     End Function
-    Private Function MoveDataFromHEMToNHD(ByVal pFC_HEM As IFeatureClass, ByVal pFC_NHD As IFeatureClass, ByVal sName_EventFC_NHD As String, ByVal sGeomType As String) As Boolean
+    Private Function MoveDataFromHEMToNHD(ByVal pFC_HEM As IFeatureClass, ByVal pFC_NHD As IFeatureClass, ByVal sName_EventFC_HEM As String, ByVal sGeomType As String) As Boolean
         ' m_sGeomType must be set before the helpers run, because each writes it into its summary
         ' line. The steps run in a fixed order, and each must return True before the next starts.
         ' The first failure shows a message naming the geometry type, for example "line deletions
@@ -417,7 +423,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
             End If
 
             '4)  Update HEM_EVENT_TABLES with the current date
-            If UpdateHEMEventTables(sName_EventFC_NHD) = False Then
+            If UpdateHEMEventTables(sName_EventFC_HEM) = False Then
                 System.Windows.Forms.Cursor.Current = Cursors.Default
                 MsgBox("Update of HEM_EVENT_TABLES failed!")
                 Return False
@@ -426,9 +432,9 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
             ' Reached only after the conversion date has been stamped for this event class.
             Return True
         Catch ex As Exception
-            ' Wraps the error with the NHD class name. The catch in ConvertHEMToNHD shows it and
+            ' Wraps the error with the HEM class name. The catch in ConvertHEMToNHD shows it and
             ' returns False, so StopEditing(True) is never reached.
-            Throw New System.ApplicationException(String.Format("Unable to move data from HEM to NHD for {0}", sName_EventFC_NHD), ex)
+            Throw New System.ApplicationException(String.Format("Unable to move data from HEM to NHD for {0}", sName_EventFC_HEM), ex)
         End Try
     End Function
     Private Function AddToNHD(ByVal pFeatureClass_HEM As IFeatureClass, ByVal pFeatureClass_NHD As IFeatureClass) As Boolean
@@ -617,6 +623,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
             pRow = pCursor.NextRow()
             Do While Not pRow Is Nothing
                 pRow.Value(m_pHEMEventTables.Fields.FindField("HEMtoNHDDate")) = System.DBNull.Value
+                pRow.Store()
                 pRow = pCursor.NextRow
             Loop
             pCursor = Nothing
@@ -647,9 +654,9 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
             Dim pCursor As ICursor
             Dim pRowBuffer As IRow
             Dim ordHEMtoNHDDate As Integer = m_pHEMEventTables.FindField("HEMtoNHDDate")
-            ' EVENT_NAME is matched against the NHD class name passed in, for example
-            ' NHDLineEventFC. Every matching row gets the current time, and no matching row still
-            ' returns True.
+            ' EVENT_NAME is matched against the HEM class name passed in, for example
+            ' HEMLineEventFC, the name GenerateHemLayers wrote in the tracking row. Every matching
+            ' row gets the current time, and no matching row still returns True.
             pQueryFilter.WhereClause = String.Format("EVENT_NAME = '{0}'", sHEMFCName)
             Using rc As New ComReleaser
                 pCursor = m_pHEMEventTables.Search(pQueryFilter, False)

@@ -403,8 +403,8 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             pWorkspace2 = pFeatWorkspace
             pWSEdit = pFeatWorkspace
             ' The edit session is started with undo/redo enabled and wrapped in one edit
-            ' operation. The catch blocks stop editing without saving, so an exception discards
-            ' every change made so far.
+            ' operation. The catch blocks and the Finally stop editing without saving, so an
+            ' exception or an early return discards every change made so far.
             pWSEdit.StartEditing(True)
             pWSEdit.StartEditOperation()
 
@@ -591,6 +591,10 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             pWSEdit.StopEditing(False)
             Return False
         Finally
+            If pWSEdit IsNot Nothing AndAlso pWSEdit.IsBeingEdited() Then
+                pWSEdit.AbortEditOperation()
+                pWSEdit.StopEditing(False)
+            End If
             pWorkspace = Nothing
             System.GC.Collect()
         End Try

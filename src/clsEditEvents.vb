@@ -175,6 +175,7 @@ Partial Public Class clsEditEvents
                 IgnoreEvents = False
             End If
         Catch ex As Exception
+            IgnoreEvents = False
             Throw
         End Try
     End Sub

@@ -1,4 +1,4 @@
-' Stand-in for ArcObjects (ESRI.ArcGIS.Editor): declarations written from the calls in src/; not ESRI's library.
+' Stand-in for ArcObjects (ESRI.ArcGIS.Editor): declarations written from the calls in src/, and the editor of the ArcMap stand-in; not ESRI's library.
 
 Namespace ESRI.ArcGIS.Editor
 
@@ -9,7 +9,12 @@ Namespace ESRI.ArcGIS.Editor
     Public Delegate Sub IEditEvents_OnSketchFinishedEventHandler()
     Public Delegate Sub IEditEvents_OnSaveEditsEventHandler()
 
-    ''' <summary>The editor extension object: the editing interfaces plus its events.</summary>
+    ''' <summary>The editor extension of the ArcMap stand-in. StartEditing/SaveEdits/StopEditing run an edit session
+    ''' on the workspace of the map's layers (IWorkspaceEdit) and raise the editor's events; edit operations map to the
+    ''' workspace's edit operations (IWorkspaceEdit, with AbortEditOperation/UndoEditOperation); the geodatabase
+    ''' Workspace's RowChanged(row, created) event raises OnCreateFeature / OnChangeFeature during a session. An
+    ''' exception from an event handler goes to the status bar of Parent and does not stop the other handlers.</summary>
+    <System.Runtime.InteropServices.Guid("F8842F20-BB23-11D0-802B-0000F8037368"), System.Runtime.InteropServices.ProgId("esriEditor.Editor")>
     Public Class Editor
         Implements IEditor3, IEditLayers, ISnapEnvironment, IEditProperties4,
             ESRI.ArcGIS.esriSystem.IExtension, IEditEvents_Event, IEditEvents5_Event
@@ -22,37 +27,212 @@ Namespace ESRI.ArcGIS.Editor
         Public Event OnSketchFinished As IEditEvents_OnSketchFinishedEventHandler Implements IEditEvents_Event.OnSketchFinished
         Public Event OnSaveEdits As IEditEvents_OnSaveEditsEventHandler Implements IEditEvents_Event.OnSaveEdits
 
-        ' IEditor
-        Public Property EditState As esriEditState = esriEditState.esriStateNotEditing Implements IEditor.EditState
-        Public Property EditWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace Implements IEditor.EditWorkspace
-        Public Property Map As ESRI.ArcGIS.Carto.IMap Implements IEditor.Map
-        Public Property Parent As ESRI.ArcGIS.Framework.IApplication Implements IEditor.Parent
-        Public Property EditSelection As ESRI.ArcGIS.Geodatabase.IEnumFeature Implements IEditor.EditSelection
+        Private _state As esriEditState = esriEditState.esriStateNotEditing
+        Private _workspace As ESRI.ArcGIS.Geodatabase.IWorkspace
+        Private ReadOnly _extensions As New List(Of ESRI.ArcGIS.esriSystem.IExtension)
+        Private ReadOnly _operations As New List(Of String)
+        Private _rowSource As ESRI.ArcGIS.Geodatabase.Workspace
 
-        Public Function FindExtension(ByVal extensionID As ESRI.ArcGIS.esriSystem.UID) As ESRI.ArcGIS.esriSystem.IExtension Implements IEditor.FindExtension
+        Public Sub New()
+            _extensions.Add(New SnappingWindow(Me))
+        End Sub
+
+        ''' <summary>The map whose layers are edited (set by the host).</summary>
+        Public Property Map As ESRI.ArcGIS.Carto.IMap Implements IEditor.Map
+        ''' <summary>The application (set by the host, or by Startup with an IApplication).</summary>
+        Public Property Parent As ESRI.ArcGIS.Framework.IApplication Implements IEditor.Parent
+
+        ''' <summary>The editor extensions the host loaded (each got Startup(Me)).</summary>
+        Public ReadOnly Property Extensions As List(Of ESRI.ArcGIS.esriSystem.IExtension)
+            Get
+                Return _extensions
+            End Get
+        End Property
+
+        ''' <summary>The menu texts of the operations stopped in this session, oldest first (the undo list).</summary>
+        Public ReadOnly Property Operations As List(Of String)
+            Get
+                Return _operations
+            End Get
+        End Property
+
+        Public ReadOnly Property EditState As esriEditState Implements IEditor.EditState
+            Get
+                Return _state
+            End Get
+        End Property
+
+        Public ReadOnly Property EditWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace Implements IEditor.EditWorkspace
+            Get
+                Return _workspace
+            End Get
+        End Property
+
+        Private ReadOnly Property WorkspaceEdit As ESRI.ArcGIS.Geodatabase.IWorkspaceEdit
+            Get
+                Return TryCast(_workspace, ESRI.ArcGIS.Geodatabase.IWorkspaceEdit)
+            End Get
+        End Property
+
+        ''' <summary>The workspace of the first feature layer (or standalone table) of the map.</summary>
+        Public Function WorkspaceOfLayers() As ESRI.ArcGIS.Geodatabase.IWorkspace
+            For Each l In FeatureLayers()
+                Dim ds = TryCast(l.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset)
+                If ds IsNot Nothing AndAlso ds.Workspace IsNot Nothing Then Return ds.Workspace
+            Next
+            Dim tc = TryCast(Map, ESRI.ArcGIS.Carto.IStandaloneTableCollection)
+            If tc IsNot Nothing Then
+                For i As Integer = 0 To tc.StandaloneTableCount - 1
+                    Dim ds = TryCast(tc.StandaloneTable(i).Table, ESRI.ArcGIS.Geodatabase.IDataset)
+                    If ds IsNot Nothing AndAlso ds.Workspace IsNot Nothing Then Return ds.Workspace
+                Next
+            End If
             Return Nothing
         End Function
 
+        Private Function FeatureLayers() As List(Of ESRI.ArcGIS.Carto.IFeatureLayer)
+            Dim result As New List(Of ESRI.ArcGIS.Carto.IFeatureLayer)
+            If Map Is Nothing Then Return result
+            Dim en = Map.Layers(Nothing, True)
+            Dim l = en.Next()
+            Do While l IsNot Nothing
+                If TypeOf l Is ESRI.ArcGIS.Carto.IFeatureLayer Then result.Add(DirectCast(l, ESRI.ArcGIS.Carto.IFeatureLayer))
+                l = en.Next()
+            Loop
+            Return result
+        End Function
+
+        ''' <summary>Starts an edit session on the workspace (by default the layers' workspace) and raises OnStartEditing.</summary>
+        Public Sub StartEditing(Optional ByVal workspace As ESRI.ArcGIS.Geodatabase.IWorkspace = Nothing)
+            If _state = esriEditState.esriStateEditing Then Return
+            Dim ws = If(workspace, WorkspaceOfLayers())
+            If ws Is Nothing Then Throw New InvalidOperationException("There is no workspace to edit: the map has no layer or table.")
+            _workspace = ws
+            If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StartEditing(True)
+            _state = esriEditState.esriStateEditing
+            _operations.Clear()
+            HookRowChanged(True)
+            _snapAgents.Clear()
+            For Each l In FeatureLayers().Where(Function(x) IsEditable(x))
+                _snapAgents.Add(New FeatureSnapAgent With {.Name = CType(l.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset).Name})
+            Next
+            If CurrentLayer Is Nothing OrElse Not IsEditable(CurrentLayer) Then CurrentLayer = FeatureLayers().FirstOrDefault(Function(x) IsEditable(x))
+            Fire(OnStartEditingEvent)
+        End Sub
+
+        ''' <summary>Saves the edits and goes on editing: raises OnSaveEdits, then OnStopEditing(True).</summary>
+        Public Sub SaveEdits()
+            If _state <> esriEditState.esriStateEditing Then Return
+            If WorkspaceEdit IsNot Nothing Then
+                WorkspaceEdit.StopEditing(True)
+                WorkspaceEdit.StartEditing(True)
+            End If
+            _operations.Clear()
+            Fire(OnSaveEditsEvent)
+            Fire(OnStopEditingEvent, True)
+        End Sub
+
+        ''' <summary>Ends the edit session, saving or discarding the edits, and raises OnStopEditing(save).</summary>
+        Public Sub StopEditing(ByVal save As Boolean)
+            If _state <> esriEditState.esriStateEditing Then Return
+            Try
+                If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StopEditing(save)
+            Finally
+                HookRowChanged(False)
+                _state = esriEditState.esriStateNotEditing
+                _operations.Clear()
+            End Try
+            Fire(OnStopEditingEvent, save)
+        End Sub
+
         Public Sub StartOperation() Implements IEditor.StartOperation
+            If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StartEditOperation()
         End Sub
 
         Public Sub StopOperation(ByVal menuText As String) Implements IEditor.StopOperation
+            If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StopEditOperation()
+            _operations.Add(menuText)
         End Sub
 
+        ''' <summary>Throws away the edits of the open operation.</summary>
         Public Sub AbortOperation() Implements IEditor.AbortOperation
+            If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.AbortEditOperation()
         End Sub
 
+        ''' <summary>Undoes the last stopped operation.</summary>
         Public Sub UndoOperation() Implements IEditor.UndoOperation
+            If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.UndoEditOperation()
+            If _operations.Count > 0 Then _operations.RemoveAt(_operations.Count - 1)
         End Sub
+
+        ' Follows the geodatabase workspace's RowChanged(row, created) event while a session runs.
+        Private Sub HookRowChanged(ByVal hook As Boolean)
+            If _rowSource IsNot Nothing Then RemoveHandler _rowSource.RowChanged, AddressOf OnRowChanged
+            _rowSource = If(hook, TryCast(_workspace, ESRI.ArcGIS.Geodatabase.Workspace), Nothing)
+            If _rowSource IsNot Nothing Then AddHandler _rowSource.RowChanged, AddressOf OnRowChanged
+        End Sub
+
+        Private Sub OnRowChanged(ByVal row As ESRI.ArcGIS.Geodatabase.IRow, ByVal created As Boolean)
+            If _state <> esriEditState.esriStateEditing OrElse Not TypeOf row Is ESRI.ArcGIS.Geodatabase.IObject Then Return
+            If created Then
+                Fire(OnCreateFeatureEvent, row)
+            Else
+                Fire(OnChangeFeatureEvent, row)
+            End If
+        End Sub
+
+        ''' <summary>Calls every handler of an event; an exception goes to the status bar and the next handler runs.</summary>
+        Private Sub Fire(ByVal handlers As [Delegate], ParamArray args As Object())
+            If handlers Is Nothing Then Return
+            For Each h In handlers.GetInvocationList()
+                Try
+                    h.DynamicInvoke(args)
+                Catch ex As System.Reflection.TargetInvocationException
+                    Report(If(ex.InnerException, ex))
+                End Try
+            Next
+        End Sub
+
+        Private Sub Report(ByVal ex As Exception)
+            Dim text As String = "Editor event handler failed: " & ex.GetType().Name & ": " & ex.Message
+            System.Diagnostics.Trace.WriteLine(ex.ToString())
+            Try
+                If Parent IsNot Nothing Then Parent.StatusBar.Message(0) = text
+            Catch
+            End Try
+        End Sub
+
+        ''' <summary>The selected features of the editable layers.</summary>
+        Public ReadOnly Property EditSelection As ESRI.ArcGIS.Geodatabase.IEnumFeature Implements IEditor.EditSelection
+            Get
+                Dim feats As New List(Of ESRI.ArcGIS.Geodatabase.IFeature)
+                For Each l In FeatureLayers().OfType(Of ESRI.ArcGIS.Carto.FeatureLayer)()
+                    If IsEditable(l) Then feats.AddRange(l.SelectedFeatures())
+                Next
+                Return New ESRI.ArcGIS.Carto.MapSelection(feats)
+            End Get
+        End Property
+
+        ''' <summary>An editor extension by its CLSID or ProgID; the editor itself for its own.</summary>
+        Public Function FindExtension(ByVal extensionID As ESRI.ArcGIS.esriSystem.UID) As ESRI.ArcGIS.esriSystem.IExtension Implements IEditor.FindExtension
+            If extensionID Is Nothing Then Return Nothing
+            Dim t As Type = StandIn.Hosts.ComRegistry.Resolve(extensionID.Value)
+            If t Is Nothing Then Return Nothing
+            If t.IsInstanceOfType(Me) Then Return Me
+            Return _extensions.FirstOrDefault(Function(e) t.IsInstanceOfType(e))
+        End Function
 
         ' IEditLayers
         Public Property CurrentLayer As ESRI.ArcGIS.Carto.IFeatureLayer Implements IEditLayers.CurrentLayer
 
+        ''' <summary>True while editing, for a layer whose class is in the edit workspace.</summary>
         Public Function IsEditable(ByVal layer As ESRI.ArcGIS.Carto.IFeatureLayer) As Boolean Implements IEditLayers.IsEditable
-            Return False
+            If _state <> esriEditState.esriStateEditing OrElse layer Is Nothing Then Return False
+            Dim ds = TryCast(layer.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset)
+            Return ds IsNot Nothing AndAlso ds.Workspace Is _workspace
         End Function
 
-        ' ISnapEnvironment
+        ' ISnapEnvironment: one feature snap agent per editable layer, named after its class.
         Private ReadOnly _snapAgents As New List(Of ISnapAgent)
 
         Public ReadOnly Property SnapAgentCount As Integer Implements ISnapEnvironment.SnapAgentCount
@@ -67,7 +247,7 @@ Namespace ESRI.ArcGIS.Editor
             End Get
         End Property
 
-        Public Property SnapTolerance As Double Implements ISnapEnvironment.SnapTolerance
+        Public Property SnapTolerance As Double = 10 Implements ISnapEnvironment.SnapTolerance
         Public Property SnapToleranceUnits As esriSnapToleranceUnits Implements ISnapEnvironment.SnapToleranceUnits
 
         ' IEditProperties4
@@ -81,10 +261,72 @@ Namespace ESRI.ArcGIS.Editor
         End Property
 
         Public Sub Startup(ByRef initializationData As Object) Implements ESRI.ArcGIS.esriSystem.IExtension.Startup
+            If TypeOf initializationData Is ESRI.ArcGIS.Framework.IApplication Then Parent = DirectCast(initializationData, ESRI.ArcGIS.Framework.IApplication)
         End Sub
 
         Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
+            For Each e In _extensions
+                Try
+                    e.Shutdown()
+                Catch
+                End Try
+            Next
         End Sub
+    End Class
+
+    ''' <summary>The editor's snapping window: a small window listing the snap agents, their hit types and the tolerance.</summary>
+    <System.Runtime.InteropServices.ProgId("esriEditor.SnappingWindow")>
+    Public Class SnappingWindow
+        Implements ISnappingWindow, ESRI.ArcGIS.esriSystem.IExtension
+
+        Private ReadOnly _environment As ISnapEnvironment
+        Private _form As System.Windows.Forms.Form
+        Private ReadOnly _list As New System.Windows.Forms.ListBox With {.Dock = System.Windows.Forms.DockStyle.Fill, .Name = "lstAgents"}
+
+        Public Sub New(ByVal environment As ISnapEnvironment)
+            _environment = environment
+        End Sub
+
+        Public ReadOnly Property Name As String Implements ESRI.ArcGIS.esriSystem.IExtension.Name
+            Get
+                Return "Snapping Window"
+            End Get
+        End Property
+
+        Public Sub RefreshContents() Implements ISnappingWindow.RefreshContents
+            _list.Items.Clear()
+            For i As Integer = 0 To _environment.SnapAgentCount - 1
+                Dim agent = _environment.SnapAgent(i)
+                Dim fa = TryCast(agent, IFeatureSnapAgent)
+                _list.Items.Add(agent.Name & If(fa IsNot Nothing, ": " & fa.HitType.ToString(), ""))
+            Next
+            If _form IsNot Nothing Then _form.Text = String.Format("Snapping ({0} {1})", _environment.SnapTolerance, _environment.SnapToleranceUnits)
+        End Sub
+
+        Public Sub Show() Implements ISnappingWindow.Show
+            If _form Is Nothing OrElse _form.IsDisposed Then
+                _form = New System.Windows.Forms.Form With {.Width = 320, .Height = 240, .ShowInTaskbar = False}
+                If _list.Parent IsNot Nothing Then _list.Parent.Controls.Remove(_list)
+                _form.Controls.Add(_list)
+            End If
+            RefreshContents()
+            _form.Show()
+        End Sub
+
+        Public Sub Startup(ByRef initializationData As Object) Implements ESRI.ArcGIS.esriSystem.IExtension.Startup
+        End Sub
+
+        Public Sub Shutdown() Implements ESRI.ArcGIS.esriSystem.IExtension.Shutdown
+            If _form IsNot Nothing Then _form.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>A snap agent for the features of one class.</summary>
+    Public Class FeatureSnapAgent
+        Implements IFeatureSnapAgent
+
+        Public Property Name As String Implements ISnapAgent.Name
+        Public Property HitType As ESRI.ArcGIS.Geometry.esriGeometryHitPartType Implements IFeatureSnapAgent.HitType
     End Class
 
     Public Class EditorClass

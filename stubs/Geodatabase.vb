@@ -16,6 +16,13 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub AddCode(ByVal Value As Object, ByVal Name As String) Implements ICodedValueDomain.AddCode
             _codes.Add(New System.Collections.Generic.KeyValuePair(Of Object, String)(Value, Name))
         End Sub
+
+        ''' <summary>The codes in the order added (the workspace writes them to GDB_Domains.xml).</summary>
+        Public ReadOnly Property Codes As System.Collections.Generic.List(Of System.Collections.Generic.KeyValuePair(Of Object, String))
+            Get
+                Return _codes
+            End Get
+        End Property
     End Class
 
     Public Class CodedValueDomainClass
@@ -25,20 +32,84 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class DataStatistics
         Implements IDataStatistics
 
+        Private _cursor As ICursor
+        Private _field As String
+        Private _values As System.Collections.Generic.List(Of Object)
+
         Public Property Cursor As ICursor Implements IDataStatistics.Cursor
+            Get
+                Return _cursor
+            End Get
+            Set(ByVal value As ICursor)
+                _cursor = value
+                _values = Nothing
+            End Set
+        End Property
+
         Public Property Field As String Implements IDataStatistics.Field
+            Get
+                Return _field
+            End Get
+            Set(ByVal value As String)
+                _field = value
+                _values = Nothing
+            End Set
+        End Property
+
+        ''' <summary>The distinct non-null values of Field over the rows of Cursor (read once), in ascending order.</summary>
+        Private Function Values() As System.Collections.Generic.List(Of Object)
+            If _values Is Nothing Then
+                Dim seen As New System.Collections.Generic.SortedSet(Of Object)(System.Collections.Generic.Comparer(Of Object).Default)
+                If _cursor IsNot Nothing Then
+                    Dim index As Integer = _cursor.FindField(_field)
+                    If index < 0 Then Throw New System.Runtime.InteropServices.COMException("The field was not found: " & _field)
+                    Dim row As IRow = _cursor.NextRow()
+                    While row IsNot Nothing
+                        Dim v As Object = row.Value(index)
+                        If v IsNot Nothing AndAlso Not IsDBNull(v) Then seen.Add(v)
+                        row = _cursor.NextRow()
+                    End While
+                End If
+                _values = seen.ToList()
+            End If
+            Return _values
+        End Function
 
         Public ReadOnly Property UniqueValues As System.Collections.IEnumerator Implements IDataStatistics.UniqueValues
             Get
-                Return Nothing
+                Return New ValueEnumerator(Values())
             End Get
         End Property
 
         Public ReadOnly Property UniqueValueCount As Integer Implements IDataStatistics.UniqueValueCount
             Get
-                Return 0
+                Return Values().Count
             End Get
         End Property
+
+        ''' <summary>Current right after Reset gives the first value (and counts as the first MoveNext), as callers read it.</summary>
+        Private Class ValueEnumerator
+            Implements System.Collections.IEnumerator
+            Private ReadOnly _items As System.Collections.Generic.List(Of Object)
+            Private _position As Integer = -1
+            Public Sub New(ByVal items As System.Collections.Generic.List(Of Object))
+                _items = items
+            End Sub
+            Public ReadOnly Property Current As Object Implements System.Collections.IEnumerator.Current
+                Get
+                    If _position < 0 Then _position = 0
+                    If _position >= _items.Count Then Return Nothing
+                    Return _items(_position)
+                End Get
+            End Property
+            Public Function MoveNext() As Boolean Implements System.Collections.IEnumerator.MoveNext
+                _position += 1
+                Return _position < _items.Count
+            End Function
+            Public Sub Reset() Implements System.Collections.IEnumerator.Reset
+                _position = -1
+            End Sub
+        End Class
     End Class
 
     Public Class DataStatisticsClass
@@ -154,7 +225,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private _type As esriFieldType
         Private _length As Integer
         Private _isNullable As Boolean = True
-        Private _editable As Boolean = True
+        Friend EditableValue As Boolean = True
         Private _defaultValue As Object
         Private _domain As IDomain
         Private _geometryDef As IGeometryDef
@@ -225,7 +296,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public ReadOnly Property Editable As Boolean Implements IField.Editable
             Get
-                Return _editable
+                Return EditableValue
             End Get
         End Property
 
@@ -268,8 +339,12 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
+        ''' <summary>A copy that shares nothing changeable with this field: the geometry definition is copied too (the domain stays the workspace's).</summary>
         Public Function Clone() As ESRI.ArcGIS.esriSystem.IClone Implements ESRI.ArcGIS.esriSystem.IClone.Clone
-            Return DirectCast(MemberwiseClone(), ESRI.ArcGIS.esriSystem.IClone)
+            Dim c As Field = DirectCast(MemberwiseClone(), Field)
+            Dim def As ESRI.ArcGIS.esriSystem.IClone = TryCast(_geometryDef, ESRI.ArcGIS.esriSystem.IClone)
+            If def IsNot Nothing Then c._geometryDef = DirectCast(def.Clone(), IGeometryDef)
+            Return c
         End Function
     End Class
 
@@ -277,15 +352,70 @@ Namespace ESRI.ArcGIS.Geodatabase
         Inherits Field
     End Class
 
+    ''' <summary>
+    ''' Checks field names the way the stand-in's workspaces take them: letters, digits and "_", a letter first, at most
+    ''' 64 characters, no SQL reserved word, no name twice (whatever the case). FixedFields is a new collection: fields
+    ''' that pass are the given objects, the others are renamed clones (their alias keeps the old name); FieldErrors is
+    ''' Nothing when every name passed.
+    ''' </summary>
     Public Class FieldChecker
         Implements IFieldChecker
+
+        Friend Const MaxNameLength As Integer = 64
+        Private Shared ReadOnly Reserved As New System.Collections.Generic.HashSet(Of String)(System.StringComparer.OrdinalIgnoreCase) From {
+            "ADD", "ALL", "ALTER", "AND", "AS", "ASC", "BETWEEN", "BY", "CASE", "CREATE", "DELETE", "DESC", "DISTINCT", "DROP",
+            "ELSE", "END", "EXISTS", "FOR", "FROM", "GROUP", "HAVING", "IN", "INSERT", "INTO", "IS", "JOIN", "LIKE", "NOT", "NULL",
+            "ON", "OR", "ORDER", "SELECT", "SET", "TABLE", "THEN", "UNION", "UPDATE", "VALUES", "WHEN", "WHERE"}
 
         Public Property ValidateWorkspace As IWorkspace Implements IFieldChecker.ValidateWorkspace
 
         Public Sub Validate(ByVal Fields As IFields, ByRef FieldErrors As IEnumFieldError, ByRef FixedFields As IFields) Implements IFieldChecker.Validate
-            FieldErrors = Nothing
-            FixedFields = Fields
+            If Fields Is Nothing Then Throw New System.Runtime.InteropServices.COMException("No fields to validate.")
+            Dim fixedList As New Fields()
+            Dim errors As New FieldErrorList()
+            Dim used As New System.Collections.Generic.HashSet(Of String)(System.StringComparer.OrdinalIgnoreCase)
+            For i As Integer = 0 To Fields.FieldCount - 1
+                Dim f As IField = Fields.Field(i)
+                If f Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Field " & i & " of the collection is missing.")
+                Dim name As String = FixName(f.Name)
+                Dim unique As String = name
+                Dim n As Integer = 0
+                While Not used.Add(unique)
+                    n += 1
+                    Dim suffix As String = "_" & n
+                    unique = name.Substring(0, Math.Min(name.Length, MaxNameLength - suffix.Length)) & suffix
+                End While
+                If unique = f.Name Then
+                    fixedList.AddField(f)
+                Else
+                    errors.Add(f.Name & " -> " & unique)
+                    Dim c As Field = DirectCast(DirectCast(f, ESRI.ArcGIS.esriSystem.IClone).Clone(), Field)
+                    c.AliasName = f.AliasName
+                    c.Name_2 = unique
+                    fixedList.AddField(c)
+                End If
+            Next
+            FieldErrors = If(errors.Count = 0, Nothing, errors)
+            FixedFields = fixedList
         End Sub
+
+        Private Shared Function FixName(ByVal name As String) As String
+            Dim sb As New System.Text.StringBuilder()
+            For Each ch As Char In If(name, "")
+                sb.Append(If(Char.IsLetterOrDigit(ch) AndAlso ch < ChrW(128) OrElse ch = "_"c, ch, "_"c))
+            Next
+            Dim fixedName As String = sb.ToString()
+            If fixedName = "" OrElse Not Char.IsLetter(fixedName(0)) Then fixedName = "F" & fixedName
+            If Reserved.Contains(fixedName) Then fixedName &= "_"
+            If fixedName.Length > MaxNameLength Then fixedName = fixedName.Substring(0, MaxNameLength)
+            Return fixedName
+        End Function
+
+        ''' <summary>The renames Validate made ("old -> new"), in field order.</summary>
+        Private Class FieldErrorList
+            Inherits System.Collections.Generic.List(Of String)
+            Implements IEnumFieldError
+        End Class
     End Class
 
     Public Class FieldCheckerClass
@@ -344,7 +474,15 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Class
 
     Public Class GeometryDef
-        Implements IGeometryDef, IGeometryDefEdit
+        Implements IGeometryDef, IGeometryDefEdit, ESRI.ArcGIS.esriSystem.IClone
+
+        ''' <summary>A copy with its own copy of the spatial reference.</summary>
+        Public Function Clone() As ESRI.ArcGIS.esriSystem.IClone Implements ESRI.ArcGIS.esriSystem.IClone.Clone
+            Dim c As GeometryDef = DirectCast(MemberwiseClone(), GeometryDef)
+            Dim sr As ESRI.ArcGIS.esriSystem.IClone = TryCast(_spatialReference, ESRI.ArcGIS.esriSystem.IClone)
+            If sr IsNot Nothing Then c._spatialReference = DirectCast(sr.Clone(), ESRI.ArcGIS.Geometry.ISpatialReference)
+            Return c
+        End Function
 
         Private _geometryType As ESRI.ArcGIS.Geometry.esriGeometryType
         Private _spatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
@@ -354,6 +492,16 @@ Namespace ESRI.ArcGIS.Geodatabase
                 _geometryType = value
             End Set
         End Property
+
+        ''' <summary>The shape type set through GeometryType_2 (read by CreateFeatureClass).</summary>
+        Public ReadOnly Property GeometryType As ESRI.ArcGIS.Geometry.esriGeometryType
+            Get
+                Return _geometryType
+            End Get
+        End Property
+
+        ''' <summary>True for an M-aware shape field (a class created with it stores XYM).</summary>
+        Public Property HasM As Boolean
 
         Public ReadOnly Property SpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference Implements IGeometryDef.SpatialReference
             Get
@@ -553,6 +701,8 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function OpenFeatureDataset(ByVal Name As String) As IFeatureDataset
         Function CreateTable(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As ESRI.ArcGIS.esriSystem.UID, ByVal EXTCLSID As ESRI.ArcGIS.esriSystem.UID, ByVal ConfigKeyword As String) As ITable
         Function CreateFeatureClass(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As ESRI.ArcGIS.esriSystem.UID, ByVal EXTCLSID As ESRI.ArcGIS.esriSystem.UID, ByVal FeatureType As esriFeatureType, ByVal ShapeFieldName As String, ByVal ConfigKeyword As String) As IFeatureClass
+        ''' <summary>Stand-in addition for hosts and sample data (src/ does not call it): an empty feature dataset.</summary>
+        Function CreateFeatureDataset(ByVal Name As String, ByVal SpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference) As IFeatureDataset
     End Interface
 
     Public Interface IField
@@ -813,8 +963,13 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IWorkspaceEdit
         Sub StartEditing(ByVal withUndoRedo As Boolean)
         Sub StopEditing(ByVal saveEdits As Boolean)
+        Function IsBeingEdited() As Boolean
         Sub StartEditOperation()
         Sub StopEditOperation()
+        ''' <summary>Stand-in addition for the editor host: restores the rows changed in the open operation.</summary>
+        Sub AbortEditOperation()
+        ''' <summary>Stand-in addition for the editor host: restores the rows changed by the last stopped operation.</summary>
+        Sub UndoEditOperation()
     End Interface
 
     Public Interface IWorkspaceEdit2
@@ -848,8 +1003,43 @@ Namespace ESRI.ArcGIS.Geodatabase
         Implements IMemoryRelationshipClassFactory
 
         Public Function Open(ByVal Name As String, ByVal OriginClass As IObjectClass, ByVal OriginPrimaryKey As String, ByVal DestinationClass As IObjectClass, ByVal DestinationForeignKey As String, ByVal ForwardPathLabel As String, ByVal BackwardPathLabel As String, ByVal Cardinality As esriRelCardinality) As IRelationshipClass Implements IMemoryRelationshipClassFactory.Open
-            Return Nothing
+            Return New MemoryRelationshipClass(CType(OriginClass, Table), OriginPrimaryKey, CType(DestinationClass, Table), DestinationForeignKey)
         End Function
+
+        ''' <summary>A 1:M join in memory: origin rows relate to the destination rows whose key holds the same value.</summary>
+        Private Class MemoryRelationshipClass
+            Implements IRelationshipClass
+
+            Private ReadOnly _origin As Table, _originKey As String, _destination As Table, _destinationKey As String
+
+            Public Sub New(ByVal origin As Table, ByVal originKey As String, ByVal destination As Table, ByVal destinationKey As String)
+                _origin = origin : _originKey = originKey : _destination = destination : _destinationKey = destinationKey
+            End Sub
+
+            ''' <summary>Origin objects give their destination rows; destination objects give their origin rows.</summary>
+            Public Function GetObjectsRelatedToObjectSet(ByVal anObjectSet As ESRI.ArcGIS.esriSystem.ISet) As ESRI.ArcGIS.esriSystem.ISet Implements IRelationshipClass.GetObjectsRelatedToObjectSet
+                Dim result As New ESRI.ArcGIS.esriSystem.Set()
+                Dim seen As New System.Collections.Generic.HashSet(Of String)
+                anObjectSet.Reset()
+                Dim o As Object = anObjectSet.Next()
+                While o IsNot Nothing
+                    Dim row As IRow = TryCast(o, IRow)
+                    If row IsNot Nothing Then
+                        Dim forward As Boolean = row.Table Is _origin
+                        Dim target As Table = If(forward, _destination, _origin)
+                        Dim index As Integer = row.Fields.FindField(If(forward, _originKey, _destinationKey))
+                        If index >= 0 Then
+                            For Each oid As Integer In target.ValuesEqual(If(forward, _destinationKey, _originKey), row.Value(index))
+                                If seen.Add(target.Name & ":" & oid) Then result.Add(target.GetRow(oid))
+                            Next
+                        End If
+                    End If
+                    o = anObjectSet.Next()
+                End While
+                result.Reset()
+                Return result
+            End Function
+        End Class
     End Class
 
     Public Class MemoryRelationshipClassFactoryClass
@@ -909,13 +1099,30 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
+        Private _rows As ICursor
+
+        ''' <summary>The sorted cursor made by the last Sort.</summary>
         Public ReadOnly Property Rows As ICursor Implements ITableSort.Rows
             Get
-                Return Nothing
+                Return _rows
             End Get
         End Property
 
+        ''' <summary>Sorts the rows of Table that meet QueryFilter by the comma-separated Fields, each ascending unless set otherwise.</summary>
         Public Sub Sort(ByVal TrackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel) Implements ITableSort.Sort
+            Dim t As Global.ESRI.ArcGIS.Geodatabase.Table = CType(Table, Global.ESRI.ArcGIS.Geodatabase.Table)
+            Dim keys As New System.Collections.Generic.List(Of String)
+            Dim hasOid As Boolean = False
+            For Each f As String In If(Fields, "").Split(","c)
+                Dim name As String = f.Trim()
+                If name = "" Then Continue For
+                Dim index As Integer = t.FindField(name)
+                If index < 0 Then Throw New System.Runtime.InteropServices.COMException("The sort field was not found: " & name)
+                hasOid = hasOid OrElse index = t.OidIndex
+                keys.Add("[" & t.Data.Columns(index).ColumnName & "]" & If(Ascending(name), " ASC", " DESC"))
+            Next
+            If Not hasOid Then keys.Add("[" & t.OIDFieldName & "] ASC")
+            _rows = New Cursor(t, t.Query(QueryFilter, String.Join(", ", keys)), False)
         End Sub
     End Class
 

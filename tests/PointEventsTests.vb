@@ -1,0 +1,268 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports StandIn.Hosts
+Imports VELVATEC.EVVALIN.DORDEZO
+
+''' <summary>
+''' The event engine (PointEvents) and the candidate picker (frmCandidates) on a workspace the test makes: events
+''' picked as the Select tool hands them to SelEvents (M3), then deleted (M13), copied (M12), merged (M14) or turned
+''' into an entire-waterbody area event (M8), in an ArcMap stand-in with an edit session. The picker and the other
+''' modal windows are answered by ModalAnswers. The jobs that need the geometric network (point and line events,
+''' split, measure, Go X) are not here yet.
+''' </summary>
+Public Class PointEventsTests
+
+    Private Const REACH As String = "01010001000001"
+
+    ' ---- the workspace ----
+
+    Private Shared Sub AddField(ByVal fields As IFieldsEdit, ByVal name As String, ByVal type As esriFieldType, Optional ByVal shapeType As esriGeometryType = esriGeometryType.esriGeometryNull)
+        Dim f As IFieldEdit = New Field()
+        f.Name_2 = name
+        f.Type_2 = type
+        If type = esriFieldType.esriFieldTypeString Then f.Length = 40
+        If type = esriFieldType.esriFieldTypeGeometry Then
+            Dim def As New GeometryDef
+            CType(def, IGeometryDefEdit).GeometryType_2 = shapeType
+            f.GeometryDef_2 = def
+        End If
+        fields.AddField(f)
+    End Sub
+
+    Private Shared Function CreateClass(ByVal fw As IFeatureWorkspace, ByVal name As String, ByVal shapeType As esriGeometryType, ParamArray extra As String()) As IFeatureClass
+        Dim fields As IFieldsEdit = New Fields()
+        AddField(fields, "OBJECTID", esriFieldType.esriFieldTypeOID)
+        AddField(fields, "Shape", esriFieldType.esriFieldTypeGeometry, shapeType)
+        AddField(fields, "Permanent_Identifier", esriFieldType.esriFieldTypeString)
+        AddField(fields, "ReachCode", esriFieldType.esriFieldTypeString)
+        For Each e In extra
+            Dim parts = e.Split(":"c)
+            AddField(fields, parts(0), If(parts(1) = "D", esriFieldType.esriFieldTypeDouble, If(parts(1) = "T", esriFieldType.esriFieldTypeDate, esriFieldType.esriFieldTypeInteger)))
+        Next
+        Return fw.CreateFeatureClass(name, fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+    End Function
+
+    Private Shared Function AddFeature(ByVal fc As IFeatureClass, ByVal wkt As String, ParamArray values As Object()) As IFeature
+        Dim f = fc.CreateFeature()
+        f.Shape = GeometryConvert.FromWkt(wkt)
+        For i As Integer = 0 To values.Length - 1 Step 2
+            f.Value(f.Fields.FindField(CStr(values(i)))) = values(i + 1)
+        Next
+        f.Store()
+        Return f
+    End Function
+
+    ''' <summary>A flowline, a waterbody, the reach maintenance table, two point, one line and one area event class.</summary>
+    Private Shared Function MakeWorkspace() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "pointevents_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim fw = CType(New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass().OpenFromFile(folder, 0), IFeatureWorkspace)
+        AddFeature(CreateClass(fw, "NHDFlowline", esriGeometryType.esriGeometryPolyline, "FType:I", "FCode:I"), "LINESTRING (0 0, 100 0)",
+                   "ReachCode", REACH, "Permanent_Identifier", "FL1", "FType", 460, "FCode", 46006)
+        AddFeature(CreateClass(fw, "NHDWaterbody", esriGeometryType.esriGeometryPolygon, "FType:I", "FCode:I"), "POLYGON ((0 10, 40 10, 40 40, 0 40, 0 10))",
+                   "ReachCode", "01010001000777", "Permanent_Identifier", "WB1", "FType", 390, "FCode", 39004)
+        Dim fields As IFieldsEdit = New Fields()
+        AddField(fields, "OBJECTID", esriFieldType.esriFieldTypeOID)
+        AddField(fields, "ReachCode", esriFieldType.esriFieldTypeString)
+        AddField(fields, "ReachSMDate", esriFieldType.esriFieldTypeDate)
+        Dim maintenance = fw.CreateTable("NHDReachCodeMaintenance", fields, Nothing, Nothing, "")
+        For Each r In {REACH, "01010001000777"}
+            Dim row = maintenance.CreateRow()
+            row.Value(row.Fields.FindField("ReachCode")) = r
+            row.Value(row.Fields.FindField("ReachSMDate")) = New Date(2012, 3, 4)
+            row.Store()
+        Next
+        Dim points = CreateClass(fw, "PointEvt", esriGeometryType.esriGeometryPoint, "Measure:D", "EventDate:T", "ReachSMDate:T")
+        For Each m In {10.0, 20.0, 30.0}
+            AddFeature(points, String.Format("POINT ({0} 0)", m), "ReachCode", REACH, "Measure", m, "Permanent_Identifier", "{P" & m & "}")
+        Next
+        CreateClass(fw, "PointEvt2", esriGeometryType.esriGeometryPoint, "Measure:D", "EventDate:T", "ReachSMDate:T")
+        Dim lines = CreateClass(fw, "LineEvt", esriGeometryType.esriGeometryPolyline, "FMeasure:D", "TMeasure:D", "EventDate:T", "ReachSMDate:T")
+        AddFeature(lines, "LINESTRING (0 0, 50 0)", "ReachCode", REACH, "FMeasure", 0.0, "TMeasure", 50.0, "Permanent_Identifier", "{L1}")
+        AddFeature(lines, "LINESTRING (50 0, 70 0)", "ReachCode", REACH, "FMeasure", 50.0, "TMeasure", 70.0, "Permanent_Identifier", "{L2}")
+        AddFeature(lines, "LINESTRING (80 0, 100 0)", "ReachCode", REACH, "FMeasure", 80.0, "TMeasure", 100.0, "Permanent_Identifier", "{L3}")
+        CreateClass(fw, "AreaEvt", esriGeometryType.esriGeometryPolygon, "EventDate:T", "ReachSMDate:T")
+        Return folder
+    End Function
+
+    ' ---- the host ----
+
+    Private Shared Function StartHost(ByVal folder As String) As ArcMapApplication
+        Dim app As New ArcMapApplication()
+        app.OpenWorkspace(folder)
+        app.LoadAddIn(GetType(clsEditEvents).Assembly)
+        app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEM")
+        app.Show()
+        Application.DoEvents()
+        Using New ModalAnswers()
+            app.Editor.StartEditing()
+        End Using
+        Return app
+    End Function
+
+    Private Shared Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
+        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
+    End Function
+
+    Private Shared Function Rows(ByVal fc As IFeatureClass) As List(Of IFeature)
+        Dim result As New List(Of IFeature)
+        Dim cursor = fc.Search(Nothing, False)
+        Dim f = cursor.NextFeature()
+        Do Until f Is Nothing
+            result.Add(f)
+            f = cursor.NextFeature()
+        Loop
+        Return result
+    End Function
+
+    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
+        Return f.Value(f.Fields.FindField(name))
+    End Function
+
+    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
+        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
+        cbo.SelectedItem = text
+    End Sub
+
+    ''' <summary>Sets task and target and hands these features to SelEvents, as the Select tool does.</summary>
+    Private Shared Sub SelectFeatures(ByVal task As String, ByVal target As String, ByVal features As IEnumerable(Of IFeature))
+        Choose(mdlShared.EditTask.cboEditTask, task)
+        Choose(mdlShared.EditTarget.cboEditTarget, target)
+        Dim pSet As New ESRI.ArcGIS.esriSystem.Set
+        For Each f In features
+            pSet.Add(f)
+        Next
+        SelEvents(pSet)
+    End Sub
+
+    ''' <summary>An answer for frmCandidates: select these rows (all when none are given) and click the button.</summary>
+    Private Shared Function Pick(ByVal button As String, ParamArray rows As Integer()) As Action(Of Form)
+        Return Sub(f)
+                   Dim list = f.Controls.OfType(Of ListBox)().Single()
+                   list.ClearSelected()
+                   For Each i In If(rows.Length = 0, Enumerable.Range(0, list.Items.Count).ToArray(), rows)
+                       list.SetSelected(i, True)
+                   Next
+                   ModalAnswers.FindButton(f, button).PerformClick()
+               End Sub
+    End Function
+
+    Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication))
+        Dim app = StartHost(MakeWorkspace())
+        Try
+            test(app)
+        Finally
+            Using New ModalAnswers()
+                app.Editor.StopEditing(False)
+                app.Close()
+            End Using
+        End Try
+    End Sub
+
+    ' ---- M13 delete ----
+
+    <Fact>
+    Public Sub DeleteOfSeveralEventsDeletesThePickedOnesInThePicker()
+        Run(Sub(app)
+                Dim points = ClassOf(app, "PointEvt")
+                Using answers As New ModalAnswers(Pick("Delete", 0, 2))
+                    SelectFeatures("Delete Event", "PointEvt", Rows(points))
+                    Assert.Equal("Select Events", answers.Shown.Single().Split("|"c)(0).Trim())
+                End Using
+                Assert.Equal({"{P20}"}, Rows(points).Select(Function(f) CStr(Value(f, "Permanent_Identifier"))).ToArray())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteOfOneEventIsDoneAtOnceAndCancelOfThePickerDeletesNothing()
+        Run(Sub(app)
+                Dim points = ClassOf(app, "PointEvt")
+                Using answers As New ModalAnswers()
+                    SelectFeatures("Delete Event", "PointEvt", Rows(points).Take(1))
+                    Assert.Empty(answers.Shown)
+                End Using
+                Assert.Equal(2, Rows(points).Count)
+                Using answers As New ModalAnswers(ModalAnswers.Click("Cancel"))
+                    SelectFeatures("Delete Event", "PointEvt", Rows(points))
+                    Assert.Single(answers.Shown)
+                End Using
+                Assert.Equal(2, Rows(points).Count)
+            End Sub)
+    End Sub
+
+    ' ---- M12 copy ----
+
+    <Fact>
+    Public Sub CopyPutsThePickedEventsIntoTheTargetWithNewIdentifiers()
+        Run(Sub(app)
+                Dim points = ClassOf(app, "PointEvt")
+                Using New ModalAnswers(Pick("Copy", 1, 2))
+                    SelectFeatures("Copy Event", "PointEvt2", Rows(points))
+                End Using
+                Dim copies = Rows(ClassOf(app, "PointEvt2"))
+                Assert.Equal({20.0, 30.0}, copies.Select(Function(f) CDbl(Value(f, "Measure"))).OrderBy(Function(m) m).ToArray())
+                For Each f In copies
+                    Assert.Equal(REACH, CStr(Value(f, "ReachCode")))
+                    Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(f, "Permanent_Identifier")))
+                    Assert.Equal(Date.Today, CDate(Value(f, "EventDate")).Date)
+                    Assert.Equal(CType(f.Shape, IPoint).X, CDbl(Value(f, "Measure")), 6)
+                Next
+                Assert.Equal(3, Rows(points).Count)
+            End Sub)
+    End Sub
+
+    ' ---- M14 merge ----
+
+    <Fact>
+    Public Sub MergeOfTwoTouchingLineEventsKeepsTheChosenIdentifierAndSpansBothMeasures()
+        Run(Sub(app)
+                Dim lines = ClassOf(app, "LineEvt")
+                Dim picked = Rows(lines).Take(2).ToList()
+                ' Both events are preselected; frmSelAtts keeps the first one's attributes.
+                Using answers As New ModalAnswers(ModalAnswers.Click("Merge"), ModalAnswers.Click("OK"))
+                    SelectFeatures("Merge Events", "LineEvt", picked)
+                    Assert.Equal(2, answers.Shown.Count)
+                End Using
+                Dim left = Rows(lines)
+                Assert.Equal(2, left.Count)
+                Dim merged = left.Single(Function(f) CStr(Value(f, "Permanent_Identifier")) = "{L1}")
+                Assert.Equal(0.0, CDbl(Value(merged, "FMeasure")))
+                Assert.Equal(70.0, CDbl(Value(merged, "TMeasure")))
+                Assert.Equal(REACH, CStr(Value(merged, "ReachCode")))
+                Assert.Equal(70.0, CType(merged.Shape, ICurve).Length, 6)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MergeOfEventsThatDoNotTouchIsRefused()
+        Run(Sub(app)
+                Dim lines = ClassOf(app, "LineEvt")
+                Dim picked = Rows(lines).Where(Function(f) CStr(Value(f, "Permanent_Identifier")) <> "{L2}").ToList()
+                Using answers As New ModalAnswers(Pick("Merge"), ModalAnswers.Click("OK"))
+                    SelectFeatures("Merge Events", "LineEvt", picked)
+                    Assert.Contains(answers.Shown, Function(s) s.Contains("do not touch"))
+                End Using
+                Assert.Equal({"{L1}", "{L2}", "{L3}"}, Rows(lines).Select(Function(f) CStr(Value(f, "Permanent_Identifier"))).OrderBy(Function(s) s).ToArray())
+            End Sub)
+    End Sub
+
+    ' ---- M8 entire waterbody ----
+
+    <Fact>
+    Public Sub EntireWaterbodyBecomesAnAreaEventWithItsShapeAndReachCode()
+        Run(Sub(app)
+                Dim waterbody = Rows(ClassOf(app, "NHDWaterbody")).Single()
+                Using New ModalAnswers()
+                    SelectFeatures("Create Area Event - Entire Waterbody", "AreaEvt", {waterbody})
+                End Using
+                Dim area = Rows(ClassOf(app, "AreaEvt")).Single()
+                Assert.Equal("01010001000777", CStr(Value(area, "ReachCode")))
+                Assert.Equal(New Date(2012, 3, 4), CDate(Value(area, "ReachSMDate")))
+                Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(area, "Permanent_Identifier")))
+                Assert.Equal(900.0, CType(area.Shape, IArea).Area, 6)
+            End Sub)
+    End Sub
+
+End Class
