@@ -375,7 +375,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
 
                                 ' With recycling off, each NextFeature returns a new COM object,
                                 ' so each one is released before the next is fetched.
-                                Runtime.InteropServices.Marshal.ReleaseComObject(pFeat)
+                                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeat)
                                 pFeat = pCurrentCursor3.NextFeature
                             Loop
                         End Using

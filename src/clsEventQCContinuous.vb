@@ -380,7 +380,7 @@ Public Class clsEventQCContinuous
                     End If
                     ' Each row is released as soon as it has been read, so COM references from
                     ' the non-recycling cursor do not build up.
-                    Marshal.ReleaseComObject(pEvtTabRow)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pEvtTabRow)
                     pEvtTabRow = pEvtTabCur.NextRow
                 Loop
             End Using
@@ -1895,7 +1895,7 @@ Public Class clsEventQCContinuous
     Private Function CreateScratchWS(ByVal pDBPath As String, ByVal pDBName As String) As IWorkspace
         Dim pScratchWS As IWorkspace = Nothing
         Try
-            Dim tFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
+            Dim tFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass)
             Dim pWSFactory As IWorkspaceFactory = CType(Activator.CreateInstance(tFactoryType), IWorkspaceFactory)
             Dim pWSName As IWorkspaceName = pWSFactory.Create(pDBPath, pDBName, Nothing, 0)
             Dim pName As IName = pWSName
@@ -2177,7 +2177,7 @@ Public Class clsEventQCContinuous
         Dim pWorkspaceFactory As IWorkspaceFactory2 = Nothing
 
         Try
-            Dim tFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
+            Dim tFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactoryClass)
             Dim obj As Object = Activator.CreateInstance(tFactoryType)
 
             pWorkspaceFactory = TryCast(obj, IWorkspaceFactory2)
@@ -2204,7 +2204,7 @@ Public Class clsEventQCContinuous
         Dim pWorkspaceFactory As IWorkspaceFactory2 = Nothing
 
         Try
-            Dim tFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
+            Dim tFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass)
             Dim obj As Object = Activator.CreateInstance(tFactoryType)
 
             pWorkspaceFactory = TryCast(obj, IWorkspaceFactory2)

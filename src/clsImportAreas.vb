@@ -516,7 +516,7 @@ Public NotInheritable Class clsImportAreas
 
 GetNextFeature:
 
-						System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatSrc)
+						ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeatSrc)
 
 						pFeatSrc = pFeatCur.NextFeature
 

@@ -493,7 +493,7 @@ Public NotInheritable Class clsImportLines
                             ' are opened with recycling off, so every NextFeature returns a
                             ' separate COM object that would otherwise stay alive until
                             ' collection.
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeature)
+                            ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeature)
                             pFeature = pFeatureCursor.NextFeature
                         Loop
 

@@ -427,7 +427,7 @@ Public Class clsImportPoints
                     End If
                     ' The cursor is non-recycling, so every row is a separate COM object. Each one
                     ' is released before the next row is fetched.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeature_Source)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeature_Source)
                     pFeature_Source = pFeatureCursor_Source.NextFeature
                 End While
                 ' This text names the operation on the undo stack.
@@ -539,7 +539,7 @@ Public Class clsImportPoints
                         ' import skips them without counting.
                         iCountNoCreate += 1
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeature)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeature)
                     pFeature = pFeatureCursor.NextFeature
 
                 End While

@@ -122,8 +122,8 @@ Public Class clsSyncPolygon
 
                 ' Only the copied geometries are released. pFeat stays referenced by the result
                 ' array.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pGeo)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pIntPolygon)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pGeo)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pIntPolygon)
             Next
 
             If pWSDelineatedArray.Count = 0 Then
@@ -232,7 +232,7 @@ Public Class clsSyncPolygon
                     End If
                 End If
 
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pIntGeo)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pIntGeo)
 
             Next
 

@@ -279,7 +279,7 @@ Public Class clsSyncPoint
               m_pClosestRoute = pTestFt
             End If
           End If
-          System.Runtime.InteropServices.Marshal.ReleaseComObject(pClone)
+          ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pClone)
 
         Next
 
@@ -645,7 +645,7 @@ Public Class clsSyncPoint
     Catch
       Return String.Empty
     Finally
-      If Not pRow Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+      If Not pRow Is Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
     End Try
 
   End Function

@@ -644,7 +644,7 @@ Public Class clsSyncPolyline
                 End If
 
                 ' Rows passed over are released here. A returned row is not released.
-                Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
                 pRow = pCursor.NextRow
             End While
 

@@ -238,7 +238,7 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
             _pShapeConstructor.Deactivate()
             ' The old constructor is deactivated before its COM reference is released, and the
             ' field is reassigned at once so the released object is not used again.
-            Marshal.ReleaseComObject(_pShapeConstructor)
+            ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(_pShapeConstructor)
             _pShapeConstructor = _pEditSketch3.ShapeConstructor
             _pShapeConstructor.Activate()
         Catch ex As Exception

@@ -1371,7 +1371,7 @@ Public Class frmSyncEvents
                     End If
                     ' Each row is released as soon as its date is read. pRow is then reassigned,
                     ' so the Finally only releases a row left over from an exception.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
                     pRow = pCursor.NextRow
                 Loop
                 GetReachReachSMDate = CDate(strReachSMDateDel)
@@ -1385,7 +1385,7 @@ Public Class frmSyncEvents
             GetReachReachSMDate = Date.MinValue
         Finally
             'clean up.
-            If Not pRow Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+            If Not pRow Is Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
         End Try
     End Function
 

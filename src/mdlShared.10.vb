@@ -417,7 +417,7 @@ CalcFeatureToMeta(strGUID)
 
                 pGeomColl.AddGeometry(pPolyClip)
                 iCount += 1
-                Marshal.ReleaseComObject(pFeature)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeature)
                 pFeature = pFeatureCursor.NextFeature
             Loop
 

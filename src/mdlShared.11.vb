@@ -432,7 +432,7 @@ Partial Public Module mdlShared
         Finally
             ' The feature taken from the cursor is released here on every path, including the
             ' early returns.
-            If pWBFSelect IsNot Nothing Then Marshal.ReleaseComObject(pWBFSelect)
+            If pWBFSelect IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pWBFSelect)
         End Try
     End Function
 
@@ -643,7 +643,7 @@ Partial Public Module mdlShared
 
                 ' Each feature from the non-recycling cursor is a separate COM object, so it is
                 ' released before the next one is fetched.
-                Marshal.ReleaseComObject(pFeat)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeat)
                 pFeat = pFCursor.NextFeature
             Loop
 

@@ -194,7 +194,7 @@ Partial Public Module mdlShared
 
                 ' Releasing each feature before fetching the next keeps COM objects from piling up
                 ' across large selections.
-                Runtime.InteropServices.Marshal.ReleaseComObject(pFeat)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeat)
                 pFeat = pEnumFeat.Next
             Loop
 
@@ -647,7 +647,7 @@ Partial Public Module mdlShared
 
                 pRow.Store()
                 ' Released each pass so rows do not pile up across a long ID list.
-                Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
             Next
 
         Catch ex As System.Runtime.InteropServices.COMException

@@ -131,7 +131,7 @@ Partial Public Module mdlShared
             showErrorMessage(True, ex, "HEM Error", Nothing)
         Finally
             If pRow IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
             End If
         End Try
 

@@ -392,7 +392,7 @@ Partial Public Module mdlShared
                     'Workspace already has edits pending. Rollback the feature delete
                     If pFeature_New IsNot Nothing Then
                         pFeature_New.Delete()
-                        ReleaseComObject(pFeature_New)
+                        ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeature_New)
                     End If
 
                     If bInEditOperation Then

@@ -91,7 +91,7 @@ Partial Public Module mdlShared
                     pRow.Store()
                     ' Each row is released as soon as it is stored, so COM row objects do not pile
                     ' up over many reaches.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pRow)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pRow)
                 End If
             Next
             Return True
@@ -365,7 +365,7 @@ Partial Public Module mdlShared
                 Throw New System.ApplicationException(String.Format("Unable to reference to layer '{0}' from the table-of-contents.", sLayerName), ex)
             Finally
                 ' The enumerator is released on every path, including the rethrow.
-                If pEnumLyr IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pEnumLyr)
+                If pEnumLyr IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pEnumLyr)
             End Try
         End If
         Return pLyr

@@ -363,8 +363,8 @@ Partial Public Module mdlShared
                     pGeomColl.AddGeometry(pShape)
                     ' Each shape and feature wrapper is released per row, so only one is held at a
                     ' time on reaches with many lines.
-                    Marshal.ReleaseComObject(pShape)
-                    Marshal.ReleaseComObject(pFeat)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pShape)
+                    ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeat)
                     pFeat = pFCursor.NextFeature
                 Loop
             End Using

@@ -725,7 +725,7 @@ Partial Public Module mdlShared
                     pLinkPolyline.ReverseOrientation()
 
                 End If
-                Marshal.ReleaseComObject(pGeometry)
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pGeometry)
             Next i
 
             Exit Sub

@@ -18,7 +18,7 @@ Public Class PointEventsTests
 
     ' ---- the workspace ----
 
-    Private Shared Sub AddField(ByVal fields As IFieldsEdit, ByVal name As String, ByVal type As esriFieldType, Optional ByVal shapeType As esriGeometryType = esriGeometryType.esriGeometryNull)
+    Private Shared Function AddField(ByVal fields As IFieldsEdit, ByVal name As String, ByVal type As esriFieldType, Optional ByVal shapeType As esriGeometryType = esriGeometryType.esriGeometryNull) As IFieldEdit
         Dim f As IFieldEdit = New Field()
         f.Name_2 = name
         f.Type_2 = type
@@ -26,10 +26,13 @@ Public Class PointEventsTests
         If type = esriFieldType.esriFieldTypeGeometry Then
             Dim def As New GeometryDef
             CType(def, IGeometryDefEdit).GeometryType_2 = shapeType
+            ' Line classes carry measures.
+            def.HasM = shapeType = esriGeometryType.esriGeometryPolyline
             f.GeometryDef_2 = def
         End If
         fields.AddField(f)
-    End Sub
+        Return f
+    End Function
 
     Private Shared Function CreateClass(ByVal fw As IFeatureWorkspace, ByVal name As String, ByVal shapeType As esriGeometryType, ParamArray extra As String()) As IFeatureClass
         Dim fields As IFieldsEdit = New Fields()
@@ -37,9 +40,11 @@ Public Class PointEventsTests
         AddField(fields, "Shape", esriFieldType.esriFieldTypeGeometry, shapeType)
         AddField(fields, "Permanent_Identifier", esriFieldType.esriFieldTypeString)
         AddField(fields, "ReachCode", esriFieldType.esriFieldTypeString)
+        ' "Name:D" a Double, "Name:T" a Date, "Name:I" an Integer; "=value" after it is the default.
         For Each e In extra
-            Dim parts = e.Split(":"c)
-            AddField(fields, parts(0), If(parts(1) = "D", esriFieldType.esriFieldTypeDouble, If(parts(1) = "T", esriFieldType.esriFieldTypeDate, esriFieldType.esriFieldTypeInteger)))
+            Dim parts = e.Split(":"c, "="c)
+            Dim f = AddField(fields, parts(0), If(parts(1) = "D", esriFieldType.esriFieldTypeDouble, If(parts(1) = "T", esriFieldType.esriFieldTypeDate, esriFieldType.esriFieldTypeInteger)))
+            If parts.Length > 2 Then f.DefaultValue_2 = CInt(parts(2))
         Next
         Return fw.CreateFeatureClass(name, fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
     End Function
@@ -59,8 +64,8 @@ Public Class PointEventsTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), "pointevents_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Dim fw = CType(New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass().OpenFromFile(folder, 0), IFeatureWorkspace)
-        AddFeature(CreateClass(fw, "NHDFlowline", esriGeometryType.esriGeometryPolyline, "FType:I", "FCode:I"), "LINESTRING (0 0, 100 0)",
-                   "ReachCode", REACH, "Permanent_Identifier", "FL1", "FType", 460, "FCode", 46006)
+        AddFeature(CreateClass(fw, "NHDFlowline", esriGeometryType.esriGeometryPolyline, "FType:I", "FCode:I", "Resolution:I"), "LINESTRING M (0 0 0, 100 0 100)",
+                   "ReachCode", REACH, "Permanent_Identifier", "FL1", "FType", 460, "FCode", 46006, "Resolution", 2)
         AddFeature(CreateClass(fw, "NHDWaterbody", esriGeometryType.esriGeometryPolygon, "FType:I", "FCode:I"), "POLYGON ((0 10, 40 10, 40 40, 0 40, 0 10))",
                    "ReachCode", "01010001000777", "Permanent_Identifier", "WB1", "FType", 390, "FCode", 39004)
         Dim fields As IFieldsEdit = New Fields()
@@ -79,10 +84,10 @@ Public Class PointEventsTests
             AddFeature(points, String.Format("POINT ({0} 0)", m), "ReachCode", REACH, "Measure", m, "Permanent_Identifier", "{P" & m & "}")
         Next
         CreateClass(fw, "PointEvt2", esriGeometryType.esriGeometryPoint, "Measure:D", "EventDate:T", "ReachSMDate:T")
-        Dim lines = CreateClass(fw, "LineEvt", esriGeometryType.esriGeometryPolyline, "FMeasure:D", "TMeasure:D", "EventDate:T", "ReachSMDate:T")
-        AddFeature(lines, "LINESTRING (0 0, 50 0)", "ReachCode", REACH, "FMeasure", 0.0, "TMeasure", 50.0, "Permanent_Identifier", "{L1}")
-        AddFeature(lines, "LINESTRING (50 0, 70 0)", "ReachCode", REACH, "FMeasure", 50.0, "TMeasure", 70.0, "Permanent_Identifier", "{L2}")
-        AddFeature(lines, "LINESTRING (80 0, 100 0)", "ReachCode", REACH, "FMeasure", 80.0, "TMeasure", 100.0, "Permanent_Identifier", "{L3}")
+        Dim lines = CreateClass(fw, "LineEvt", esriGeometryType.esriGeometryPolyline, "FMeasure:D", "TMeasure:D", "EventDate:T", "ReachSMDate:T", "ReachResolution:I=2")
+        AddFeature(lines, "LINESTRING M (0 0 0, 50 0 50)", "ReachCode", REACH, "FMeasure", 0.0, "TMeasure", 50.0, "Permanent_Identifier", "{L1}", "ReachSMDate", New Date(2012, 3, 4))
+        AddFeature(lines, "LINESTRING M (50 0 50, 70 0 70)", "ReachCode", REACH, "FMeasure", 50.0, "TMeasure", 70.0, "Permanent_Identifier", "{L2}", "ReachSMDate", New Date(2012, 3, 4))
+        AddFeature(lines, "LINESTRING M (80 0 80, 100 0 100)", "ReachCode", REACH, "FMeasure", 80.0, "TMeasure", 100.0, "Permanent_Identifier", "{L3}", "ReachSMDate", New Date(2012, 3, 4))
         CreateClass(fw, "AreaEvt", esriGeometryType.esriGeometryPolygon, "EventDate:T", "ReachSMDate:T")
         Return folder
     End Function
@@ -128,8 +133,8 @@ Public Class PointEventsTests
 
     ''' <summary>Sets task and target and hands these features to SelEvents, as the Select tool does.</summary>
     Private Shared Sub SelectFeatures(ByVal task As String, ByVal target As String, ByVal features As IEnumerable(Of IFeature))
-        Choose(mdlShared.EditTask.cboEditTask, task)
-        Choose(mdlShared.EditTarget.cboEditTarget, target)
+        Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task)
+        Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), target)
         Dim pSet As New ESRI.ArcGIS.esriSystem.Set
         For Each f In features
             pSet.Add(f)
@@ -137,15 +142,20 @@ Public Class PointEventsTests
         SelEvents(pSet)
     End Sub
 
-    ''' <summary>An answer for frmCandidates: select these rows (all when none are given) and click the button.</summary>
+    ''' <summary>
+    ''' An answer for frmCandidates: select these rows (none given: keep the selection) and click the button. The
+    ''' click is posted, so a dialog it opens is answered by the next tick.
+    ''' </summary>
     Private Shared Function Pick(ByVal button As String, ParamArray rows As Integer()) As Action(Of Form)
         Return Sub(f)
-                   Dim list = f.Controls.OfType(Of ListBox)().Single()
-                   list.ClearSelected()
-                   For Each i In If(rows.Length = 0, Enumerable.Range(0, list.Items.Count).ToArray(), rows)
-                       list.SetSelected(i, True)
-                   Next
-                   ModalAnswers.FindButton(f, button).PerformClick()
+                   If rows.Length > 0 Then
+                       Dim list = f.Controls.OfType(Of ListBox)().Single()
+                       list.ClearSelected()
+                       For Each i In rows
+                           list.SetSelected(i, True)
+                       Next
+                   End If
+                   f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, button).PerformClick()))
                End Sub
     End Function
 
@@ -213,6 +223,39 @@ Public Class PointEventsTests
             End Sub)
     End Sub
 
+    ' ---- M5 and M6 from a selection ----
+
+    <Fact>
+    Public Sub UpdateWithSeveralEventsSelectedTakesThePickedOneForTheSketchTool()
+        Run(Sub(app)
+                Dim points = Rows(ClassOf(app, "PointEvt"))
+                Candidate_EventSelect = Nothing
+                SelEventComplete = False
+                Using New ModalAnswers(Pick("Update", 1))
+                    SelectFeatures("Update Point Event", "PointEvt", points.Take(2))
+                End Using
+                Assert.Equal("{P20}", Candidate_EventSelect.ID)
+                Assert.True(SelEventComplete)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CreateLineFromAPickedFlowlineWritesAnEventOverTheFlowline()
+        Run(Sub(app)
+                Dim flowline = Rows(ClassOf(app, "NHDFlowline")).Single()
+                ' The picker, then Import Selected Flowlines' report.
+                Using answers As New ModalAnswers(Pick("Create", 0))
+                    SelectFeatures("Create Line Event", "LineEvt", {flowline})
+                    Assert.Equal(2, answers.Shown.Count)
+                End Using
+                Dim created = Rows(ClassOf(app, "LineEvt")).Single(Function(f) Not CStr(Value(f, "Permanent_Identifier")).StartsWith("{L"))
+                Assert.Equal(REACH, CStr(Value(created, "ReachCode")))
+                Assert.Equal(0.0, CDbl(Value(created, "FMeasure")))
+                Assert.Equal(100.0, CDbl(Value(created, "TMeasure")))
+                Assert.Equal(100.0, CType(created.Shape, ICurve).Length, 6)
+            End Sub)
+    End Sub
+
     ' ---- M14 merge ----
 
     <Fact>
@@ -221,9 +264,9 @@ Public Class PointEventsTests
                 Dim lines = ClassOf(app, "LineEvt")
                 Dim picked = Rows(lines).Take(2).ToList()
                 ' Both events are preselected; frmSelAtts keeps the first one's attributes.
-                Using answers As New ModalAnswers(ModalAnswers.Click("Merge"), ModalAnswers.Click("OK"))
+                Using answers As New ModalAnswers(Pick("Merge"), ModalAnswers.Click("OK"))
                     SelectFeatures("Merge Events", "LineEvt", picked)
-                    Assert.Equal(2, answers.Shown.Count)
+                    Assert.True(answers.Shown.Count = 2, String.Join(Environment.NewLine, answers.Shown))
                 End Using
                 Dim left = Rows(lines)
                 Assert.Equal(2, left.Count)
@@ -240,7 +283,7 @@ Public Class PointEventsTests
         Run(Sub(app)
                 Dim lines = ClassOf(app, "LineEvt")
                 Dim picked = Rows(lines).Where(Function(f) CStr(Value(f, "Permanent_Identifier")) <> "{L2}").ToList()
-                Using answers As New ModalAnswers(Pick("Merge"), ModalAnswers.Click("OK"))
+                Using answers As New ModalAnswers(Pick("Merge", 0, 1), ModalAnswers.Click("OK"))
                     SelectFeatures("Merge Events", "LineEvt", picked)
                     Assert.Contains(answers.Shown, Function(s) s.Contains("do not touch"))
                 End Using
@@ -261,7 +304,7 @@ Public Class PointEventsTests
                 Assert.Equal("01010001000777", CStr(Value(area, "ReachCode")))
                 Assert.Equal(New Date(2012, 3, 4), CDate(Value(area, "ReachSMDate")))
                 Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(area, "Permanent_Identifier")))
-                Assert.Equal(900.0, CType(area.Shape, IArea).Area, 6)
+                Assert.Equal(1200.0, CType(area.Shape, IArea).Area, 6)
             End Sub)
     End Sub
 

@@ -337,6 +337,7 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
             _timer.Stop()
+            _bars.ReleaseControls()
             MyBase.OnFormClosed(e)
         End Sub
 

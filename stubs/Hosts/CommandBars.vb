@@ -302,6 +302,18 @@ Namespace StandIn.Hosts
             If TypeOf item.Visual Is ToolStripMenuItem Then DirectCast(item.Visual, ToolStripMenuItem).Checked = checkedNow
         End Sub
 
+        ''' <summary>Takes the tool controls off the bars, so that closing the window does not dispose them (their
+        ''' command classes keep them for the next host in the same process).</summary>
+        Public Sub ReleaseControls()
+            For Each item In _items
+                Dim host = TryCast(item.Visual, ControlItem)
+                If host Is Nothing Then Continue For
+                If host.Owner IsNot Nothing Then host.Owner.Items.Remove(host)
+                Dim c As Control = host.Control
+                If c.Parent IsNot Nothing Then c.Parent.Controls.Remove(c)
+            Next
+        End Sub
+
         ''' <summary>Finds a command by UID (ProgID or CLSID, and SubType) or by a ProgID or command name string. One not
         ''' on a bar is made (without a bar) unless noCreate.</summary>
         Public Function Find(ByVal identifier As Object, Optional ByVal noRecurse As Boolean = False, Optional ByVal noCreate As Boolean = False) As ICommandItem Implements ICommandBars.Find
