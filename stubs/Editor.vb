@@ -30,7 +30,6 @@ Namespace ESRI.ArcGIS.Editor
         Private _state As esriEditState = esriEditState.esriStateNotEditing
         Private _workspace As ESRI.ArcGIS.Geodatabase.IWorkspace
         Private ReadOnly _extensions As New List(Of ESRI.ArcGIS.esriSystem.IExtension)
-        Private ReadOnly _operations As New List(Of String)
         Private _rowSource As ESRI.ArcGIS.Geodatabase.Workspace
 
         Public Sub New()
@@ -46,13 +45,6 @@ Namespace ESRI.ArcGIS.Editor
         Public ReadOnly Property Extensions As List(Of ESRI.ArcGIS.esriSystem.IExtension)
             Get
                 Return _extensions
-            End Get
-        End Property
-
-        ''' <summary>The menu texts of the operations stopped in this session, oldest first (the undo list).</summary>
-        Public ReadOnly Property Operations As List(Of String)
-            Get
-                Return _operations
             End Get
         End Property
 
@@ -75,7 +67,7 @@ Namespace ESRI.ArcGIS.Editor
         End Property
 
         ''' <summary>The workspace of the first feature layer (or standalone table) of the map.</summary>
-        Public Function WorkspaceOfLayers() As ESRI.ArcGIS.Geodatabase.IWorkspace
+        Private Function WorkspaceOfLayers() As ESRI.ArcGIS.Geodatabase.IWorkspace
             For Each l In FeatureLayers()
                 Dim ds = TryCast(l.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset)
                 If ds IsNot Nothing AndAlso ds.Workspace IsNot Nothing Then Return ds.Workspace
@@ -110,7 +102,6 @@ Namespace ESRI.ArcGIS.Editor
             _workspace = ws
             If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StartEditing(True)
             _state = esriEditState.esriStateEditing
-            _operations.Clear()
             HookRowChanged(True)
             _snapAgents.Clear()
             For Each l In FeatureLayers().Where(Function(x) IsEditable(x))
@@ -127,7 +118,6 @@ Namespace ESRI.ArcGIS.Editor
                 WorkspaceEdit.StopEditing(True)
                 WorkspaceEdit.StartEditing(True)
             End If
-            _operations.Clear()
             Fire(OnSaveEditsEvent)
             Fire(OnStopEditingEvent, True)
         End Sub
@@ -140,7 +130,6 @@ Namespace ESRI.ArcGIS.Editor
             Finally
                 HookRowChanged(False)
                 _state = esriEditState.esriStateNotEditing
-                _operations.Clear()
             End Try
             Fire(OnStopEditingEvent, save)
         End Sub
@@ -151,7 +140,6 @@ Namespace ESRI.ArcGIS.Editor
 
         Public Sub StopOperation(ByVal menuText As String) Implements IEditor.StopOperation
             If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.StopEditOperation()
-            _operations.Add(menuText)
         End Sub
 
         ''' <summary>Throws away the edits of the open operation.</summary>
@@ -162,7 +150,6 @@ Namespace ESRI.ArcGIS.Editor
         ''' <summary>Undoes the last stopped operation.</summary>
         Public Sub UndoOperation() Implements IEditor.UndoOperation
             If WorkspaceEdit IsNot Nothing Then WorkspaceEdit.UndoEditOperation()
-            If _operations.Count > 0 Then _operations.RemoveAt(_operations.Count - 1)
         End Sub
 
         ' Follows the geodatabase workspace's RowChanged(row, created) event while a session runs.

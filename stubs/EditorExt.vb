@@ -1,4 +1,5 @@
 ' Stand-in for ArcObjects (ESRI.ArcGIS.EditorExt): declarations written from the calls in src/; not ESRI's library.
+' The classes (UtilityNetworkAnalysisExt, TraceSolver) are in stubs/Network/UtilityNetworkAnalyst.vb.
 
 Namespace ESRI.ArcGIS.EditorExt
 

@@ -4,6 +4,10 @@ Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Geodatabase
 Imports StandIn.Hosts
 
+' WinForms under Mono belongs to one thread, and the extension keeps its state in modules: tests that start hosts
+' or open forms must not run at the same time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The ArcMap stand-in started as a start program starts it: a workspace folder, the extension loaded
 ''' (component categories, editor extensions), the project's toolbar added, the window shown.
@@ -61,27 +65,6 @@ Public Class ArcMapHostTests
         Return app
     End Function
 
-    ' Closes and records every window but the host that opens while an action runs (error boxes included).
-    Private Shared Function OtherWindowsDuring(ByVal app As Form, ByVal action As Action) As List(Of String)
-        Dim seen As New List(Of String)
-        Using watch As New Timer With {.Interval = 200}
-            AddHandler watch.Tick, Sub()
-                                       For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                           If f Is app OrElse Not f.Visible Then Continue For
-                                           seen.Add(f.GetType().Name & ": " & f.Text & " " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                                           f.Close()
-                                       Next
-                                   End Sub
-            watch.Start()
-            action()
-            For i As Integer = 1 To 5
-                Application.DoEvents()
-                Threading.Thread.Sleep(50)
-            Next
-        End Using
-        Return seen
-    End Function
-
     Private Shared Function ItemsOf(ByVal items As ToolStripItemCollection) As List(Of CommandItem)
         Return items.Cast(Of ToolStripItem)().Where(Function(v) TypeOf v.Tag Is CommandItem).Select(Function(v) CType(v.Tag, CommandItem)).ToList()
     End Function
@@ -132,14 +115,34 @@ Public Class ArcMapHostTests
             Dim uid As New ESRI.ArcGIS.esriSystem.UID With {.Value = "{F8842F20-BB23-11D0-802B-0000F8037368}"}
             Assert.Same(app.Editor, app.FindExtensionByCLSID(uid))
             VELVATEC.EVVALIN.DORDEZO.mdlShared.EditWorkspace = Nothing
-            Dim boxes = OtherWindowsDuring(app, Sub() app.Editor.StartEditing())
-            Assert.Empty(boxes)
-            Assert.Equal(ESRI.ArcGIS.Editor.esriEditState.esriStateEditing, app.Editor.EditState)
-            ' clsEditEvents.OnStartEditing keeps the edit workspace.
-            Assert.Same(app.Editor.EditWorkspace, VELVATEC.EVVALIN.DORDEZO.mdlShared.EditWorkspace)
-            Assert.DoesNotContain("failed", app.StatusBar.Message(0))
-            boxes = OtherWindowsDuring(app, Sub() app.Editor.StopEditing(False))
-            Assert.Empty(boxes)
+            Using boxes As New ModalAnswers()
+                app.Editor.StartEditing()
+                Application.DoEvents()
+                Assert.Equal(ESRI.ArcGIS.Editor.esriEditState.esriStateEditing, app.Editor.EditState)
+                ' clsEditEvents.OnStartEditing keeps the edit workspace.
+                Assert.Same(app.Editor.EditWorkspace, VELVATEC.EVVALIN.DORDEZO.mdlShared.EditWorkspace)
+                Assert.DoesNotContain("failed", app.StatusBar.Message(0))
+                ' Stores in the session reach the editor's events; an undone operation takes its edits back.
+                Dim created As New List(Of Integer), changed As New List(Of Integer)
+                AddHandler app.Editor.OnCreateFeature, Sub(o) created.Add(o.OID)
+                AddHandler app.Editor.OnChangeFeature, Sub(o) changed.Add(o.OID)
+                Dim fc = CType(app.Map.LayerList(0), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass
+                app.Editor.StartOperation()
+                Dim f = fc.CreateFeature()
+                f.Shape = ESRI.ArcGIS.Geometry.GeometryConvert.FromWkt("LINESTRING (0 100, 0 200)")
+                f.Store()
+                f.Value(f.Fields.FindField("ReachCode")) = "01010001000099"
+                f.Store()
+                app.Editor.StopOperation("Add line")
+                Assert.Equal({f.OID}, created.ToArray())
+                Assert.Equal({f.OID}, changed.ToArray())
+                Assert.Equal(3, fc.FeatureCount(Nothing))
+                app.Editor.UndoOperation()
+                Assert.Equal(2, fc.FeatureCount(Nothing))
+                app.Editor.StopEditing(False)
+                Application.DoEvents()
+                Assert.Empty(boxes.Shown)
+            End Using
         Finally
             app.Close()
         End Try

@@ -109,7 +109,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Envelope
         Inherits GeometryBase
-        Implements IEnvelope
+        Implements IEnvelope, IArea
 
         Private _xMin As Double
         Private _yMin As Double
@@ -184,6 +184,21 @@ Namespace ESRI.ArcGIS.Geometry
         Public ReadOnly Property Height As Double Implements IEnvelope.Height
             Get
                 Return _yMax - _yMin
+            End Get
+        End Property
+
+        Public ReadOnly Property Area As Double Implements IArea.Area
+            Get
+                Return If(_isEmpty, 0, Width * Height)
+            End Get
+        End Property
+
+        ''' <summary>The centre of the envelope.</summary>
+        Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
+            Get
+                Dim p As New Point()
+                If Not _isEmpty Then p.X = (_xMin + _xMax) / 2 : p.Y = (_yMin + _yMax) / 2
+                Return p
             End Get
         End Property
 

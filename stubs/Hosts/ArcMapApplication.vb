@@ -24,6 +24,8 @@ Namespace StandIn.Hosts
 
         Public Shared ReadOnly MxCategories As String() = {"MxCommands", "MxCommandBars", "EditorExtensions"}
         Public Shared ReadOnly GxCategories As String() = {"GxCommands", "GxCommandBars"}
+        ''' <summary>The extensions ArcMap starts with the application besides the editor (made by ProgID when present).</summary>
+        Public Shared ReadOnly ApplicationExtensions As String() = {"esriEditorExt.UtilityNetworkAnalysisExt"}
 
         Private ReadOnly _map As New ESRI.ArcGIS.Carto.Map
         Private ReadOnly _bars As CommandBars
@@ -55,6 +57,10 @@ Namespace StandIn.Hosts
             _editor.Map = _map
             _editor.Parent = Me
             _extensions.Add(_editor)
+            For Each progId In ApplicationExtensions
+                Dim ext = TryCast(ComRegistry.CreateInstance(progId), ESRI.ArcGIS.esriSystem.IExtension)
+                If ext IsNot Nothing Then AddExtension(ext)
+            Next
 
             _panel = New MapPanel(_map) With {.Dock = DockStyle.Fill}
             _panel.CurrentTool = Function() If(_currentTool IsNot Nothing, TryCast(_currentTool.Command, ITool), Nothing)

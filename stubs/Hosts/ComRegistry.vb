@@ -143,7 +143,7 @@ Namespace StandIn.Hosts
         End Function
 
         ''' <summary>The registry key a registration function receives for a type.</summary>
-        Public Shared Function KeyOf(ByVal t As Type) As String
+        Private Shared Function KeyOf(ByVal t As Type) As String
             Return String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", ComRegistry.ClassIdOf(t))
         End Function
 

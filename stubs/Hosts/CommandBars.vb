@@ -217,9 +217,10 @@ Namespace StandIn.Hosts
                 AddHandler dd.DropDownOpening, Sub() UpdateItems(dd.DropDownItems)
                 Return dd
             ElseIf tc IsNot Nothing Then
+                If Not tc.OnDrop(If(inMenu, esriCmdBarType.esriCmdBarTypeMenu, esriCmdBarType.esriCmdBarTypeToolbar)) Then Throw New InvalidOperationException("the tool control refuses this bar")
                 Dim c As Control = Control.FromHandle(New IntPtr(tc.hWnd))
                 If c Is Nothing Then Throw New InvalidOperationException("no control has the hWnd " & tc.hWnd)
-                Return New ControlItem(c) With {.ToolTipText = If(cmd IsNot Nothing, cmd.Tooltip, "")}
+                Return New ControlItem(c, tc) With {.ToolTipText = If(cmd IsNot Nothing, cmd.Tooltip, "")}
             ElseIf cmd IsNot Nothing Then
                 Dim v As ToolStripItem = If(inMenu, CType(New ToolStripMenuItem(), ToolStripItem), New ToolStripButton())
                 v.Text = If(cmd.Caption, item.ProgId)
@@ -237,7 +238,7 @@ Namespace StandIn.Hosts
         ''' status bar.</summary>
         Public Sub Run(ByVal item As CommandItem)
             Dim cmd As ICommand = item.Command
-            If cmd Is Nothing Then
+            If cmd Is Nothing OrElse item.State <> CommandItemState.Created Then
                 Report(item.ProgId & " cannot run (" & item.State.ToString().ToLower() & ")")
                 Return
             End If
@@ -305,12 +306,8 @@ Namespace StandIn.Hosts
         ''' <summary>Takes the tool controls off the bars, so that closing the window does not dispose them (their
         ''' command classes keep them for the next host in the same process).</summary>
         Public Sub ReleaseControls()
-            For Each item In _items
-                Dim host = TryCast(item.Visual, ControlItem)
-                If host Is Nothing Then Continue For
-                If host.Owner IsNot Nothing Then host.Owner.Items.Remove(host)
-                Dim c As Control = host.Control
-                If c.Parent IsNot Nothing Then c.Parent.Controls.Remove(c)
+            For Each host In _items.Select(Function(i) i.Visual).OfType(Of ControlItem)()
+                host.Release()
             Next
         End Sub
 
@@ -413,17 +410,40 @@ Namespace StandIn.Hosts
         End Sub
     End Class
 
-    ''' <summary>A tool control on a bar, as wide as the control itself.</summary>
+    ''' <summary>Handed to a tool control when it gets the focus; its choice being made needs nothing more here.</summary>
+    Public Class CompletionNotify
+        Implements ICompletionNotify
+
+        Public Sub SetComplete() Implements ICompletionNotify.SetComplete
+        End Sub
+    End Class
+
+    ''' <summary>A tool control on a bar, as wide as the control itself; it tells the tool control when it gets the focus.</summary>
     Public Class ControlItem
         Inherits ToolStripControlHost
 
-        Public Sub New(ByVal c As Control)
+        Private ReadOnly _toolControl As IToolControl
+
+        Public Sub New(ByVal c As Control, ByVal toolControl As IToolControl)
             MyBase.New(c)
+            _toolControl = toolControl
+            AddHandler c.Enter, AddressOf OnControlEnter
+        End Sub
+
+        Private Sub OnControlEnter(ByVal sender As Object, ByVal e As EventArgs)
+            _toolControl.OnFocus(New CompletionNotify())
         End Sub
 
         Public Overrides Function GetPreferredSize(constrainingSize As Size) As Size
             Return New Size(If(Control.Width > 0, Control.Width, 150), If(Control.Height > 0, Control.Height, 22))
         End Function
+
+        ''' <summary>Takes the control off the bar without disposing it.</summary>
+        Public Sub Release()
+            RemoveHandler Control.Enter, AddressOf OnControlEnter
+            If Owner IsNot Nothing Then Owner.Items.Remove(Me)
+            If Control.Parent IsNot Nothing Then Control.Parent.Controls.Remove(Control)
+        End Sub
     End Class
 
     ''' <summary>The IItemDef a host hands to IToolBarDef/IMenuDef.GetItemInfo.</summary>

@@ -2,7 +2,8 @@
 '
 ' MapPanel (host-neutral, used by ArcMap): shows one ESRI.ArcGIS.Carto.Map. It draws every visible feature layer (bottom
 ' layer first), the selected features, the map's graphics elements and an envelope feedback being dragged, and passes
-' mouse and key events (screen coordinates) to the tool that CurrentTool returns. No renderer: one colour per layer.
+' mouse and key events (screen coordinates) to the tool that CurrentTool returns; the wheel zooms. No renderer: one
+' colour per layer.
 ' Painter draws an ESRI geometry with an ESRI symbol on a Graphics, through GeometryConvert.ToNts and a
 ' DisplayTransformation.
 
@@ -135,6 +136,16 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
             ToolCall(Sub(tool) tool.OnMouseUp(ButtonCode(e.Button), ShiftCode(), e.X, e.Y))
+        End Sub
+
+        ' The wheel zooms about the mouse position.
+        Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
+            MyBase.OnMouseWheel(e)
+            Dim t = _map.ScreenDisplay.Transformation
+            Dim p = t.ToMapPoint(e.X, e.Y), b = t.VisibleBounds
+            Dim f As Double = If(e.Delta > 0, 0.8, 1.25)
+            _map.Extent = New ESRI.ArcGIS.Geometry.Envelope With {.XMin = p.X - (p.X - b.XMin) * f, .XMax = p.X + (b.XMax - p.X) * f,
+                                                                  .YMin = p.Y - (p.Y - b.YMin) * f, .YMax = p.Y + (b.YMax - p.Y) * f}
         End Sub
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
