@@ -125,6 +125,40 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
 
     End Sub
 
+    ''' <summary>
+    ''' Activates the tool: takes the editor's sketch and its current shape constructor, hooks the
+    ''' sketch events handled below and activates the constructor.
+    ''' </summary>
+    Public Overrides Sub OnClick()
+        Try
+            ' A repeated click must not hook the events twice.
+            Deactivate()
+            _pEditSketch3 = TryCast(_pEditor3, IEditSketch3)
+            _pShapeConstructor = _pEditSketch3.ShapeConstructor
+            AddHandler _pEditEvents_Event.OnSketchFinished, AddressOf OnSketchFinished
+            AddHandler _pEditEvents_Event.OnSketchModified, AddressOf OnSketchModified
+            AddHandler _pEditEvents5_Event.OnShapeConstructorChanged, AddressOf OnShapeConstructorChanged
+            _pShapeConstructor.Activate()
+        Catch ex As COMException
+            showErrorMessage(True, ex, "COM Error.", Nothing)
+        Catch ex As Exception
+            showErrorMessage(True, ex, "HEM Error", Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Unhooks the sketch events and deactivates the shape constructor, so sketches finished under
+    ''' other tools do not reach this one. The switch is never refused.
+    ''' </summary>
+    Public Overrides Function Deactivate() As Boolean
+        RemoveHandler _pEditEvents_Event.OnSketchFinished, AddressOf OnSketchFinished
+        RemoveHandler _pEditEvents_Event.OnSketchModified, AddressOf OnSketchModified
+        RemoveHandler _pEditEvents5_Event.OnShapeConstructorChanged, AddressOf OnShapeConstructorChanged
+        If _pShapeConstructor IsNot Nothing Then _pShapeConstructor.Deactivate()
+        _pShapeConstructor = Nothing
+        Return True
+    End Function
+
     Public Overrides ReadOnly Property Enabled As Boolean
         Get
             Try

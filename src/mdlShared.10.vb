@@ -69,7 +69,7 @@ Partial Public Module mdlShared
                 End If
                 ' A missing date or Date.MinValue is treated as no date, so the checks below
                 ' see DBNull.
-                If vVal Is Nothing OrElse Date.Equals(Convert.ToDateTime(vVal), Date.MinValue) Then _
+                If vVal Is Nothing OrElse IsDBNull(vVal) OrElse Date.Equals(Convert.ToDateTime(vVal), Date.MinValue) Then _
                     vVal = DBNull.Value
                 ' A merge only carries the ReachSMDate and identifier here, and a split writes
                 ' nothing here; reach codes and measures are written to the new feature only

@@ -331,6 +331,7 @@ Partial Public Module mdlShared
                                                              sRoute, fMeasure)
 
                     sPerm = CalcAttributes(pFeature_New, sRoute, "", pAppTable_Event)
+                    pFeature_New.Store()
 
                     pPointGeometry = pFeature_New.Shape
                     pApplication.StatusBar.Message(0) = String.Format("Create Event at X: {0}, Y: {1}", pPointGeometry.X, pPointGeometry.Y)
@@ -356,6 +357,7 @@ Partial Public Module mdlShared
                                                                              pAppTable_Event)
 
                         sPerm = CalcAttributes(pFeature_New, "", "", pAppTable_Event)
+                        pFeature_New.Store()
                         NewHEMFeat = pFeature_New
 
                         If Dialog_RepairCont IsNot Nothing Then

@@ -186,7 +186,7 @@ Partial Public Module mdlShared
                                      "  |  PermID: " & pFeature.Value(pFeature.Fields.FindField("Permanent_Identifier"))
                         pListOfCandidates.Add(pCEvent)
                     End If
-                ElseIf pFeature.Shape.GeometryType = esriGeometryType.esriGeometryPoint Then
+                ElseIf pFeature.Shape.GeometryType = esriGeometryType.esriGeometryPoint And Not (UCase(Right(pDataset.BrowseName, 5)) = "POINT" And InStr(UCase(pDataset.BrowseName), "NHD") > 0) Then
                     If pFeature.Fields.FindField("Permanent_Identifier") = -1 Or _
                         pFeature.Fields.FindField("ReachCode") = -1 Or _
                         pFeature.Fields.FindField("Measure") = -1 Then

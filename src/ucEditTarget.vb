@@ -22,7 +22,8 @@ Public Class ucEditTarget
         PreviousTarget = sTarget
         Dim pFeatureClass As IFeatureClass = GetFCFromTOC("EVENT", sTarget)
         If pFeatureClass IsNot Nothing Then CurrTargetShapeType = pFeatureClass.ShapeType
-        SetSelectableLayers()
+        ' The edit workspace is known once editing has started; before that no layer is turned off.
+        If EditWorkspace IsNot Nothing Then SetSelectableLayers()
         If CompletionNotify IsNot Nothing Then CompletionNotify.SetComplete()
     End Sub
 End Class

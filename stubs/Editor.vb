@@ -8,6 +8,8 @@ Namespace ESRI.ArcGIS.Editor
     Public Delegate Sub IEditEvents_OnCreateFeatureEventHandler(ByVal obj As ESRI.ArcGIS.Geodatabase.IObject)
     Public Delegate Sub IEditEvents_OnSketchFinishedEventHandler()
     Public Delegate Sub IEditEvents_OnSaveEditsEventHandler()
+    Public Delegate Sub IEditEvents_OnSketchModifiedEventHandler()
+    Public Delegate Sub IEditEvents5_OnShapeConstructorChangedEventHandler()
 
     ''' <summary>The editor extension of the ArcMap stand-in. StartEditing/SaveEdits/StopEditing run an edit session
     ''' on the workspace of the map's layers (IWorkspaceEdit) and raise the editor's events; edit operations map to the
@@ -261,6 +263,207 @@ Namespace ESRI.ArcGIS.Editor
         End Sub
     End Class
 
+    ''' <summary>The editor's sketch (IEditSketch3): the vertices its shape constructor adds, in parts. Its shape follows the
+    ''' current edit layer (a polygon or a polyline; a point otherwise). A point sketch is finished by its one vertex.
+    ''' FinishSketch raises OnSketchFinished (the handlers read Geometry) and then clears the sketch; every change raises
+    ''' OnSketchModified. Setting ShapeConstructor to another constructor raises OnShapeConstructorChanged.</summary>
+    Partial Public Class Editor
+        Implements IEditSketch3
+
+        Public Event OnSketchModified As IEditEvents_OnSketchModifiedEventHandler Implements IEditEvents_Event.OnSketchModified
+        Public Event OnShapeConstructorChanged As IEditEvents5_OnShapeConstructorChangedEventHandler Implements IEditEvents5_Event.OnShapeConstructorChanged
+
+        Private ReadOnly _sketchParts As New List(Of List(Of ESRI.ArcGIS.Geometry.IPoint)) From {New List(Of ESRI.ArcGIS.Geometry.IPoint)}
+        Private _shapeConstructor As IShapeConstructor
+
+        Public Property ShapeConstructor As IShapeConstructor Implements IEditSketch3.ShapeConstructor
+            Get
+                If _shapeConstructor Is Nothing Then _shapeConstructor = New SketchConstructor(Me)
+                Return _shapeConstructor
+            End Get
+            Set(value As IShapeConstructor)
+                If value Is _shapeConstructor Then Return
+                _shapeConstructor = value
+                Fire(OnShapeConstructorChangedEvent)
+            End Set
+        End Property
+
+        ''' <summary>The shape of the sketch: that of the current edit layer when it is a polygon or polyline, else a point.</summary>
+        Public ReadOnly Property SketchGeometryType As ESRI.ArcGIS.Geometry.esriGeometryType
+            Get
+                Dim t = If(CurrentLayer IsNot Nothing AndAlso CurrentLayer.FeatureClass IsNot Nothing, CurrentLayer.FeatureClass.ShapeType, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryNull)
+                If t = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon OrElse t = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then Return t
+                Return ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint
+            End Get
+        End Property
+
+        ''' <summary>The vertices of the sketch, part by part.</summary>
+        Public ReadOnly Property SketchPoints As List(Of ESRI.ArcGIS.Geometry.IPoint)
+            Get
+                Return _sketchParts.SelectMany(Function(p) p).ToList()
+            End Get
+        End Property
+
+        ''' <summary>The sketch as a point, polyline (a path per part) or polygon (a ring per part of three vertices or more).</summary>
+        Public ReadOnly Property Geometry As ESRI.ArcGIS.Geometry.IGeometry Implements IEditSketch.Geometry
+            Get
+                Dim f = ESRI.ArcGIS.Geometry.GeometryConvert.Factory
+                Dim parts = _sketchParts.Select(Function(p) p.Select(Function(v) New NetTopologySuite.Geometries.Coordinate(v.X, v.Y)).ToArray()).ToList()
+                Dim g As NetTopologySuite.Geometries.Geometry
+                Select Case SketchGeometryType
+                    Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon
+                        g = f.CreateMultiPolygon(parts.Where(Function(c) c.Length >= 3).Select(Function(c) f.CreatePolygon(c.Concat({c(0)}).ToArray())).ToArray())
+                    Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
+                        g = f.CreateMultiLineString(parts.Where(Function(c) c.Length >= 2).Select(Function(c) f.CreateLineString(c)).ToArray())
+                    Case Else
+                        Dim last = parts.LastOrDefault(Function(c) c.Length > 0)
+                        g = If(last Is Nothing, f.CreatePoint(), f.CreatePoint(last(last.Length - 1)))
+                End Select
+                Dim result = ESRI.ArcGIS.Geometry.GeometryConvert.FromNts(g, False)
+                If Map IsNot Nothing Then result.SpatialReference = Map.SpatialReference
+                Return result
+            End Get
+        End Property
+
+        ''' <summary>Adds a vertex to the last part; a point sketch takes it as its point and is finished.</summary>
+        Public Sub AddSketchPoint(ByVal point As ESRI.ArcGIS.Geometry.IPoint)
+            If SketchGeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint Then ClearSketch(False)
+            _sketchParts(_sketchParts.Count - 1).Add(point)
+            Fire(OnSketchModifiedEvent)
+            If SketchGeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint Then FinishSketch()
+        End Sub
+
+        ''' <summary>Raises OnSketchFinished for a sketch with vertices, then clears it.</summary>
+        Public Sub FinishSketch() Implements IEditSketch.FinishSketch
+            If SketchPoints.Count = 0 Then Return
+            Fire(OnSketchFinishedEvent)
+            ClearSketch()
+        End Sub
+
+        ''' <summary>Ends the current part; the next vertex starts a new one.</summary>
+        Public Sub FinishSketchPart() Implements IEditSketch.FinishSketchPart
+            If _sketchParts(_sketchParts.Count - 1).Count = 0 Then Return
+            _sketchParts.Add(New List(Of ESRI.ArcGIS.Geometry.IPoint))
+            Fire(OnSketchModifiedEvent)
+        End Sub
+
+        ''' <summary>Removes every vertex (raising OnSketchModified when asked).</summary>
+        Public Sub ClearSketch(Optional ByVal notify As Boolean = True)
+            _sketchParts.Clear()
+            _sketchParts.Add(New List(Of ESRI.ArcGIS.Geometry.IPoint))
+            If notify Then Fire(OnSketchModifiedEvent)
+        End Sub
+    End Class
+
+    ''' <summary>The editor's shape constructor: the mouse position in map coordinates (through the map's display
+    ''' transformation) is its Location; a left mouse-up adds that point to the editor's sketch. F2 finishes the sketch, Esc
+    ''' clears it. SketchModified and Refresh draw the sketch on the map display.</summary>
+    Public Class SketchConstructor
+        Implements IShapeConstructor
+
+        Private ReadOnly _editor As Editor
+        Private _location As ESRI.ArcGIS.Geometry.IPoint
+
+        Public Sub New(ByVal editor As Editor)
+            _editor = editor
+        End Sub
+
+        Public ReadOnly Property IsActive As Boolean
+
+        Public Property AngleConstraint As Double Implements IShapeConstructor.AngleConstraint
+        Public Property Constraint As esriSketchConstraint Implements IShapeConstructor.Constraint
+        Public Property DistanceConstraint As Double Implements IShapeConstructor.DistanceConstraint
+        Public Property IsStreaming As Boolean Implements IShapeConstructor.IsStreaming
+
+        ''' <summary>The last vertex of the sketch (Nothing when empty).</summary>
+        Public ReadOnly Property Anchor As ESRI.ArcGIS.Geometry.IPoint Implements IShapeConstructor.Anchor
+            Get
+                Return _editor.SketchPoints.LastOrDefault()
+            End Get
+        End Property
+
+        ''' <summary>Where the mouse was last pressed, moved or released, in map coordinates.</summary>
+        Public ReadOnly Property Location As ESRI.ArcGIS.Geometry.IPoint Implements IShapeConstructor.Location
+            Get
+                Return _location
+            End Get
+        End Property
+
+        Public Sub Activate() Implements IShapeConstructor.Activate
+            _IsActive = True
+        End Sub
+
+        Public Sub Deactivate() Implements IShapeConstructor.Deactivate
+            _IsActive = False
+        End Sub
+
+        Public Sub AddPoint(ByVal point As ESRI.ArcGIS.Geometry.IPoint, ByVal Clone As Boolean, ByVal allowUndo As Boolean) Implements IShapeConstructor.AddPoint
+            If point Is Nothing Then Return
+            _editor.AddSketchPoint(If(Clone, New ESRI.ArcGIS.Geometry.Point With {.X = point.X, .Y = point.Y, .SpatialReference = point.SpatialReference}, point))
+        End Sub
+
+        Public Function OnContextMenu(ByVal X As Integer, ByVal Y As Integer) As Boolean Implements IShapeConstructor.OnContextMenu
+            Return False
+        End Function
+
+        Public Sub OnKeyDown(ByVal keyState As Integer, ByVal shift As Integer) Implements IShapeConstructor.OnKeyDown
+            If keyState = System.Windows.Forms.Keys.F2 Then _editor.FinishSketch()
+            If keyState = System.Windows.Forms.Keys.Escape Then _editor.ClearSketch()
+        End Sub
+
+        Public Sub OnKeyUp(ByVal keyState As Integer, ByVal shift As Integer) Implements IShapeConstructor.OnKeyUp
+        End Sub
+
+        Public Sub OnMouseDown(ByVal button As Integer, ByVal shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements IShapeConstructor.OnMouseDown
+            _location = MapPoint(X, Y)
+        End Sub
+
+        Public Sub OnMouseMove(ByVal button As Integer, ByVal shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements IShapeConstructor.OnMouseMove
+            _location = MapPoint(X, Y)
+        End Sub
+
+        Public Sub OnMouseUp(ByVal button As Integer, ByVal shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements IShapeConstructor.OnMouseUp
+            _location = MapPoint(X, Y)
+            If button = 1 AndAlso _location IsNot Nothing Then AddPoint(_location, False, True)
+        End Sub
+
+        Public Sub Refresh(ByVal hDC As Integer) Implements IShapeConstructor.Refresh
+            Draw()
+        End Sub
+
+        Public Sub SketchModified() Implements IShapeConstructor.SketchModified
+            Draw()
+        End Sub
+
+        Private Function MapPoint(ByVal X As Integer, ByVal Y As Integer) As ESRI.ArcGIS.Geometry.IPoint
+            Dim view = TryCast(_editor.Map, ESRI.ArcGIS.Carto.IActiveView)
+            If view Is Nothing Then Return Nothing
+            Dim p = view.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
+            p.SpatialReference = _editor.Map.SpatialReference
+            Return p
+        End Function
+
+        ' The vertices as markers joined by a line (closed for a polygon sketch).
+        Private Sub Draw()
+            Dim view = TryCast(_editor.Map, ESRI.ArcGIS.Carto.IActiveView)
+            Dim pts = _editor.SketchPoints
+            If view Is Nothing OrElse pts.Count = 0 Then Return
+            Dim d = view.ScreenDisplay
+            Dim green As New ESRI.ArcGIS.Display.RgbColor With {.Green = 160}
+            Dim wkt = String.Join(", ", pts.Concat(If(_editor.SketchGeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, {pts(0)}, {})).Select(Function(p) FormattableString.Invariant($"{p.X} {p.Y}")))
+            d.StartDrawing(d.hDC, 0)
+            If pts.Count > 1 Then
+                d.SetSymbol(New ESRI.ArcGIS.Display.SimpleLineSymbol With {.Color = green, .Width = 1})
+                d.DrawPolyline(ESRI.ArcGIS.Geometry.GeometryConvert.FromWkt("LINESTRING (" & wkt & ")"))
+            End If
+            d.SetSymbol(New ESRI.ArcGIS.Display.SimpleMarkerSymbol With {.Color = green, .Size = 4, .Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSSquare})
+            For Each p In pts
+                d.DrawPoint(p)
+            Next
+            d.FinishDrawing()
+        End Sub
+    End Class
+
     ''' <summary>The editor's snapping window: a small window listing the snap agents, their hit types and the tolerance.</summary>
     <System.Runtime.InteropServices.ProgId("esriEditor.SnappingWindow")>
     Public Class SnappingWindow
@@ -334,6 +537,7 @@ Namespace ESRI.ArcGIS.Editor
     End Enum
 
     Public Interface IEditEvents5_Event
+        Event OnShapeConstructorChanged As IEditEvents5_OnShapeConstructorChangedEventHandler
     End Interface
 
     Public Interface IEditEvents_Event
@@ -343,6 +547,7 @@ Namespace ESRI.ArcGIS.Editor
         Event OnCreateFeature As IEditEvents_OnCreateFeatureEventHandler
         Event OnSketchFinished As IEditEvents_OnSketchFinishedEventHandler
         Event OnSaveEdits As IEditEvents_OnSaveEditsEventHandler
+        Event OnSketchModified As IEditEvents_OnSketchModifiedEventHandler
     End Interface
 
     Public Interface IEditLayers

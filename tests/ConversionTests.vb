@@ -86,7 +86,7 @@ Public Class ConversionTests
         Using watch As New Timer With {.Interval = 50}
             AddHandler watch.Tick, Sub()
                                        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                           If TypeOf f Is CatalogApp OrElse Not f.Visible Then Continue For
+                                           If TypeOf f Is CatalogApp OrElse Not f.Visible OrElse Not f.Modal AndAlso TypeOf f IsNot frmTextReport Then Continue For
                                            If TypeOf f Is frmTextReport Then
                                                seen.Report = f.Controls.Find("txtTextReport", True).Single().Text
                                                f.Close()
@@ -109,6 +109,8 @@ Public Class ConversionTests
     Private Shared Function NewApp(ByVal ws As IWorkspace) As CatalogApp
         Dim app As New CatalogApp With {.Selected = New GxDatabase(ws), .Text = "ArcCatalog"}
         app.CreateControl()
+        ' One host per process: the extension's module state follows the ArcCatalog that runs the job.
+        VELVATEC.EVVALIN.DORDEZO.mdlShared.Application = app
         Return app
     End Function
 

@@ -16,6 +16,8 @@ Public Class OptionsAndHelpTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), "options_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         If File.Exists(UserConfig) Then File.Delete(UserConfig)
+        ' As the first read of a setting does: the user's copy is made from the default.
+        mdlShared.ReadConfigProperties()
         Dim app As New ArcMapApplication()
         app.OpenWorkspace(folder)
         app.LoadAddIn(GetType(clsEditEvents).Assembly)

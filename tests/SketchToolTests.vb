@@ -1,0 +1,418 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.SystemUI
+Imports StandIn.Hosts
+Imports VELVATEC.EVVALIN.DORDEZO
+
+''' <summary>
+''' The sketch tool (clsToolHEMSketcher10) and the Select tool driven through their mouse events, as a user clicks, on a
+''' copy of the sample workspace (stubs/data) with HEM event classes made by GenerateHemLayers, in an ArcMap stand-in with
+''' an edit session: point events by a click or from a selected NHD point (M4) and their update (M5), line events on a
+''' single- and a multi-route class (M6) and their update (M7), events downstream (M11), split (M15), measure (M16) and
+''' Go X distance (M17). Modal windows are answered by ModalAnswers; an error box fails the test.
+''' Sample network (flowline OID: reach; flow = digitized direction, M 100 upstream to 0 downstream): 1: ...101 -> 2:
+''' ...102 -> 3: ...103 -> 6: ...105; 6 runs (-89.508 45.008 M100) (-89.504 45.005 M65.451) (-89.5 45.003 M34.549)
+''' (-89.496 45 M0).
+''' </summary>
+Public Class SketchToolTests
+
+    Private Const REACH1 As String = "07070003000101"
+    Private Const REACH6 As String = "07070003000105"
+
+    ' ---- the workspace and the host ----
+
+    Private Shared Function SampleCopy() As String
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
+            dir = dir.Parent
+        Loop
+        Dim target As String = Path.Combine(Path.GetTempPath(), "sketch_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(target)
+        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
+            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
+        Next
+        Return target
+    End Function
+
+    ''' <summary>The host on a sample copy with the event classes HEMPOINT, HEMLINE (single-route) and HEMLINEM
+    ''' (multi-route, with its _M table), editing.</summary>
+    Private Shared Function StartHost() As ArcMapApplication
+        Dim app As New ArcMapApplication()
+        Dim ws = app.OpenWorkspace(SampleCopy())
+        app.LoadAddIn(GetType(clsEditEvents).Assembly)
+        ' The classes are made as the event table manager makes them, then added to the map.
+        Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
+        Using New ModalAnswers()
+            For Each e In {"HEMPOINT:POINT", "HEMLINE:LINE", "HEMLINEM:LINE"}
+                Dim fc = mdlSharedNew.GenerateHemLayers(app, ws, e.Split(":"c)(0), e.Split(":"c)(1), e.EndsWith("M:LINE"), False, CType(flowlines, IGeoDataset).SpatialReference, flowlines.FeatureDataset)
+                Assert.NotNull(fc)
+                app.Map.AddLayer(New ESRI.ArcGIS.Carto.FeatureLayer With {.FeatureClass = fc})
+            Next
+        End Using
+        app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEM")
+        app.Show()
+        Application.DoEvents()
+        Using New ModalAnswers()
+            app.Editor.StartEditing()
+        End Using
+        Return app
+    End Function
+
+    Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication))
+        Dim app = StartHost()
+        Try
+            test(app)
+        Finally
+            Using New ModalAnswers()
+                app.Editor.StopEditing(False)
+                app.Close()
+            End Using
+        End Try
+    End Sub
+
+    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
+        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
+        cbo.SelectedItem = text
+    End Sub
+
+    ''' <summary>Chooses task and target in the toolbar's combos and makes a tool current as its button does.</summary>
+    Private Shared Sub UseTool(ByVal app As ArcMapApplication, ByVal toolName As String, ByVal task As String, ByVal target As String)
+        Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task)
+        Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), target)
+        app.CommandBars.Find(toolName).Execute()
+        Assert.Equal(toolName, app.CurrentTool.Command.Name)
+    End Sub
+
+    Private Shared Sub UseSketch(ByVal app As ArcMapApplication, ByVal task As String, ByVal target As String)
+        UseTool(app, "HEM_Event_Sketch_Tool_10", task, target)
+    End Sub
+
+    ''' <summary>Shows this map extent around (x, y) with half-width r.</summary>
+    Private Shared Sub ZoomTo(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal r As Double)
+        app.Map.Extent = New Envelope With {.XMin = x - r, .XMax = x + r, .YMin = y - r, .YMax = y + r}
+    End Sub
+
+    ''' <summary>A left click (iShift: 1 Shift, 2 Ctrl) of the current tool at the screen position of a map point; the map
+    ''' point that position stands for.</summary>
+    Private Shared Function Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0) As IPoint
+        Dim t = app.Map.ScreenDisplay.Transformation
+        Dim s = t.FromMapPoint(x, y)
+        Dim sx As Integer = CInt(Math.Round(s.X)), sy As Integer = CInt(Math.Round(s.Y))
+        Dim tool = CType(app.CurrentTool.Command, ITool)
+        tool.OnMouseMove(0, iShift, sx, sy)
+        tool.OnMouseDown(1, iShift, sx, sy)
+        tool.OnMouseUp(1, iShift, sx, sy)
+        Application.DoEvents()
+        Return t.ToMapPoint(sx, sy)
+    End Function
+
+    ''' <summary>The measure of flowline oid at its point nearest p.</summary>
+    Private Shared Function MeasureAt(ByVal app As ArcMapApplication, ByVal oid As Integer, ByVal p As IPoint) As Double
+        Dim line = CType(ClassOf(app, "NHDFlowline").GetFeature(oid).ShapeCopy, IPolyline)
+        Dim near As IPoint = New ESRI.ArcGIS.Geometry.Point, along, off As Double, right As Boolean
+        line.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, p, False, near, along, off, right)
+        Return near.M
+    End Function
+
+    Private Shared Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
+        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
+    End Function
+
+    Private Shared Function Rows(ByVal fc As IFeatureClass) As List(Of IFeature)
+        Dim result As New List(Of IFeature)
+        Dim cursor = fc.Search(Nothing, False)
+        Dim f = cursor.NextFeature()
+        Do Until f Is Nothing
+            result.Add(f)
+            f = cursor.NextFeature()
+        Loop
+        Return result
+    End Function
+
+    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
+        Return f.Value(f.Fields.FindField(name))
+    End Function
+
+    ''' <summary>No error box among the modal windows seen.</summary>
+    Private Shared Sub NoError(ByVal answers As ModalAnswers)
+        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
+    End Sub
+
+    ' ---- M4 create point event ----
+
+    <Fact>
+    Public Sub M4_AClickOnAFlowlineCreatesAPointEventAtItsMeasure()
+        Run(Sub(app)
+                ZoomTo(app, -89.506, 45.0065, 0.002)
+                UseSketch(app, "Create Point Event", "HEMPOINT")
+                Dim p As IPoint
+                Using answers As New ModalAnswers()
+                    p = Click(app, -89.506, 45.0065)
+                    NoError(answers)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Assert.Equal(REACH6, CStr(Value(ev, "ReachCode")))
+                Assert.Equal(MeasureAt(app, 6, p), CDbl(Value(ev, "Measure")), 3)
+                Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(ev, "Permanent_Identifier")))
+                Assert.Equal(Date.Today, CDate(Value(ev, "EventDate")).Date)
+                Assert.False(IsDBNull(Value(ev, "ReachSMDate")))
+            End Sub)
+    End Sub
+
+    ' ---- M4 from selected NHD points ----
+
+    <Fact>
+    Public Sub M4_ASelectedNHDPointBecomesAPointEventThroughThePicker()
+        Run(Sub(app)
+                ZoomTo(app, -89.514, 45.0124, 0.02)
+                UseTool(app, "HEM_Event_Select", "Create Point Event", "HEMPOINT")
+                ' Choosing the target leaves only it selectable; the user makes the NHD points selectable too.
+                app.Map.LayerList.OfType(Of ESRI.ArcGIS.Carto.FeatureLayer)().Single(Function(l) l.Name = "NHDPoint").Selectable = True
+                Using answers As New ModalAnswers(Sub(f)
+                                                      Dim list = f.Controls.OfType(Of ListBox)().FirstOrDefault()
+                                                      If list Is Nothing OrElse list.Items.Count = 0 Then f.Close() : Return
+                                                      list.SetSelected(0, True)
+                                                      f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, "Create").PerformClick()))
+                                                  End Sub)
+                    Click(app, -89.514, 45.0124)
+                    NoError(answers)
+                    Assert.StartsWith("Select NHD Points |", answers.Shown.Single())
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Assert.Equal("07070003000103", CStr(Value(ev, "ReachCode")))
+                Assert.Equal(MeasureAt(app, 3, New ESRI.ArcGIS.Geometry.Point With {.X = -89.514, .Y = 45.0124}), CDbl(Value(ev, "Measure")), 3)
+            End Sub)
+    End Sub
+
+
+    ' ---- M5 update point event ----
+
+    <Fact>
+    Public Sub M5_SelectingAPointEventAndClickingElsewhereMovesIt()
+        Run(Sub(app)
+                ZoomTo(app, -89.504, 45.005, 0.004)
+                UseSketch(app, "Create Point Event", "HEMPOINT")
+                Using New ModalAnswers()
+                    Click(app, -89.506, 45.0065)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Dim sID As String = CStr(Value(ev, "Permanent_Identifier"))
+                Dim pt = CType(ev.Shape, IPoint)
+                ' The Select tool on the event hands it to the sketch tool.
+                UseTool(app, "HEM_Event_Select", "Update Point Event", "HEMPOINT")
+                Dim p As IPoint
+                Using answers As New ModalAnswers()
+                    Click(app, pt.X, pt.Y)
+                    Assert.Equal(sID, Candidate_EventSelect.ID)
+                    Assert.Equal("HEM_Event_Sketch_Tool_10", app.CurrentTool.Command.Name)
+                    p = Click(app, -89.502, 45.004)
+                    NoError(answers)
+                End Using
+                ev = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Assert.Equal(sID, CStr(Value(ev, "Permanent_Identifier")))
+                Assert.Equal(REACH6, CStr(Value(ev, "ReachCode")))
+                Assert.Equal(MeasureAt(app, 6, p), CDbl(Value(ev, "Measure")), 3)
+                Assert.Equal(-89.502, CType(ev.Shape, IPoint).X, 3)
+                Assert.Equal("HEM_Event_Select", app.CurrentTool.Command.Name)
+            End Sub)
+    End Sub
+
+    ' ---- M6 create line event ----
+
+    ''' <summary>The rows of the line class as "reach F-T" with the measures to 2 decimals, ordered.</summary>
+    Private Shared Function LineRows(ByVal app As ArcMapApplication) As String()
+        Return Rows(ClassOf(app, "HEMLINE")).Select(Function(f) Span(CStr(Value(f, "ReachCode")), CDbl(Value(f, "FMeasure")), CDbl(Value(f, "TMeasure")))).OrderBy(Function(s) s).ToArray()
+    End Function
+
+    Private Shared Function Span(ByVal reach As String, ByVal f As Double, ByVal t As Double) As String
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1:0.00}-{2:0.00}", reach, f, t)
+    End Function
+
+    <Fact>
+    Public Sub M6_AClickAndAShiftClickCreateALineEventPerReachAlongThePath()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Create Line Event", "HEMLINE")
+                Dim a, b As IPoint
+                Using answers As New ModalAnswers()
+                    a = Click(app, -89.531, 45.0258)
+                    b = Click(app, -89.502, 45.004, 1)
+                    NoError(answers)
+                End Using
+                ' Flowline 1 from the click down to its end, 2 and 3 whole, 6 from its start down to the Shift+click.
+                Assert.Equal({Span(REACH1, 0, MeasureAt(app, 1, a)), Span("07070003000102", 0, 100), Span("07070003000103", 0, 100),
+                              Span(REACH6, MeasureAt(app, 6, b), 100)}, LineRows(app))
+                For Each f In Rows(ClassOf(app, "HEMLINE"))
+                    Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(f, "Permanent_Identifier")))
+                    Assert.False(IsDBNull(Value(f, "ReachSMDate")))
+                Next
+            End Sub)
+    End Sub
+
+    ' ---- M6 on a multi-route class ----
+
+    <Fact>
+    Public Sub M6_AMultiRouteLineEventIsOneFeatureWithARowPerReachInItsMTable()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Create Line Event", "HEMLINEM")
+                Dim a, b As IPoint
+                Using answers As New ModalAnswers()
+                    a = Click(app, -89.531, 45.0258)
+                    b = Click(app, -89.502, 45.004, 1)
+                    NoError(answers)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMLINEM")).Single()
+                Dim sID As String = CStr(Value(ev, "Permanent_Identifier"))
+                Assert.Matches("^\{[0-9A-F-]{36}\}$", sID)
+                Assert.Equal(Date.Today, CDate(Value(ev, "EventDate")).Date)
+                Assert.Equal(REACH1, CStr(Value(ev, "FReachCode")))
+                Assert.Equal(REACH6, CStr(Value(ev, "TReachCode")))
+                Assert.Equal(MeasureAt(app, 1, a), CDbl(Value(ev, "FMeasure")), 3)
+                Assert.Equal(MeasureAt(app, 6, b), CDbl(Value(ev, "TMeasure")), 3)
+                Dim mTable = CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenTable("HEMLINEM_M")
+                Dim spans As New List(Of String)
+                Dim cursor = mTable.Search(Nothing, False)
+                Dim r = cursor.NextRow()
+                Do Until r Is Nothing
+                    Assert.Equal(sID, CStr(r.Value(r.Fields.FindField("Permanent_Identifier"))))
+                    spans.Add(Span(CStr(r.Value(r.Fields.FindField("ReachCode"))), CDbl(r.Value(r.Fields.FindField("FMeasure"))), CDbl(r.Value(r.Fields.FindField("TMeasure")))))
+                    r = cursor.NextRow()
+                Loop
+                Assert.Equal({Span(REACH1, 0, MeasureAt(app, 1, a)), Span("07070003000102", 0, 100), Span("07070003000103", 0, 100),
+                              Span(REACH6, MeasureAt(app, 6, b), 100)}, spans.OrderBy(Function(s) s).ToArray())
+            End Sub)
+    End Sub
+
+    ' ---- M7 update line event ----
+
+    <Fact>
+    Public Sub M7_CtrlClickBeyondTheSelectedLineEventMovesItsNearerEnd()
+        Run(Sub(app)
+                ZoomTo(app, -89.502, 45.004, 0.007)
+                UseSketch(app, "Create Line Event", "HEMLINE")
+                Dim a As IPoint
+                Using New ModalAnswers()
+                    a = Click(app, -89.506, 45.0065)
+                    Click(app, -89.502, 45.004, 1)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMLINE")).Single()
+                UseTool(app, "HEM_Event_Select", "Update Line Event", "HEMLINE")
+                Dim c As IPoint
+                Using answers As New ModalAnswers()
+                    Click(app, -89.504, 45.005)
+                    Assert.Equal(ev.OID, Candidate_EventSelect.Feature.OID)
+                    ' Downstream of the event, nearer its downstream end.
+                    c = Click(app, -89.498, 45.0015, 2)
+                    NoError(answers)
+                End Using
+                Assert.Equal({Span(REACH6, MeasureAt(app, 6, c), MeasureAt(app, 6, a))}, LineRows(app))
+            End Sub)
+    End Sub
+
+    ' ---- M11 multiple events downstream ----
+
+    <Fact>
+    Public Sub M11_AClickWithCreateMultipleEventsDownstreamWritesAnEventPerReachBelowIt()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Create Multiple Events Downstream", "HEMLINE")
+                Dim a As IPoint
+                Using answers As New ModalAnswers()
+                    a = Click(app, -89.514, 45.01225)
+                    NoError(answers)
+                End Using
+                ' Flowline 3 from the click down, then 6 and 8 whole.
+                Assert.Equal({Span("07070003000103", 0, MeasureAt(app, 3, a)), Span(REACH6, 0, 100), Span("07070003000107", 0, 100)}, LineRows(app))
+            End Sub)
+    End Sub
+
+    ' ---- M15 split a line event ----
+
+    <Fact>
+    Public Sub M15_AClickOnTheSelectedLineEventSplitsItInTwo()
+        Run(Sub(app)
+                ZoomTo(app, -89.504, 45.005, 0.004)
+                UseSketch(app, "Create Line Event", "HEMLINE")
+                Dim a, b As IPoint
+                Using New ModalAnswers()
+                    a = Click(app, -89.506, 45.0065)
+                    b = Click(app, -89.502, 45.004, 1)
+                End Using
+                ' An event without a ReachSMDate splits too.
+                Dim ev = Rows(ClassOf(app, "HEMLINE")).Single()
+                ev.Value(ev.Fields.FindField("ReachSMDate")) = DBNull.Value
+                ev.Store()
+                Dim sID As String = CStr(Value(ev, "Permanent_Identifier"))
+                UseTool(app, "HEM_Event_Select", "Split Event", "HEMLINE")
+                Dim c As IPoint
+                Using answers As New ModalAnswers()
+                    Click(app, -89.505, 45.00575)
+                    Assert.Equal(sID, Candidate_EventSelect.ID)
+                    c = Click(app, -89.504, 45.005)
+                    NoError(answers)
+                    Assert.Contains(answers.Shown, Function(s) s.StartsWith("HEM: Split Event | Feature Split"))
+                End Using
+                Dim m = MeasureAt(app, 6, c)
+                Assert.Equal({Span(REACH6, MeasureAt(app, 6, b), m), Span(REACH6, m, MeasureAt(app, 6, a))}, LineRows(app))
+                Assert.DoesNotContain(sID, Rows(ClassOf(app, "HEMLINE")).Select(Function(f) CStr(Value(f, "Permanent_Identifier"))))
+            End Sub)
+    End Sub
+
+    ' ---- M16 measure ----
+
+    <Fact>
+    Public Sub M16_MeasureShowsTheLengthAlongTheNetworkAndNoConvertsNothing()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Measure Linear Distance", "HEMLINE")
+                Dim sMeters As String = Nothing
+                Dim a, b As IPoint
+                Using answers As New ModalAnswers(Sub(f)
+                                                      Dim c = f.Controls.Find("txtMetersVal", True).FirstOrDefault()
+                                                      If c IsNot Nothing Then sMeters = c.Text
+                                                      f.Close()
+                                                  End Sub, ModalAnswers.Click("No"))
+                    a = Click(app, -89.506, 45.0065)
+                    b = Click(app, -89.4865, 44.99175, 1)
+                    NoError(answers)
+                    Assert.Equal(2, answers.Shown.Count)
+                    Assert.StartsWith("HEM: Create Event? |", answers.Shown(1))
+                End Using
+                ' The rest of flowline 6 (1.299 km, M 100 to 0 along its length) and the start of flowline 8 (1.463 km).
+                Assert.Equal(12.99 * MeasureAt(app, 6, a) + 14.63 * (100 - MeasureAt(app, 8, b)), CDbl(sMeters), 1)
+                Assert.Empty(Rows(ClassOf(app, "HEMLINE")))
+            End Sub)
+    End Sub
+
+    ' ---- M17 go X distance ----
+
+    <Fact>
+    Public Sub M17_GoXDistanceMarksThePointThatFarAlongThePath()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Go X Distance", "HEMLINE")
+                Dim a As IPoint
+                Using answers As New ModalAnswers(Sub(f)
+                                                      Dim c = f.Controls.Find("txtValue", True).FirstOrDefault()
+                                                      If c Is Nothing Then f.Close() : Return
+                                                      c.Text = "-1500"
+                                                      ModalAnswers.FindButton(f, "OK").PerformClick()
+                                                  End Sub)
+                    a = Click(app, -89.506, 45.0065)
+                    Click(app, -89.4865, 44.99175, 1)
+                    NoError(answers)
+                    Assert.Equal(2, answers.Shown.Count)
+                    Dim msg = answers.Shown(1)
+                    Assert.StartsWith("HEM: Go X Distance | Reachcode: 07070003000107", msg)
+                    ' 1500 m: the rest of flowline 6 (12.99 m per unit of M), then into flowline 8 (14.63 m per unit).
+                    Dim expected As Double = 100 - (1500 - 12.99 * MeasureAt(app, 6, a)) / 14.63
+                    Assert.Equal(expected, CDbl(Text.RegularExpressions.Regex.Match(msg, "Measure: ([-0-9.]+)").Groups(1).Value), 2)
+                End Using
+                Assert.Single(app.Map.Elements, Function(el) CType(el, ESRI.ArcGIS.Carto.IElementProperties).Name = "GOX")
+            End Sub)
+    End Sub
+
+End Class
