@@ -124,4 +124,29 @@ Public Class OptionsAndHelpTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub HelpAndAboutWorkOnTheArcCatalogToolbarToo()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "cataloghelp_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        mdlShared.Application = Nothing
+        Dim app As New ArcCatalogApplication()
+        app.OpenWorkspace(folder)
+        app.LoadAddIn(GetType(clsEditEvents).Assembly)
+        app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEMCatalog")
+        app.Show()
+        Application.DoEvents()
+        Try
+            For Each progId In {"commandHelp", "commandAbout"}
+                app.Document.CommandBars.Find(New ESRI.ArcGIS.esriSystem.UID With {.Value = "VELVATEC.EVVALIN.DORDEZO." & progId}, False, False).Execute()
+            Next
+            Assert.Single(Application.OpenForms.OfType(Of Form_WebHelp)())
+            Assert.Equal("HEM", Ctl(Of Label)(Application.OpenForms.OfType(Of frmAboutHEM)().Single(), "lblTitle").Text)
+        Finally
+            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot app).ToList()
+                f.Close()
+            Next
+            app.Close()
+        End Try
+    End Sub
+
 End Class
