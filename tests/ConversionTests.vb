@@ -610,4 +610,83 @@ Public Class ConversionTests
         End Using
     End Sub
 
+    ' ---- issue 5's done-when, as a user does it in the stand-in ArcCatalog ----
+
+    <Fact>
+    Public Sub InTheStandInArcCatalogTheToolbarConvertsTheSampleDataBothWaysAndUndoes()
+        Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "data")
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "convhost_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        For Each f In Directory.GetFiles(source, "*.xml")
+            File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        Dim ids = Function(ws As IWorkspace, name As String) Rows(CType(Fc(ws, name), ITable), "Permanent_Identifier")
+        Const Edited As String = "{E2000000-0000-4000-8000-000000000001}"
+        Using app As New StandIn.Hosts.ArcCatalogApplication()
+            app.OpenWorkspace(folder, selectIt:=True)
+            app.LoadAddIn(GetType(clsEditEvents).Assembly)
+            app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEMCatalog")
+            app.Show()
+            Application.DoEvents()
+            VELVATEC.EVVALIN.DORDEZO.mdlShared.Application = app
+            Dim ws As IWorkspace = CType(app.SelectedObject, IGxDatabase).Workspace
+            Dim kinds = {"Point", "Line", "Area"}
+            Dim before = kinds.ToDictionary(Function(k) k, Function(k) ids(ws, "NHD" & k & "EventFC"))
+            Dim editedBefore = Rows(CType(Fc(ws, "NHDLineEventFC"), ITable), "Permanent_Identifier", "Source_FeatureID").Single(Function(r) r.Contains(Edited))
+            Dim click = Function(progId As String) As Seen
+                            Dim seen As New Seen
+                            Dim status As String = app.StatusBar.Message(0)
+                            Run(Function()
+                                    app.CommandBars.Find(New UID With {.Value = "VELVATEC.EVVALIN.DORDEZO." & progId}, False, False).Execute()
+                                    Return True
+                                End Function, seen)
+                            Dim after As String = app.StatusBar.Message(0)
+                            Assert.True(after = status OrElse Not after.Contains("Exception"), progId & ": " & after)
+                            Return seen
+                        End Function
+
+            Dim c3 = click("clsCmdConvertNHDtoHEM")
+            Assert.Equal("Convert NHD to HEM complete!", c3.Messages.LastOrDefault())
+            Assert.Equal(3, Fc(ws, "HEMPointEventFC").FeatureCount(Nothing))
+            Assert.Equal(before("Point"), ids(ws, "HEMPointEventFC"))
+
+            ' the user's HEM edits: one line attribute, one point deleted, one area added
+            Dim line = Fc(ws, "HEMLineEventFC")
+            Dim cur = line.Update(New QueryFilter With {.WhereClause = "PERMANENT_IDENTIFIER = '" & Edited & "'"}, False)
+            Dim lf = cur.NextFeature()
+            lf.Value(line.FindField("SOURCE_FEATUREID")) = "TS-2201-EDITED"
+            CType(cur, ICursor).UpdateRow(lf)
+            Dim points = Fc(ws, "HEMPointEventFC")
+            points.Search(Nothing, False).NextFeature().Delete()
+            Dim area = Fc(ws, "HEMAreaEventFC")
+            Dim template = area.Search(Nothing, False).NextFeature()
+            Dim added = area.CreateFeature()
+            added.Shape = template.ShapeCopy
+            For i As Integer = 0 To area.Fields.FieldCount - 1
+                Dim fld = area.Fields.Field(i)
+                If fld.Editable AndAlso fld.Type <> esriFieldType.esriFieldTypeGeometry AndAlso fld.Type <> esriFieldType.esriFieldTypeOID Then added.Value(i) = template.Value(i)
+            Next
+            added.Value(area.FindField("PERMANENT_IDENTIFIER")) = "{E3000000-0000-4000-8000-0000000000A9}"
+            added.Store()
+
+            Dim c4 = click("clsCmdConvertHEMtoNHD")
+            Assert.Equal("HEM to NHD conversion was successful.", c4.Messages.LastOrDefault())
+            Assert.NotNull(c4.Report)
+            Assert.Contains("Number of deleted point features: 1", c4.Report)
+            Assert.Contains("Number of added area features: 1", c4.Report)
+            For Each k In kinds
+                Assert.Equal(ids(ws, "HEM" & k & "EventFC"), ids(ws, "NHD" & k & "EventFC"))
+            Next
+            Assert.Contains(Edited & ";TS-2201-EDITED", Rows(CType(Fc(ws, "NHDLineEventFC"), ITable), "Permanent_Identifier", "Source_FeatureID").Select(Function(r) r.Replace("Permanent_Identifier=", "").Replace("Source_FeatureID=", "")))
+
+            Dim c5 = click("clsCmdConvertHEMtoNHDUndo")
+            Assert.Equal("Undo HEM to NHD conversion was successful.", c5.Messages.LastOrDefault())
+            For Each k In kinds
+                Assert.Equal(before(k), ids(ws, "NHD" & k & "EventFC"))
+            Next
+            Assert.Equal(editedBefore, Rows(CType(Fc(ws, "NHDLineEventFC"), ITable), "Permanent_Identifier", "Source_FeatureID").Single(Function(r) r.Contains(Edited)))
+            app.Close()
+        End Using
+    End Sub
+
 End Class
