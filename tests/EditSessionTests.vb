@@ -186,4 +186,29 @@ Public Class EditSessionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AMetadataSessionStartsWithEditingWhenTheOptionsAskForItAndStopsWithIt()
+        ' As the options dialog saves it.
+        mdlShared.ReadConfigProperties()
+        mdlShared.SetHEMConfigByKey(HEMConfig.MetadataAutoStart, "True")
+        mdlShared.ReadConfigProperties()
+        Dim app As ArcMapApplication = Nothing
+        Try
+            app = StartEditing()
+            Assert.True(mdlShared.metadataSessionOn)
+            Assert.Single(Application.OpenForms.OfType(Of frmMetaSelSess)())
+            Using New ModalAnswers()
+                app.Editor.StopEditing(False)
+            End Using
+            Assert.False(mdlShared.metadataSessionOn)
+        Finally
+            mdlShared.SetHEMConfigByKey(HEMConfig.MetadataAutoStart, "False")
+            mdlShared.ReadConfigProperties()
+            For Each f In Application.OpenForms.OfType(Of frmMetaSelSess)().ToList()
+                f.Close()
+            Next
+            If app IsNot Nothing Then Finish(app)
+        End Try
+    End Sub
+
 End Class
