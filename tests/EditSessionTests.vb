@@ -25,6 +25,8 @@ Public Class EditSessionTests
     ''' <summary>ArcMap on the workspace after NHD to HEM, with the extension and toolbar loaded and editing started.</summary>
     Private Shared Function StartEditing(Optional ByVal prepare As Action(Of IFeatureWorkspace) = Nothing) As ArcMapApplication
         Dim folder As String = CopyOfSampleData()
+        ' A fresh process: no host has set the extension's application yet.
+        mdlShared.Application = Nothing
         Dim app As New ArcMapApplication()
         Dim ws = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass().OpenFromFile(folder, 0)
         Using New ModalAnswers(ModalAnswers.Click("OK"))
