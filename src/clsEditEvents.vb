@@ -213,7 +213,6 @@ Partial Public Class clsEditEvents
                 If Not ImportQCIsOn Then
                     pUID = New UID
                     pUID.Value = "VELVATEC.EVVALIN.DORDEZO.clsCmdSetSrcFeatID"
-                    pUID.SubType = 1
                     pCmdItemSFID = _pApplication.Document.CommandBars.Find(pUID, False, False) 'This is the HEM tools menu item
                     If Not pCmdItemSFID Is Nothing Then
                         ' OnStopEditing executes this same command again while CalcSrcFeatID is

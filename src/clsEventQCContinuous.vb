@@ -261,7 +261,7 @@ Public Class clsEventQCContinuous
                     'Abort if user clicks on the form's X
                     If Collection_EditFeatureClasses Is Nothing Then Exit Sub
                     'Use the SDE.Default version from the form and set the workspace to it.
-                    pWorkspace = pVersWS.FindVersion(pVerInfo.VersionName)
+                    pWorkspace = pVersWS.FindVersion(Collection_EditFeatureClasses(1))
                 End If
             ElseIf m_pAppType = "ArcMap" Then
                 Dim pMxDoc As IMxDocument = m_pApp.Document
@@ -351,8 +351,8 @@ Public Class clsEventQCContinuous
                                 comreleaser2.ManageLifetime(pLayers)
                                 pLayers.Reset()
                                 pLayer = pLayers.Next
-                                If pLayer.Valid Then
                                     Do While Not pLayer Is Nothing
+                                        If pLayer.Valid Then
                                         If IsMultiEvent(pLayer.FeatureClass) Then
                                             Dim pDataset As IDataset
                                             pDataset = pLayer.FeatureClass
@@ -370,9 +370,9 @@ Public Class clsEventQCContinuous
                                                 pEditFCs.Add(pEvtName)
                                             End If
                                         End If
+                                        End If
                                         pLayer = pLayers.Next
                                     Loop
-                                End If
                             End Using
                         Else
                             pEditFCs.Add(pEvtName)
@@ -948,7 +948,7 @@ Public Class clsEventQCContinuous
             Dim pEvtTable As ITable = GetESRITable(sGDBPath, sEvtTabName)
             Dim pDict_Evt As Dictionary(Of String, Double) = GetReachCodeAndMDIFF(pEvtTable)
 
-            Dim pList_ReachcodeERRORs As List(Of ReachErrorItem) = GetReachErrors(pDict_UnSplitRoutes, pDict_Evt, sEvtTabName, sGDBPath)
+            Dim pList_ReachcodeERRORs As List(Of ReachErrorItem) = GetReachErrors(pDict_UnSplitRoutes, pDict_Evt, sQCTableName, sGDBPath)
             UpdateErrTab(sGDBPath, sQCTableName, pList_ReachcodeERRORs)
 
         Catch ex As COMException
@@ -1095,7 +1095,7 @@ Public Class clsEventQCContinuous
             pQF.WhereClause = "ReachCode = '" & Replace(pRch, "'", "''") & "'"
             Dim pCursor As ICursor = pTab.Search(pQF, False)
             Dim pRow As IRow = pCursor.NextRow
-            If pRow Is Nothing Then Return CDbl("")
+            If pRow Is Nothing Then Return -1
             Return CDbl(pRow.Value(pRow.Fields.FindField(pType)))
         Catch ex As COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
@@ -1562,7 +1562,7 @@ Public Class clsEventQCContinuous
                 pConcatSrcFeatID = GetConcatSrcFeatID(pReachCode, pEventTab)
                 pUpdateRow.Value(pUpdateRow.Fields.FindField("SrcFeatIDs")) = pConcatSrcFeatID
                 pCursor.UpdateRow(pUpdateRow)
-                If pEventTab.Fields.FindField("SOURCE_FEATUREID") Then
+                If pEventTab.Fields.FindField("SOURCE_FEATUREID") > -1 Then
                     AddToSummaryTextFile(vbTab & "ReachCode: " & pReachCode & "  has OVERLAPS.   Source_FeatureIDs: " & pConcatSrcFeatID, m_pSumTxt)
                 Else
                     AddToSummaryTextFile(vbTab & "ReachCode: " & pReachCode & "  has OVERLAPS.", m_pSumTxt)

@@ -402,7 +402,7 @@ Public NotInheritable Class clsImportAreas
 										iPassCount = iPassCount + 1
 
 										If bLinkFlds Then
-											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
+											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField)) : pFeatTgt.Store()
 										End If
 
 									End If
@@ -424,7 +424,7 @@ Public NotInheritable Class clsImportAreas
 								iPassCount = iPassCount + 1
 
 								If bLinkFlds Then
-									CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
+									CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField)) : pFeatTgt.Store()
 								End If
 
 							End If
@@ -493,7 +493,7 @@ Public NotInheritable Class clsImportAreas
 										iPassCount = iPassCount + 1
 
 										If bLinkFlds Then
-											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
+											CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField)) : pFeatTgt.Store()
 										End If
 
 									End If
@@ -504,7 +504,7 @@ Public NotInheritable Class clsImportAreas
 
 									If bLinkFlds Then
 
-										CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField))
+										CalcLinkField(pFeatSrc, pFeatTgt, pAtTabSrc.Field(strFromLinkField), pAtTabTgt.Field(strToLinkField)) : pFeatTgt.Store()
 
 									End If
 
@@ -548,11 +548,9 @@ GetNextFeature:
 			frmTxt.ShowDialog(New Win32Window(_pApplication.hWnd))
 
 		Catch ex1 As COMException
-			_pEditor.StopOperation("HEM: Import Area")
 			showErrorMessage(True, ex1, "COM Error.", Nothing)
 
 		Catch ex As Exception
-			_pEditor.StopOperation("HEM: Import Area")
 			showErrorMessage(True, ex, "HEM Error", Nothing)
 
 		Finally

@@ -343,11 +343,11 @@ Public NotInheritable Class clsImportLines
                                     ' reachcode and measure range. The line is then counted as
                                     ' failed and its OID is listed in the report.
                                     pPolyline_Source = CType(mdlShared.GetRouteGeom(_pFeatureClass_Route, strReachcode, "ReachCode", dFrom, dTo), IPolyline)
-                                    mdlShared.MakeAware(pPolyline_Source, False, False)
                                     If pPolyline_Source Is Nothing Then
                                         iRecordsFailed += 1
                                         strLineRecordReport &= String.Format("  From OID: {0}{1}", pFeature.OID, Chr(13))
                                     Else
+                                        mdlShared.MakeAware(pPolyline_Source, False, False)
                                         pFeature_Target = pFeatureClass_Target.CreateFeature
                                         ' The polyline is simplified before it is assigned as the
                                         ' new feature's shape.
@@ -397,16 +397,13 @@ Public NotInheritable Class clsImportLines
                                             If pDictionary_SourceTargetFieldAccess(ehem_FieldName.SOURCE_FEATUREID) = True Then pFeature_Target.Value(pApplicationTable_Target.FieldIndex(ehem_FieldName.SOURCE_FEATUREID)) = pFeature.Value(pApplicationTable_Source.FieldIndex(ehem_FieldName.SOURCE_FEATUREID))
                                         End If
 
-                                        ' CalcLinkField runs only after Store, so it always
-                                        ' receives a target feature that already exists in the
-                                        ' table.
                                         iRecordsImported += 1
-
-                                        'Save the new created feature to the database
-                                        pFeature_Target.Store()
 
                                         'Set link field value with appropiate value
                                         If bLinkFields = True Then mdlShared.CalcLinkField(pFeature, pFeature_Target, pApplicationField_Source, pApplicationField_Target)
+
+                                        'Save the new created feature to the database
+                                        pFeature_Target.Store()
 
                                         'Set Event Attribute values found in MTable...as necessary.
                                         If bMultiEvent = True And pTable_Mtable IsNot Nothing Then
@@ -414,7 +411,7 @@ Public NotInheritable Class clsImportLines
                                             ' stored. It reuses the attribute string that
                                             ' CalcAttributes returned for that feature.
                                             pMTableRow = pTable_Mtable.CreateRow
-                                            If pApplicationTable_Mtable.FieldIndex(ehem_FieldName.MEASURE) > -1 Then pMTableRow.Value(pApplicationTable_Mtable.FieldIndex(ehem_FieldName.MEASURE)) = strReachcode
+                                            If pApplicationTable_Mtable.FieldIndex(ehem_FieldName.REACHCODE) > -1 Then pMTableRow.Value(pApplicationTable_Mtable.FieldIndex(ehem_FieldName.REACHCODE)) = strReachcode
                                             If pApplicationTable_Mtable.FieldIndex(ehem_FieldName.FMEASURE) > -1 Then pMTableRow.Value(pApplicationTable_Mtable.FieldIndex(ehem_FieldName.FMEASURE)) = dFrom
                                             If pApplicationTable_Mtable.FieldIndex(ehem_FieldName.TMEASURE) > -1 Then pMTableRow.Value(pApplicationTable_Mtable.FieldIndex(ehem_FieldName.TMEASURE)) = dTo
                                             CalcAttributes(pMTableRow, strReachcode, strEventAttributes, Nothing)
@@ -459,7 +456,7 @@ Public NotInheritable Class clsImportLines
                                                 iRecordsImported += 1
                                                 For i As Long = 0 To mdlShared.NewHemFeatArray.Count - 1
                                                     pFeature_Target = CType(mdlShared.NewHemFeatArray.Element(CInt(i)), IFeature)
-                                                    If bLinkFields = True Then mdlShared.CalcLinkField(pFeature, pFeature_Target, pApplicationField_Source, pApplicationField_Target)
+                                                    If bLinkFields = True Then mdlShared.CalcLinkField(pFeature, pFeature_Target, pApplicationField_Source, pApplicationField_Target) : pFeature_Target.Store()
                                                 Next i
                                             Else
                                                 iRecordsFailed += 1
@@ -475,7 +472,7 @@ Public NotInheritable Class clsImportLines
                                             pFeature_Target = CType(mdlShared.NewHEMFeat, IFeature)
                                             If pFeature_Target IsNot Nothing Then
                                                 iRecordsImported += 1
-                                                If bLinkFields = True Then mdlShared.CalcLinkField(pFeature, pFeature_Target, pApplicationField_Source, pApplicationField_Target)
+                                                If bLinkFields = True Then mdlShared.CalcLinkField(pFeature, pFeature_Target, pApplicationField_Source, pApplicationField_Target) : pFeature_Target.Store()
                                             Else
                                                 iRecordsFailed += 1
                                                 strLineRecordReport &= String.Format("  From OID: {0}{1}", pFeature.OID, Chr(13))

@@ -285,7 +285,7 @@ Public Class clsImportPoints
             ' An empty permanent identifier means no event was created, and the point is reported
             ' as a failure.
             Dim newPermID As String = CreateHEMEvent(pEdgeFlagDisplay.Geometry, _
-                                                     pFeatureClass_Target, "POINT", pEmFlag, Nothing, Nothing)
+                                                     pFeatureClass_Target, "POINT", pEmFlag, Nothing, New ApplicationTable(CType(pFeatureClass_Target, ITable)))
 
             'Abort processing if the feature was NOT created
             If String.IsNullOrEmpty(newPermID) Then
@@ -400,7 +400,7 @@ Public Class clsImportPoints
                                     iCountFeatures += 1
                                     'Calculate the link field at the target
                                     If bSetLinkFields Then CalcLinkField(pFeature_Source, pFeature_Target, _
-                                                                         pApplicationField_LinkSource, pApplicationField_LinkTarget)
+                                                                         pApplicationField_LinkSource, pApplicationField_LinkTarget) : pFeature_Target.Store()
                                 Else
                                     ' Each failed point adds its source OID to the report.
                                     sResults = sResults & String.Format("From OID: {0}{1}", pFeature_Source.OID, vbCr)
@@ -418,7 +418,7 @@ Public Class clsImportPoints
                                 iCountFeatures += 1
                                 'Calculate the link field at the target
                                 If bSetLinkFields Then CalcLinkField(pFeature_Source, pFeature_Target, _
-                                                                     pApplicationField_LinkSource, pApplicationField_LinkTarget)
+                                                                     pApplicationField_LinkSource, pApplicationField_LinkTarget) : pFeature_Target.Store()
                             Else
                                 sResults = sResults & String.Format("From OID: {0}{1}", pFeature_Source.OID, vbCr)
                                 iCountNoCreate += 1

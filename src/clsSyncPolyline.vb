@@ -400,8 +400,6 @@ Public Class clsSyncPolyline
                             ' 13 11 12 9
                             'flow will be 1, 8, with a test at 12 >> using GNIS ID
 
-                            iNETF = PickDownstreamID(pNetFlowTabCur, sGnisID, sEndPermID)
-                            'if iNETF was less than max then it MUST have used the rule. Use this for next sync
                             sNextPermID = PickDownstreamID(pNetFlowTabCur, sGnisID, sEndPermID)
                             'Add COMID for rule to coll to check it was not used previously
                             m_pUsedPermIDColl.Add(sNextPermID)
@@ -462,9 +460,9 @@ Public Class clsSyncPolyline
                     bFound = True
 
                 Else
-                    ' An iNETF of zero means no downstream row was found, which ends the trace as
+                    ' No next identifier means no downstream row was found, which ends the trace as
                     ' a failure.
-                    If iNETF = 0 Then
+                    If sNextPermID = String.Empty Then
                         'dead end
                         bError = True
                     Else

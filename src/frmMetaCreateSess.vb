@@ -261,7 +261,7 @@ Public Class frmMetaCreateSess
                     oValue = GetMetaArray(pRow.OID)
                     ' The calling form's currently selected grid row is the one overwritten, so
                     ' that selection must still be on the record being edited.
-                    CallingForm.dgMetaSess.SelectedRows(0).SetValues(oValue)
+                    CallingForm.dgMetaSess.SelectedRows(0).SetValues(oValue.Take(CallingForm.dgMetaSess.ColumnCount).ToArray())
 
                 Else
                     'creating a new record
@@ -269,7 +269,7 @@ Public Class frmMetaCreateSess
                     oValue = GetMetaArray(pRow.OID)
                     ' The new record is appended as the last grid row; after saving, that last row
                     ' is selected to point at it.
-                    CallingForm.dgMetaSess.Rows.Add(oValue)
+                    CallingForm.dgMetaSess.Rows.Add(oValue.Take(CallingForm.dgMetaSess.ColumnCount).ToArray())
                 End If
 
                 'fill it with values from the form
@@ -334,8 +334,8 @@ Public Class frmMetaCreateSess
         'if user created in session metadata then deleted in form
         'remove any source information.
         If Type = "CREATE" Then
-            ' This deletes every citation whose Source_DatasetID equals NewMetaProcID. It runs
-            ' only when Type is CREATE, so an empty Type skips it.
+            ' This deletes every citation linked to NewMetaProcID through its Meta_ProcessID. It
+            ' runs only when Type is CREATE, so an empty Type skips it.
             RemoveSrcCite(NewMetaProcID)
         End If
 
@@ -534,7 +534,7 @@ Public Class frmMetaCreateSess
             pQf = New QueryFilter
             ' Doubling single quotes keeps an ID containing an apostrophe from breaking the where
             ' clause.
-            pQf.WhereClause = "Source_DatasetID = '" & Replace(sID, "'", "''") & "'"
+            pQf.WhereClause = "Meta_ProcessID = '" & Replace(sID, "'", "''") & "'"
 
             Editor.StartOperation()
             ' The delete runs in its own edit operation, separate from any save.

@@ -38,6 +38,8 @@ Partial Class frmMetaSelSess
         Me.HorizPositionalAccuracyReport = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.VertPositionalAccuracyReport = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.MetadataStandardName = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.MetadataStandardVersion = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.MetadataDate = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DataSetCredit = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.cmdPreview = New System.Windows.Forms.Button()
         Me.cmdEdit = New System.Windows.Forms.Button()
@@ -111,7 +113,7 @@ Partial Class frmMetaSelSess
         DataGridViewCellStyle1.SelectionForeColor = System.Drawing.SystemColors.HighlightText
         Me.dgMetaSess.ColumnHeadersDefaultCellStyle = DataGridViewCellStyle1
         Me.dgMetaSess.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.dgMetaSess.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.OID, Me.Meta_ProcessID, Me.ProcessDescription, Me.ProcessDate, Me.AttributeAccuracyReport, Me.LogicalConsistencyReport, Me.CompletenessReport, Me.HorizPositionalAccuracyReport, Me.VertPositionalAccuracyReport, Me.MetadataStandardName, Me.DataSetCredit})
+        Me.dgMetaSess.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.OID, Me.Meta_ProcessID, Me.ProcessDescription, Me.ProcessDate, Me.AttributeAccuracyReport, Me.LogicalConsistencyReport, Me.CompletenessReport, Me.HorizPositionalAccuracyReport, Me.VertPositionalAccuracyReport, Me.MetadataStandardName, Me.MetadataStandardVersion, Me.MetadataDate, Me.DataSetCredit})
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.TopLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -197,6 +199,18 @@ Partial Class frmMetaSelSess
         Me.MetadataStandardName.Name = "MetadataStandardName"
         Me.MetadataStandardName.ReadOnly = True
         '
+        'MetadataStandardVersion
+        '
+        Me.MetadataStandardVersion.HeaderText = "MetadataStandardVersion"
+        Me.MetadataStandardVersion.Name = "MetadataStandardVersion"
+        Me.MetadataStandardVersion.ReadOnly = True
+        '
+        'MetadataDate
+        '
+        Me.MetadataDate.HeaderText = "MetadataDate"
+        Me.MetadataDate.Name = "MetadataDate"
+        Me.MetadataDate.ReadOnly = True
+        '
         'DataSetCredit
         '
         Me.DataSetCredit.HeaderText = "DataSetCredit"
@@ -268,5 +282,7 @@ Partial Class frmMetaSelSess
     Friend WithEvents HorizPositionalAccuracyReport As DataGridViewTextBoxColumn
     Friend WithEvents VertPositionalAccuracyReport As DataGridViewTextBoxColumn
     Friend WithEvents MetadataStandardName As DataGridViewTextBoxColumn
+    Friend WithEvents MetadataStandardVersion As DataGridViewTextBoxColumn
+    Friend WithEvents MetadataDate As DataGridViewTextBoxColumn
     Friend WithEvents DataSetCredit As DataGridViewTextBoxColumn
 End Class

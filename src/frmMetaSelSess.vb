@@ -215,6 +215,7 @@ Public Class frmMetaSelSess
 
                     'Add copy to the datagrid - scroll to it and give it focus
                     aRow = GetGridRowArray(pNewMetaRow)
+                    ReDim Preserve aRow(dgMetaSess.ColumnCount - 1)
                     ' New copies are appended at the end of the grid, not re-sorted by OID.
                     rowAdded = dgMetaSess.Rows.Add(aRow)
                     dgMetaSess.Update()
@@ -549,6 +550,8 @@ Public Class frmMetaSelSess
             Do Until pRow Is Nothing
 
                 aRow = GetGridRowArray(pRow)
+                ' One value per grid column: the fields after the last column are not shown.
+                ReDim Preserve aRow(pDGV.ColumnCount - 1)
                 pDGV.Rows.Add(aRow)
                 aRow = Nothing
                 pRow = pCursor.NextRow

@@ -393,6 +393,8 @@ Public Class frmMetaSrcCite
                 ' scale box.
                 Select Case UCase(sFieldName)
 
+                    Case "META_PROCESSID"
+                        MetaProcID = sInputValue
                     Case "TITLE"
                         txtTitle.Text = sInputValue
                     Case "SOURCECITATIONABBREVIATION"
@@ -597,9 +599,12 @@ Public Class frmMetaSrcCite
 
             Dim vCite(15) As Object
             vCite(0) = lOID
-            ' A new GUID is generated on every call, so an edit also writes a fresh value into
-            ' field 1.
-            vCite(1) = GetNewGuid()
+            ' A new citation gets a new GUID; an edit keeps the row's own Source_DatasetID.
+            If EditRow Is Nothing Then
+                vCite(1) = GetNewGuid()
+            Else
+                vCite(1) = GetValue(1, EditRow)
+            End If
             vCite(2) = txtTitle.Text
             vCite(3) = txtSrcCiteAbbrev.Text
             vCite(4) = txtOriginator.Text

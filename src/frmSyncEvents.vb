@@ -106,7 +106,7 @@ Public Class frmSyncEvents
         End Try
     End Sub
     Protected Overrides Sub OnClosing(e As System.ComponentModel.CancelEventArgs)
-
+        MyBase.OnClosing(e)
     End Sub
 
 #End Region
@@ -632,7 +632,8 @@ Public Class frmSyncEvents
                                 Dim pEvenDate As Date?, pWbDate As Date?
                                 'Check multi table reach code to see if it matches with ReachCode in table.
                                 strReachcode = pRowHEMMultiEvtTab.Value(pRowHEMMultiEvtTab.Fields.FindField("ReachCode"))
-                                pEvenDate = pRowHEMMultiEvtTab.Value(pRowHEMMultiEvtTab.Fields.FindField("ReachSMDate"))
+                                Dim vEvenDate As Object = pRowHEMMultiEvtTab.Value(pRowHEMMultiEvtTab.Fields.FindField("ReachSMDate"))
+                                pEvenDate = If(IsDBNull(vEvenDate), Nothing, vEvenDate)
                                 If pEvenDate = Date.MinValue Then pEvenDate = Nothing
                                 ' GetReachReachSMDate returns Date.MinValue rather than Nothing
                                 ' when the reach code is blank or has no maintenance row, so
@@ -665,7 +666,8 @@ Public Class frmSyncEvents
                     Dim strReachcode As String
                     Dim pEvenDate As Date?, pWbDate As Date?
                     strReachcode = pFeature.Value(pFeature.Fields.FindField("ReachCode"))
-                    pEvenDate = pFeature.Value(pFeature.Fields.FindField("ReachSMDate"))
+                    Dim vEvenDate As Object = pFeature.Value(pFeature.Fields.FindField("ReachSMDate"))
+                    pEvenDate = If(IsDBNull(vEvenDate), Nothing, vEvenDate)
                     If pEvenDate = Date.MinValue Then pEvenDate = Nothing
                     ' Same rule as for multi-reach events, applied to the feature's own ReachCode
                     ' and ReachSMDate. Date.MinValue on the event side counts as no date, and

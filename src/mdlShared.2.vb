@@ -159,6 +159,7 @@ Partial Public Module mdlShared
         Dim pEnumFeat As ESRI.ArcGIS.Geodatabase.IEnumFeature
         Dim pFeat As ESRI.ArcGIS.Geodatabase.IFeature
         Dim lCount As Integer = 0
+        Dim lLinks As Integer
         Dim sPermId As String = String.Empty
         ' Used only to tell whether an edit operation is already open.
         Dim pWsEdit As IWorkspaceEdit2 = CType(pEditor.EditWorkspace, IWorkspaceEdit2)
@@ -187,10 +188,10 @@ Partial Public Module mdlShared
                     sPermId = CStr(pFeat.Value(pFeat.Fields.FindField("PERMANENT_IDENTIFIER")))
                 End If
 
+                ' Counts only the features for which new link rows were written.
+                lLinks = Table_FeatureToMetadata.RowCount(Nothing)
                 CalcIDValues(sPermId)
-                ' Counts every selected feature visited, including those for which linking was
-                ' suppressed.
-                lCount = lCount + 1
+                If Table_FeatureToMetadata.RowCount(Nothing) > lLinks Then lCount = lCount + 1
 
                 ' Releasing each feature before fetching the next keeps COM objects from piling up
                 ' across large selections.
@@ -258,6 +259,7 @@ Partial Public Module mdlShared
         Dim pEnumFeatSetup As ESRI.ArcGIS.Geodatabase.IEnumFeatureSetup
         Dim sMetaFieldName As String
         Dim i As Integer
+        Dim lEvents As Integer = 0
         Dim pFeat As ESRI.ArcGIS.Geodatabase.IFeature
 
         Try
@@ -299,11 +301,18 @@ Partial Public Module mdlShared
 
                     ' Gather meta for selected event
                     If AddMetadataInfo(pFeat, sMetadataRpt) = False Then Exit Sub
+                    lEvents = lEvents + 1
 
                 End If
 
                 pFeat = pEnumFeat.Next
             Loop
+
+            ' Without an event in the selection the metadata tables may never have been opened.
+            If lEvents = 0 Then
+                MsgBox("Must select events to display their metadata.", MsgBoxStyle.Information, "HEM: Metadata")
+                Exit Sub
+            End If
 
             pEnumFeat = Nothing : pEnumFeatSetup = Nothing : pFeat = Nothing
             pMap = Nothing : pMxDoc = Nothing
@@ -359,7 +368,6 @@ Partial Public Module mdlShared
 
     Function AddMetadataInfo(pFeat As ESRI.ArcGIS.Geodatabase.IFeature, ByRef sRpt As String) As Boolean
         Dim pDS As IDataset = pFeat.Class
-        Dim lComID As Int64 = 0
         Dim sMetaProcID As String = ""
         Dim pRow As ESRI.ArcGIS.Geodatabase.IRow
         Dim pCursor As ESRI.ArcGIS.Geodatabase.ICursor
@@ -448,7 +456,7 @@ Partial Public Module mdlShared
             ' No link rows still yields a closing block and returns True, so the report goes on to
             ' the next feature.
             If Table_FeatureToMetadata.RowCount(pQF) = 0 Then
-                sRpt = sRpt & "No metadata records found for ComID: " & lComID & vbCrLf & vbCrLf
+                sRpt = sRpt & "No metadata records found for ComID: " & sPermID & vbCrLf & vbCrLf
                 sRpt = sRpt & "------------------- END METADATA RECORD ------------------------" & vbCrLf & vbCrLf & vbCrLf
                 Return True
             End If

@@ -292,6 +292,8 @@ Namespace ESRI.ArcGIS.Editor
         Public ReadOnly Property SketchGeometryType As ESRI.ArcGIS.Geometry.esriGeometryType
             Get
                 Dim t = If(CurrentLayer IsNot Nothing AndAlso CurrentLayer.FeatureClass IsNot Nothing, CurrentLayer.FeatureClass.ShapeType, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryNull)
+                ' The cut task (EditorCutTask.vb) sketches its cutting line.
+                If IsCutTask Then Return ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
                 If t = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon OrElse t = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then Return t
                 Return ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint
             End Get
@@ -336,6 +338,7 @@ Namespace ESRI.ArcGIS.Editor
         ''' <summary>Raises OnSketchFinished for a sketch with vertices, then clears it.</summary>
         Public Sub FinishSketch() Implements IEditSketch.FinishSketch
             If SketchPoints.Count = 0 Then Return
+            If IsCutTask Then CutSelectedPolygons()
             Fire(OnSketchFinishedEvent)
             ClearSketch()
         End Sub

@@ -10,7 +10,7 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' picked as the Select tool hands them to SelEvents (M3), then deleted (M13), copied (M12), merged (M14) or turned
 ''' into an entire-waterbody area event (M8), in an ArcMap stand-in with an edit session. The picker and the other
 ''' modal windows are answered by ModalAnswers. The jobs that need the geometric network (point and line events,
-''' split, measure, Go X) are not here yet.
+''' split, measure, Go X) are in SketchToolTests.
 ''' </summary>
 Public Class PointEventsTests
 

@@ -10,8 +10,10 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' The sketch tool (clsToolHEMSketcher10) and the Select tool driven through their mouse events, as a user clicks, on a
 ''' copy of the sample workspace (stubs/data) with HEM event classes made by GenerateHemLayers, in an ArcMap stand-in with
 ''' an edit session: point events by a click or from a selected NHD point (M4) and their update (M5), line events on a
-''' single- and a multi-route class (M6) and their update (M7), events downstream (M11), split (M15), measure (M16) and
-''' Go X distance (M17). Modal windows are answered by ModalAnswers; an error box fails the test.
+''' single- and a multi-route class (M6), a whole reach (M6) and their update (M7), events upstream and downstream (M11),
+''' split (M15), measure (M16), Go X distance (M17), Select by Selected (M26), points to flags (M27) and a point event by
+''' the older sketch tool from the Customize menu; rules: the route location candidate options at a junction and a path
+''' cut by barriers. Modal windows are answered by ModalAnswers; an error box fails the test.
 ''' Sample network (flowline OID: reach; flow = digitized direction, M 100 upstream to 0 downstream): 1: ...101 -> 2:
 ''' ...102 -> 3: ...103 -> 6: ...105; 6 runs (-89.508 45.008 M100) (-89.504 45.005 M65.451) (-89.5 45.003 M34.549)
 ''' (-89.496 45 M0).
@@ -312,6 +314,44 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
+    ' ---- M6 whole reach ----
+
+    <Fact>
+    Public Sub M6_AShiftCtrlClickCreatesALineEventOverTheWholeReach()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Create Line Event", "HEMLINE")
+                Using answers As New ModalAnswers()
+                    ' On the upper of the two flowlines of reach 0104.
+                    Click(app, -89.53, 45.0035, 3)
+                    NoError(answers)
+                End Using
+                Assert.Equal({Span("07070003000104", 0, 100)}, LineRows(app))
+                Dim ev = Rows(ClassOf(app, "HEMLINE")).Single()
+                Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(ev, "Permanent_Identifier")))
+                Dim reach As Double = CType(ClassOf(app, "NHDFlowline").GetFeature(4).Shape, ICurve).Length + CType(ClassOf(app, "NHDFlowline").GetFeature(5).Shape, ICurve).Length
+                Assert.Equal(reach, CType(ev.Shape, ICurve).Length, 6)
+            End Sub)
+    End Sub
+
+    ' ---- M11 multiple events upstream ----
+
+    <Fact>
+    Public Sub M11_AClickWithCreateMultipleEventsUpstreamWritesAnEventPerReachAboveIt()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                UseSketch(app, "Create Multiple Events Upstream", "HEMLINE")
+                Dim a As IPoint
+                Using answers As New ModalAnswers()
+                    a = Click(app, -89.502, 45.004)
+                    NoError(answers)
+                End Using
+                ' Flowline 6 from the click up, then every reach above it: 0103, 0102, 0101 and 0104 (two flowlines).
+                Assert.Equal({Span("07070003000101", 0, 100), Span("07070003000102", 0, 100), Span("07070003000103", 0, 100),
+                              Span("07070003000104", 0, 100), Span(REACH6, MeasureAt(app, 6, a), 100)}, LineRows(app))
+            End Sub)
+    End Sub
+
     ' ---- M11 multiple events downstream ----
 
     <Fact>
@@ -414,5 +454,183 @@ Public Class SketchToolTests
                 Assert.Single(app.Map.Elements, Function(el) CType(el, ESRI.ArcGIS.Carto.IElementProperties).Name = "GOX")
             End Sub)
     End Sub
+
+    ' ---- rule: the path between the clicks cannot be found ----
+
+    <Fact>
+    Public Sub M6_NoLineEventIsWrittenWhenBarriersCutThePathBetweenTheClicks()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                ' The NHD points (on flowlines 3 and 7) become barriers.
+                app.MxDocument.SelectedItem = LayerOf(app, "NHDPoint")
+                Using New ModalAnswers(Sub(f)
+                                           f.Controls.OfType(Of RadioButton)().Single(Function(r) r.Text = "Barriers").Checked = True
+                                           ModalAnswers.FindButton(f, "OK").PerformClick()
+                                       End Sub)
+                    ClickCustomize(app, "VELVATEC.EVVALIN.DORDEZO.clsConvPtToFlag")
+                End Using
+                UseSketch(app, "Create Line Event", "HEMLINE")
+                Using answers As New ModalAnswers()
+                    Click(app, -89.531, 45.0258)
+                    Click(app, -89.502, 45.004, 1)
+                    NoError(answers)
+                    Assert.Equal("HEM Event Tool | No Trace Results found. No Event will be created.", answers.Shown.Single())
+                End Using
+                Assert.Empty(Rows(ClassOf(app, "HEMLINE")))
+            End Sub)
+    End Sub
+
+    ' ---- rule: route location candidate options ----
+
+    <Fact>
+    Public Sub M4_AtAJunctionTheCandidateOptionsPickTheReachOrAskForIt()
+        Try
+            Run(Sub(app)
+                    ZoomTo(app, -89.519, 45.017, 0.004)
+                    UseSketch(app, "Create Point Event", "HEMPOINT")
+                    Dim events = ClassOf(app, "HEMPOINT")
+                    ' The junction of flowline 2 (its downstream end, M 0) and flowline 3 (its upstream end, M 100).
+                    Dim lastEvent = Function()
+                                        Dim f = Rows(events).OrderBy(Function(r) r.OID).Last()
+                                        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1:0.00}", Value(f, "ReachCode"), Value(f, "Measure"))
+                                    End Function
+                    Dim clickJunction = Sub(opt As String, mtd As String)
+                                            RouteLocationCandidateOpt = opt
+                                            RouteLocationSuppMtd = mtd
+                                            Click(app, -89.519, 45.017)
+                                        End Sub
+                    Using answers As New ModalAnswers()
+                        clickJunction("SUPPRESS", "TOPOFDOWN")
+                        Assert.Empty(answers.Shown)
+                    End Using
+                    Assert.Equal("07070003000103 100.00", lastEvent())
+                    Using answers As New ModalAnswers()
+                        clickJunction("SUPPRESS", "BOTTOMOFTOP")
+                        Assert.Empty(answers.Shown)
+                    End Using
+                    Assert.Equal("07070003000102 0.00", lastEvent())
+                    ' Junction based keeps the two reach ends and asks which; the second is picked.
+                    Dim nRows As Integer
+                    Using answers As New ModalAnswers(Sub(f)
+                                                          Dim list = f.Controls.OfType(Of ListBox)().Single()
+                                                          nRows = list.Items.Count
+                                                          list.SelectedIndex = 1
+                                                          f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, "OK").PerformClick()))
+                                                      End Sub)
+                        clickJunction("JUNCTION", "")
+                        Assert.StartsWith("Select Route Location |", answers.Shown.Single())
+                    End Using
+                    Assert.Equal(2, nRows)
+                    Assert.Equal("07070003000103 100.00", lastEvent())
+                    ' Explicit keeps every candidate (two ends and two nearest points); Cancel writes nothing.
+                    Using answers As New ModalAnswers(Sub(f)
+                                                          nRows = f.Controls.OfType(Of ListBox)().Single().Items.Count
+                                                          ModalAnswers.FindButton(f, "Cancel").PerformClick()
+                                                      End Sub)
+                        clickJunction("EXPLICIT", "")
+                        Assert.Equal("HEM Tool Error | No candidate found.", answers.Shown.Last())
+                    End Using
+                    Assert.Equal(4, nRows)
+                    Assert.Equal(3, Rows(events).Count)
+                End Sub)
+        Finally
+            ' Back to the options file's values on the next read.
+            RouteLocationCandidateOpt = ""
+            RouteLocationSuppMtd = ""
+        End Try
+    End Sub
+
+    ' ---- M26 select by selected ----
+
+    <Fact>
+    Public Sub M26_SelectBySelectedHandsTheSelectedEventToTheSketchToolForUpdate()
+        Run(Sub(app)
+                ZoomTo(app, -89.504, 45.005, 0.004)
+                UseSketch(app, "Create Point Event", "HEMPOINT")
+                Using New ModalAnswers()
+                    Click(app, -89.506, 45.0065)
+                    Click(app, -89.5025, 45.0042)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMPOINT")).OrderBy(Function(f) f.OID).First()
+                Dim sID As String = CStr(Value(ev, "Permanent_Identifier"))
+                ' The task is chosen, the first event is selected by other means, then Select by Selected is clicked.
+                UseTool(app, "HEM_Event_Select", "Update Point Event", "HEMPOINT")
+                CType(LayerOf(app, "HEMPOINT"), ESRI.ArcGIS.Carto.IFeatureSelection).SelectFeatures(New QueryFilter With {.WhereClause = "OBJECTID = " & ev.OID}, ESRI.ArcGIS.Carto.esriSelectionResultEnum.esriSelectionResultNew, False)
+                Candidate_EventSelect = Nothing
+                Dim p As IPoint
+                Using answers As New ModalAnswers()
+                    Dim cmd = app.CommandBars.Find("VELVATEC.EVVALIN.DORDEZO.clsCmdSelectbySelection")
+                    Assert.True(cmd.Command.Enabled)
+                    cmd.Execute()
+                    Assert.Equal(sID, Candidate_EventSelect.ID)
+                    Assert.Equal("HEM_Event_Sketch_Tool_10", app.CurrentTool.Command.Name)
+                    p = Click(app, -89.501, 45.0035)
+                    NoError(answers)
+                End Using
+                ev = Rows(ClassOf(app, "HEMPOINT")).Single(Function(f) CStr(Value(f, "Permanent_Identifier")) = sID)
+                Assert.Equal(MeasureAt(app, 6, p), CDbl(Value(ev, "Measure")), 3)
+                Assert.Equal(2, Rows(ClassOf(app, "HEMPOINT")).Count)
+            End Sub)
+    End Sub
+
+    ' ---- M27 points to flags ----
+
+    <Fact>
+    Public Sub M27_ThePointsOfTheLayerChosenInTheTOCBecomeFlagsOnTheirFlowlines()
+        Run(Sub(app)
+                app.Map.ZoomToFullExtent()
+                app.MxDocument.SelectedItem = LayerOf(app, "NHDPoint")
+                Dim una = CType(app.FindExtensionByName("Utility Network Analyst"), ESRI.ArcGIS.EditorExt.UtilityNetworkAnalysisExt)
+                una.ClearFlags()
+                Using answers As New ModalAnswers(ModalAnswers.Click("OK"))
+                    ClickCustomize(app, "VELVATEC.EVVALIN.DORDEZO.clsConvPtToFlag")
+                    Assert.Equal({"HEM: Flags or Barriers | "}, answers.Shown)
+                End Using
+                ' NHD point 1 lies by flowline 3, point 2 by flowline 7.
+                Assert.Equal({3, 7}, Enumerable.Range(0, una.EdgeFlagCount).Select(Function(i) CType(una.EdgeFlag(i), ESRI.ArcGIS.NetworkAnalysis.IFlagDisplay).FID).OrderBy(Function(n) n).ToArray())
+                ' Cancel adds nothing.
+                Using answers As New ModalAnswers()
+                    ClickCustomize(app, "VELVATEC.EVVALIN.DORDEZO.clsConvPtToFlag")
+                    Assert.Single(answers.Shown)
+                End Using
+                Assert.Equal(2, una.EdgeFlagCount)
+            End Sub)
+    End Sub
+
+    ' ---- the older sketch tool ----
+
+    <Fact>
+    Public Sub OlderSketchToolFromCustomizeCreatesAPointEventAtTheClick()
+        Run(Sub(app)
+                ZoomTo(app, -89.506, 45.0065, 0.002)
+                Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), "Create Point Event")
+                Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), "HEMPOINT")
+                Dim p As IPoint
+                Using answers As New ModalAnswers()
+                    ClickCustomize(app, "VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher")
+                    Assert.Equal("HEM_Event_Sketch_Tool", app.CurrentTool.Command.Name)
+                    p = Click(app, -89.506, 45.0065)
+                    NoError(answers)
+                End Using
+                Dim ev = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Assert.Equal(REACH6, CStr(Value(ev, "ReachCode")))
+                Assert.Equal(MeasureAt(app, 6, p), CDbl(Value(ev, "Measure")), 3)
+            End Sub)
+    End Sub
+
+    ''' <summary>Clicks a command of the Customize menu, where the commands that sit on no toolbar are.</summary>
+    Private Shared Sub ClickCustomize(ByVal app As ArcMapApplication, ByVal progId As String)
+        Dim menu = app.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = "Customize")
+        menu.ShowDropDown()
+        Dim item = menu.DropDownItems.OfType(Of ToolStripItem)().Single(Function(i) i.ToolTipText = progId)
+        Assert.True(item.Enabled)
+        item.PerformClick()
+        menu.HideDropDown()
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function LayerOf(ByVal app As ArcMapApplication, ByVal name As String) As ESRI.ArcGIS.Carto.FeatureLayer
+        Return app.Map.LayerList.OfType(Of ESRI.ArcGIS.Carto.FeatureLayer)().Single(Function(l) l.Name = name)
+    End Function
 
 End Class

@@ -157,6 +157,13 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Dim t As Table = Table.Load(Me, name, file)
                 If t IsNot Nothing Then _tables(name) = t
             Next
+            ' dBASE tables (stubs/Geodatabase/DbfTable.vb), as a shapefile workspace lists them
+            For Each file As String In Directory.GetFiles(Folder, "*.dbf")
+                Dim name As String = System.IO.Path.GetFileNameWithoutExtension(file)
+                If _tables.ContainsKey(name) Then Continue For
+                Dim t As Table = Table.LoadDbf(Me, name, file)
+                If t IsNot Nothing Then _tables(name) = t
+            Next
         End Sub
 
         Friend Function FileOf(ByVal name As String) As String

@@ -39,8 +39,11 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        ''' <summary>Coordinates stay as they are; only the spatial reference is taken over.</summary>
+        ''' <summary>Coordinates stay as they are, but for geographic ones projected into the azimuthal equidistant
+        ''' system of GetMeterPrj; the spatial reference is taken over.</summary>
         Public Overridable Sub Project(ByVal newReferenceSystem As ISpatialReference) Implements IGeometry.Project
+            Dim pcs As ProjectedCoordinateSystem = TryCast(newReferenceSystem, ProjectedCoordinateSystem)
+            If pcs IsNot Nothing AndAlso Not TypeOf SpatialReference Is IProjectedCoordinateSystem Then pcs.Forward(Me)
             SpatialReference = newReferenceSystem
         End Sub
 

@@ -328,6 +328,10 @@ Namespace StandIn.Hosts
                 n.Checked = True
             Next
             root.Expand()
+            ' As ArcMap's List By Source: a node per workspace of the layers, selectable as IMxDocument.SelectedItem.
+            For Each ws In _map.LayerList.OfType(Of ESRI.ArcGIS.Carto.FeatureLayer)().Where(Function(l) l.FeatureClass IsNot Nothing).Select(Function(l) CType(l.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset).Workspace).Distinct()
+                _toc.Nodes.Add(ws.PathName).Tag = ws
+            Next
             _toc.EndUpdate()
             _fillingToc = False
         End Sub
