@@ -184,7 +184,7 @@ Public Class AreaEventsTests
         Assert.False(answers.Shown.Any(Function(s) s.Contains("Error")), String.Join(Environment.NewLine, answers.Shown))
     End Sub
 
-    ''' <summary>An answer for frmValidateArea: click the button after checking the form shows the event.</summary>
+    ''' <summary>An answer for frmValidateArea: click this button of it.</summary>
     Private Shared Function Validate(ByVal button As String) As Action(Of Form)
         Return Sub(f)
                    Assert.IsType(Of frmValidateArea)(f)
