@@ -150,8 +150,8 @@ Public Class frmGetSrcFeatIDTab
             SrcFeatIDCancel = False
             CalcSrcFeatID = True
             SrcFeatIdIsSet = True
-            ' Hide ends ShowDialog; the choice lives in the shared settings.
-            Me.Hide()
+            ' The result ends ShowDialog; the choice lives in the shared settings.
+            Me.DialogResult = DialogResult.OK
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
         End Try
@@ -162,7 +162,7 @@ Public Class frmGetSrcFeatIDTab
         CalcSrcFeatID = False
         SrcFeatIdIsSet = False
         SrcFeatIDCancel = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub frmGetSrcFeatIDTab_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing

@@ -70,15 +70,15 @@ Public Class frmLinkFields
         ToLinkField = CStr(cboToField.SelectedItem)
         LinkFieldCancelled = False
         StopImport = False
-        ' Hide ends ShowDialog and keeps the form, so the caller can still read the choice.
-        Me.Hide()
+        ' The result ends ShowDialog and keeps the form, so the caller can still read the choice.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdNoLink_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNoLink.Click
         FromLinkField = ""
         ToLinkField = ""
         LinkFieldCancelled = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub cmdStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStop.Click
@@ -86,7 +86,7 @@ Public Class frmLinkFields
         ToLinkField = ""
         LinkFieldCancelled = True
         StopImport = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class

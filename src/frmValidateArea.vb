@@ -62,8 +62,8 @@ Public Class frmValidateArea
 
     Private Sub cmdKeep_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdKeep.Click
         SuccessfulValidation = True
-        ' Hide ends ShowDialog and keeps the form, so the caller can still read the result.
-        Me.Hide()
+        ' The result ends ShowDialog and keeps the form, so the caller can still read the result.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClip.Click
@@ -78,12 +78,12 @@ Public Class frmValidateArea
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
         End Try
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         SuccessfulValidation = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class
