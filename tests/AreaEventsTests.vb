@@ -98,7 +98,11 @@ Public Class AreaEventsTests
             Using New ModalAnswers()
                 app.Editor.StartEditing()
             End Using
-            app.Editor.CurrentLayer = app.Map.LayerList.OfType(Of ESRI.ArcGIS.Carto.FeatureLayer)().Single(Function(l) l.Name = "AreaEvt")
+            ' The user picks the area class in the Editor toolbar's Target list.
+            Dim target = EditorList(app, "Target")
+            target.ComboBox.DroppedDown = True
+            target.SelectedItem = "AreaEvt"
+            target.ComboBox.DroppedDown = False
             app.Map.Extent = New Envelope With {.XMin = -20, .XMax = 320, .YMin = -20, .YMax = 320}
             mdlShared.ValidateAreaEvents = True
             mdlShared.AllowNullBlankReach = False
@@ -111,6 +115,10 @@ Public Class AreaEventsTests
             End Using
         End Try
     End Sub
+
+    Private Shared Function EditorList(ByVal app As ArcMapApplication, ByVal name As String) As ToolStripComboBox
+        Return app.Toolbars.First().Items.OfType(Of ToolStripComboBox)().Single(Function(c) c.ToolTipText = name)
+    End Function
 
     Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
         If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
@@ -290,7 +298,7 @@ Public Class AreaEventsTests
     Public Sub M15_AnAreaEventCutByASketchedLineBecomesTwoEventsWithNewIdentifiers()
         Run(Sub(app)
                 ' The user picks the editor's cut task for the sketch.
-                app.Editor.CurrentTaskName = ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask
+                EditorList(app, "Task").SelectedItem = ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask
                 Using answers As New ModalAnswers(ModalAnswers.Click("Yes"), ModalAnswers.Click("OK"))
                     UseSelect(app, "Split Event")
                     Click(app, 20, 20)
@@ -309,7 +317,7 @@ Public Class AreaEventsTests
     <Fact>
     Public Sub ARejectedSplitIsUndone()
         Run(Sub(app)
-                app.Editor.CurrentTaskName = ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask
+                EditorList(app, "Task").SelectedItem = ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask
                 Using answers As New ModalAnswers(ModalAnswers.Click("No"))
                     UseSelect(app, "Split Event")
                     Click(app, 20, 20)

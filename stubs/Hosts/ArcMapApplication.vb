@@ -6,7 +6,7 @@
 '   app.LoadAddIn(GetType(SomeAddInClass).Assembly)   ' learns the component categories, starts the editor extensions
 '   app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEM")
 '   System.Windows.Forms.Application.Run(app)     ' or app.Show()
-' The window: a menu (File, View, Editor, Customize), the Editor toolbar (Start Editing, Save Edits, Stop Editing),
+' The window: a menu (File, View, Editor, Customize), the Editor toolbar (Start Editing, Save Edits, Stop Editing, Task, Target),
 ' the add-in toolbars, the table of contents on the left (its selected node is IMxDocument.SelectedItem), the map
 ' panel, and the status bar (IApplication.StatusBar, pane 0), where errors of commands, tools and editor event
 ' handlers are shown instead of error boxes.
@@ -44,6 +44,8 @@ Namespace StandIn.Hosts
         Private ReadOnly _startEditing As New ToolStripButton("Start Editing")
         Private ReadOnly _saveEdits As New ToolStripButton("Save Edits")
         Private ReadOnly _stopEditing As New ToolStripButton("Stop Editing")
+        Private ReadOnly _task As New ToolStripComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .ToolTipText = "Task"}
+        Private ReadOnly _target As New ToolStripComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .ToolTipText = "Target"}
         Private _currentTool As ICommandItem
         Private _fillingToc As Boolean
 
@@ -88,7 +90,18 @@ Namespace StandIn.Hosts
             AddHandler _startEditing.Click, Sub() Guarded(AddressOf StartEditingNow)
             AddHandler _saveEdits.Click, Sub() Guarded(AddressOf _editor.SaveEdits)
             AddHandler _stopEditing.Click, Sub() Guarded(AddressOf StopEditingNow)
-            _editorBar.Items.AddRange({_startEditing, _saveEdits, _stopEditing})
+            ' The editor's Task and Target lists: the sketch's task and the layer new features go into.
+            _task.Items.AddRange({_editor.CurrentTaskName, ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask})
+            _task.SelectedIndex = 0
+            AddHandler _task.SelectedIndexChanged, Sub() _editor.CurrentTaskName = CStr(_task.SelectedItem)
+            AddHandler _target.DropDown, Sub()
+                                             _target.Items.Clear()
+                                             _target.Items.AddRange(_map.LayerList.OfType(Of ESRI.ArcGIS.Carto.IFeatureLayer)().Where(Function(l) _editor.IsEditable(l)).Select(Function(l) l.Name).ToArray())
+                                         End Sub
+            AddHandler _target.SelectedIndexChanged, Sub()
+                                                         If _target.SelectedIndex >= 0 Then _editor.CurrentLayer = _map.LayerList.OfType(Of ESRI.ArcGIS.Carto.IFeatureLayer)().First(Function(l) l.Name = CStr(_target.SelectedItem))
+                                                     End Sub
+            _editorBar.Items.AddRange({_startEditing, _saveEdits, _stopEditing, New ToolStripLabel("Task:"), _task, New ToolStripLabel("Target:"), _target})
             AddToolStrip(_editorBar)
 
             Dim statusStrip As New StatusStrip
