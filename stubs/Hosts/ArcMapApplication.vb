@@ -361,6 +361,9 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
             _timer.Stop()
             _bars.ReleaseControls()
+            ' Disposed here: Mono's finaliser of a combo on a bar would reach the closed display.
+            _task.Dispose()
+            _target.Dispose()
             MyBase.OnFormClosed(e)
         End Sub
 
