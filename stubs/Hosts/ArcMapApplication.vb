@@ -93,6 +93,9 @@ Namespace StandIn.Hosts
             ' The editor's Task and Target lists: the sketch's task and the layer new features go into.
             _task.Items.AddRange({_editor.CurrentTaskName, ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask})
             _task.SelectedIndex = 0
+            ' Mono's finaliser of a combo on a bar would reach the closed display: they are disposed on close instead.
+            GC.SuppressFinalize(_task)
+            GC.SuppressFinalize(_target)
             AddHandler _task.SelectedIndexChanged, Sub() _editor.CurrentTaskName = CStr(_task.SelectedItem)
             AddHandler _target.DropDown, Sub()
                                              _target.Items.Clear()
@@ -361,7 +364,6 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
             _timer.Stop()
             _bars.ReleaseControls()
-            ' Disposed here: Mono's finaliser of a combo on a bar would reach the closed display.
             _task.Dispose()
             _target.Dispose()
             MyBase.OnFormClosed(e)

@@ -426,6 +426,8 @@ Namespace StandIn.Hosts
 
         Public Sub New(ByVal c As Control, ByVal toolControl As IToolControl)
             MyBase.New(c)
+            ' Mono's finaliser of a control host would dispose the tool control, which outlives the bar.
+            GC.SuppressFinalize(Me)
             _toolControl = toolControl
             AddHandler c.Enter, AddressOf OnControlEnter
         End Sub
