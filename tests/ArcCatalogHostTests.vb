@@ -51,10 +51,6 @@ Public Class ArcCatalogHostTests
         Return app
     End Function
 
-    Private Shared Function ItemsOf(ByVal items As ToolStripItemCollection) As List(Of CommandItem)
-        Return items.Cast(Of ToolStripItem)().Where(Function(v) TypeOf v.Tag Is CommandItem).Select(Function(v) CType(v.Tag, CommandItem)).ToList()
-    End Function
-
     <Fact>
     Public Sub EveryCatalogToolbarItemIsMadeFromItsProgId()
         Dim app = StartHost(MakeFolder())

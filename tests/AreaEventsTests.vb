@@ -53,15 +53,6 @@ Public Class AreaEventsTests
         Return fw.CreateFeatureClass(name, fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
     End Function
 
-    Private Shared Sub AddFeature(ByVal fc As IFeatureClass, ByVal wkt As String, ParamArray values As Object())
-        Dim f = fc.CreateFeature()
-        f.Shape = GeometryConvert.FromWkt(wkt)
-        For i As Integer = 0 To values.Length - 1 Step 2
-            f.Value(f.Fields.FindField(CStr(values(i)))) = values(i + 1)
-        Next
-        f.Store()
-    End Sub
-
     Private Shared Function MakeWorkspace() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "areaevents_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
@@ -120,11 +111,6 @@ Public Class AreaEventsTests
         Return app.Toolbars.First().Items.OfType(Of ToolStripComboBox)().Single(Function(c) c.ToolTipText = name)
     End Function
 
-    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
-        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
-        cbo.SelectedItem = text
-    End Sub
-
     ''' <summary>Chooses task and target in the toolbar's combos and makes the Select tool current as its button does.</summary>
     Private Shared Sub UseSelect(ByVal app As ArcMapApplication, ByVal task As String)
         Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task)
@@ -157,22 +143,6 @@ Public Class AreaEventsTests
         Application.DoEvents()
     End Sub
 
-    Private Shared Function Rows(ByVal app As ArcMapApplication, ByVal name As String) As List(Of IFeature)
-        Dim fc = CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
-        Dim result As New List(Of IFeature)
-        Dim cursor = fc.Search(Nothing, False)
-        Dim f = cursor.NextFeature()
-        Do Until f Is Nothing
-            result.Add(f)
-            f = cursor.NextFeature()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
-        Return f.Value(f.Fields.FindField(name))
-    End Function
-
     Private Shared Function Area(ByVal f As IFeature) As Double
         Return CType(f.Shape, IArea).Area
     End Function
@@ -184,7 +154,7 @@ Public Class AreaEventsTests
 
     ''' <summary>The area events other than {A1}.</summary>
     Private Shared Function NewEvents(ByVal app As ArcMapApplication) As List(Of IFeature)
-        Return Rows(app, "AreaEvt").Where(Function(f) CStr(Value(f, "Permanent_Identifier")) <> "{A1}").ToList()
+        Return Rows(ClassOf(app, "AreaEvt")).Where(Function(f) CStr(Value(f, "Permanent_Identifier")) <> "{A1}").ToList()
     End Function
 
     ''' <summary>No error box among the modal windows seen.</summary>
@@ -283,7 +253,7 @@ Public Class AreaEventsTests
                     End If
                     NoError(answers)
                 End Using
-                Dim ev = Rows(app, "AreaEvt").Single()
+                Dim ev = Rows(ClassOf(app, "AreaEvt")).Single()
                 Assert.Equal("{A1}", CStr(Value(ev, "Permanent_Identifier")))
                 Assert.Equal(If(changeWaterbody, R2, R1), CStr(Value(ev, "ReachCode")))
                 Assert.Equal(New Date(2012, 3, If(changeWaterbody, 2, 1)), CDate(Value(ev, "ReachSMDate")))
@@ -306,7 +276,7 @@ Public Class AreaEventsTests
                     NoError(answers)
                     Assert.StartsWith("HEM: Split Event |", answers.Shown.Last())
                 End Using
-                Dim pieces = Rows(app, "AreaEvt")
+                Dim pieces = Rows(ClassOf(app, "AreaEvt"))
                 Assert.Equal(2, pieces.Count)
                 Assert.All(pieces, Sub(f) AssertArea(800.0, Area(f)))
                 Assert.Equal(2, pieces.Select(Function(f) CStr(Value(f, "Permanent_Identifier"))).Where(Function(s) s <> "{A1}").Distinct().Count())
@@ -325,7 +295,7 @@ Public Class AreaEventsTests
                     NoError(answers)
                     Assert.StartsWith("HEM: Split Event | Accept these split geometries?", answers.Shown.Single())
                 End Using
-                Dim ev = Rows(app, "AreaEvt").Single()
+                Dim ev = Rows(ClassOf(app, "AreaEvt")).Single()
                 Assert.Equal("{A1}", CStr(Value(ev, "Permanent_Identifier")))
                 Assert.Equal(1600.0, Area(ev), 6)
             End Sub)

@@ -70,10 +70,6 @@ Public Class ContinuousQCTests
 
     ' ---- answers to the job's windows ----
 
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Control, ByVal name As String) As T
-        Return CType(f.Controls.Find(name, True).Single(), T)
-    End Function
-
     ''' <summary>frmSelEventTabs: ticks every class offered and returns them.</summary>
     Private Shared Function TickAll(ByVal offered As List(Of String)) As Action(Of Form)
         Return Sub(f)
@@ -104,11 +100,6 @@ Public Class ContinuousQCTests
                    f.DialogResult = DialogResult.OK
                End Sub
     End Function
-
-    ''' <summary>No error box among the windows seen.</summary>
-    Private Shared Sub NoError(ByVal answers As ModalAnswers)
-        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
-    End Sub
 
     ' ---- the output ----
 
@@ -255,11 +246,6 @@ Public Class ContinuousQCTests
         tool.OnMouseDown(1, iShift, sx, sy)
         tool.OnMouseUp(1, iShift, sx, sy)
         Application.DoEvents()
-    End Sub
-
-    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
-        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
-        cbo.SelectedItem = text
     End Sub
 
     ''' <summary>mdlShared.Dialog_RepairCont (Friend), which the event code calls.</summary>

@@ -12,19 +12,9 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' </summary>
 Public Class EditSessionTests
 
-    Private Shared Function CopyOfSampleData() As String
-        Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "data")
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "editsession_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        For Each f In Directory.GetFiles(source, "*.xml")
-            File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
-        Next
-        Return folder
-    End Function
-
     ''' <summary>ArcMap on the workspace after NHD to HEM, with the extension and toolbar loaded and editing started.</summary>
     Private Shared Function StartEditing(Optional ByVal prepare As Action(Of IFeatureWorkspace) = Nothing) As ArcMapApplication
-        Dim folder As String = CopyOfSampleData()
+        Dim folder As String = SampleCopy("editsession_")
         ' A fresh process: no host has set the extension's application yet.
         mdlShared.Application = Nothing
         Dim app As New ArcMapApplication()

@@ -13,16 +13,6 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' </summary>
 Public Class EventTableManagerTests
 
-    Private Shared Function CopyOfSampleData() As String
-        Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "data")
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "eventtables_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        For Each f In Directory.GetFiles(source, "*.xml")
-            File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
-        Next
-        Return folder
-    End Function
-
     ' What the start program does, without Application.Run; the workspace is selected.
     Private Shared Function StartHost(ByVal folder As String) As ArcCatalogApplication
         Dim app As New ArcCatalogApplication()
@@ -49,10 +39,6 @@ Public Class EventTableManagerTests
         item.Command.OnClick()
         Application.DoEvents()
     End Sub
-
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
-        Return CType(f.Controls.Find(name, True).Single(), T)
-    End Function
 
     Private Shared Sub ClickMenu(ByVal f As Form, ByVal name As String)
         Dim menu = f.Controls.OfType(Of MenuStrip)().Single()
@@ -98,7 +84,7 @@ Public Class EventTableManagerTests
 
     <Fact>
     Public Sub TheManagerAddsListsAndDeletesEventClasses()
-        Dim app = StartHost(CopyOfSampleData())
+        Dim app = StartHost(SampleCopy("eventtables_"))
         Try
             Dim ws = Workspace(app)
             Dim ws2 = CType(ws, IWorkspace2)
@@ -192,7 +178,7 @@ Public Class EventTableManagerTests
 
     <Fact>
     Public Sub UpdateToGuidAddsAndFillsPermanentIdentifier()
-        Dim folder = CopyOfSampleData()
+        Dim folder = SampleCopy("eventtables_")
         Dim ws = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass().OpenFromFile(folder, 0)
         Dim app = StartHost(folder)
         Try

@@ -16,18 +16,11 @@ Public Class GeodatabaseTests
         Return CType(name.Open(), IWorkspace)
     End Function
 
-    Private Shared Function MakeField(ByVal name As String, ByVal type As esriFieldType) As IField
-        Dim f As IFieldEdit = New Field()
-        f.Name_2 = name
-        f.Type_2 = type
-        Return f
-    End Function
-
     Private Shared Function Events(ByVal ws As IWorkspace) As ITable
         Dim fields As IFieldsEdit = New Fields()
-        fields.AddField(MakeField("ObjectID", esriFieldType.esriFieldTypeOID))
-        fields.AddField(MakeField("ReachCode", esriFieldType.esriFieldTypeString))
-        fields.AddField(MakeField("Measure", esriFieldType.esriFieldTypeDouble))
+        fields.AddField(NewField("ObjectID", esriFieldType.esriFieldTypeOID))
+        fields.AddField(NewField("ReachCode", esriFieldType.esriFieldTypeString))
+        fields.AddField(NewField("Measure", esriFieldType.esriFieldTypeDouble))
         Return CType(ws, IFeatureWorkspace).CreateTable("Events", fields, Nothing, Nothing, "")
     End Function
 
@@ -119,9 +112,9 @@ Public Class GeodatabaseTests
         shape.Type_2 = esriFieldType.esriFieldTypeGeometry
         shape.GeometryDef_2 = def
         Dim fields As IFieldsEdit = New Fields()
-        fields.AddField(MakeField("OBJECTID", esriFieldType.esriFieldTypeOID))
+        fields.AddField(NewField("OBJECTID", esriFieldType.esriFieldTypeOID))
         fields.AddField(shape)
-        fields.AddField(MakeField("ReachCode", esriFieldType.esriFieldTypeString))
+        fields.AddField(NewField("ReachCode", esriFieldType.esriFieldTypeString))
         Dim fc As IFeatureClass = CType(ws, IFeatureWorkspace).CreateFeatureClass("Flowline", fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
         Dim f As IFeature = fc.CreateFeature()
         f.Shape = GeometryConvert.FromWkt("LINESTRING M (0 0 0, 3 4 5)")

@@ -23,19 +23,6 @@ Public Class ImportTests
 
     ' ---- the workspace and the host ----
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "import_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
     ''' <summary>A source feature class in the workspace; extra fields "Name:S", "Name:D" or "Name:I".</summary>
     Private Shared Function SourceClass(ByVal ws As IWorkspace, ByVal name As String, ByVal shapeType As esriGeometryType, ParamArray extra As String()) As IFeatureClass
         Dim fw = CType(ws, IFeatureWorkspace)
@@ -74,7 +61,7 @@ Public Class ImportTests
     ''' <summary>The host on a sample copy with the event classes HEMLINE, HEMLINEM (multi-route), HEMPOINT and HEMAREA
     ''' and the source classes that prepare makes (added as layers), editing.</summary>
     Private Shared Sub Run(ByVal prepare As Action(Of IWorkspace), ByVal test As Action(Of ArcMapApplication), ParamArray startAnswers As Action(Of Form)())
-        Dim folder As String = SampleCopy()
+        Dim folder As String = SampleCopy("import_")
         Dim app As New ArcMapApplication()
         Try
             Dim ws = app.OpenWorkspace(folder)
@@ -169,22 +156,6 @@ Public Class ImportTests
                End Sub
     End Function
 
-    Private Shared Function Rows(ByVal app As ArcMapApplication, ByVal name As String) As List(Of IRow)
-        Dim t = CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenTable(name)
-        Dim result As New List(Of IRow)
-        Dim cursor = t.Search(Nothing, False)
-        Dim r = cursor.NextRow()
-        Do Until r Is Nothing
-            result.Add(r)
-            r = cursor.NextRow()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Value(ByVal r As IRow, ByVal name As String) As Object
-        Return r.Value(r.Fields.FindField(name))
-    End Function
-
     ''' <summary>An answer for frmGetSrcFeatIDTab: the source kind ("Text file", "dBASE table" or "No file"), the file
     ''' and the dBASE field, then OK.</summary>
     Private Shared Function SrcSetup(ByVal kind As String, Optional ByVal file As String = Nothing, Optional ByVal field As String = Nothing) As Action(Of Form)
@@ -217,11 +188,6 @@ Public Class ImportTests
     Private Shared Function ToggleItem(ByVal app As ArcMapApplication) As ESRI.ArcGIS.Framework.ICommandItem
         Return app.CommandBars.Find(NS & "clsCmdSetSrcFeatID")
     End Function
-
-    ''' <summary>No error box among the modal windows seen.</summary>
-    Private Shared Sub NoError(ByVal answers As ModalAnswers)
-        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
-    End Sub
 
     ' ---- M21 import selected flowlines ----
 

@@ -22,26 +22,6 @@ Public Class ImportToEventsTests
 
     ' ---- the workspace and the host ----
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "importtoevents_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
-    Private Shared Function NewField(ByVal name As String, ByVal type As esriFieldType) As IFieldEdit
-        Dim f As IFieldEdit = New Field()
-        f.Name_2 = name
-        f.Type_2 = type
-        Return f
-    End Function
-
     Private Shared Function SourceClass(ByVal fw As IFeatureWorkspace, ByVal name As String, ByVal shapeType As esriGeometryType, ByVal sr As ISpatialReference) As IFeatureClass
         Dim fields As IFieldsEdit = New Fields()
         fields.AddField(NewField("OBJECTID", esriFieldType.esriFieldTypeOID))
@@ -76,7 +56,7 @@ Public Class ImportToEventsTests
     ''' editing.</summary>
     Private Shared Function StartHost(ByVal points As String(), ByVal lines As String(), ByVal areas As String()) As ArcMapApplication
         Dim app As New ArcMapApplication()
-        Dim ws = app.OpenWorkspace(SampleCopy())
+        Dim ws = app.OpenWorkspace(SampleCopy("importtoevents_"))
         app.LoadAddIn(GetType(clsEditEvents).Assembly)
         Dim fw = CType(ws, IFeatureWorkspace)
         Dim flowlines = fw.OpenFeatureClass("NHDFlowline")
@@ -158,22 +138,6 @@ Public Class ImportToEventsTests
                End Sub
     End Function
 
-    Private Shared Function Rows(ByVal app As ArcMapApplication, ByVal name As String) As List(Of IFeature)
-        Dim fc = CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
-        Dim result As New List(Of IFeature)
-        Dim cursor = fc.Search(Nothing, False)
-        Dim f = cursor.NextFeature()
-        Do Until f Is Nothing
-            result.Add(f)
-            f = cursor.NextFeature()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
-        Return f.Value(f.Fields.FindField(name))
-    End Function
-
     Private Shared Function Span(ByVal f As IFeature) As String
         Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1:0.00}-{2:0.00}", Value(f, "ReachCode"), Value(f, "FMeasure"), Value(f, "TMeasure"))
     End Function
@@ -190,7 +154,7 @@ Public Class ImportToEventsTests
             Sub(app, form)
                 Dim shown = Import(form, "SrcPoints", "HEMPOINT")
                 Assert.Equal({"HEM: Link Fields | "}, shown.ToArray())
-                Dim points = Rows(app, "HEMPOINT").OrderBy(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToList()
+                Dim points = Rows(ClassOf(app, "HEMPOINT")).OrderBy(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToList()
                 Assert.Equal({"07070003000103 16.52", "07070003000105 50.00"},
                              points.Select(Function(f) String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1:0.00}", Value(f, "ReachCode"), Value(f, "Measure"))).ToArray())
                 For i As Integer = 0 To 1
@@ -209,7 +173,7 @@ Public Class ImportToEventsTests
 
                 shown = Import(form, "SrcLines", "HEMLINE")
                 Assert.Equal({"HEM: Link Fields | "}, shown.ToArray())
-                Dim lines = Rows(app, "HEMLINE").OrderBy(Function(f) Span(f)).ToList()
+                Dim lines = Rows(ClassOf(app, "HEMLINE")).OrderBy(Function(f) Span(f)).ToList()
                 ' Flowline 3 from the start down to its end, flowline 6 from its start down to the end.
                 Assert.Equal({"07070003000103 0.00-16.52", "07070003000105 50.00-100.00"}, lines.Select(Function(f) Span(f)).ToArray())
                 For Each l In lines
@@ -235,7 +199,7 @@ Public Class ImportToEventsTests
             Sub(app, form)
                 Dim shown = Import(form, "SrcPoints", "HEMPOINT")
                 Assert.Equal({"HEM: Link Fields | "}, shown.ToArray())
-                Assert.Equal({"2"}, Rows(app, "HEMPOINT").Select(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToArray())
+                Assert.Equal({"2"}, Rows(ClassOf(app, "HEMPOINT")).Select(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToArray())
                 Dim report = form.Controls("txtResults").Text
                 Assert.Contains("Successfully imported: 1 (1 event(s))", report)
                 Assert.Contains("Failed to import: 1", report)
@@ -243,7 +207,7 @@ Public Class ImportToEventsTests
 
                 shown = Import(form, "SrcLines", "HEMLINE")
                 Assert.Equal({"HEM: Link Fields | "}, shown.ToArray())
-                Assert.Equal({"1", "1"}, Rows(app, "HEMLINE").Select(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToArray())
+                Assert.Equal({"1", "1"}, Rows(ClassOf(app, "HEMLINE")).Select(Function(f) CStr(Value(f, "HEMLINKFIELD"))).ToArray())
                 Assert.Contains("From OID: 2  No flowline location at its end", form.Controls("txtResults").Text)
             End Sub)
     End Sub
@@ -261,7 +225,7 @@ Public Class ImportToEventsTests
             {"POLYGON ((-89.507 45.02, -89.501 45.02, -89.501 45.0245, -89.507 45.0245, -89.507 45.02))"},
             Sub(app, form)
                 Import(form, "SrcLines", "HEMLINE")
-                Dim lines = Rows(app, "HEMLINE")
+                Dim lines = Rows(ClassOf(app, "HEMLINE"))
                 Assert.Equal(2, lines.Count)
                 Dim eventLength = Dist(PS(0), PS(1), -89.508, 45.008) + Dist(-89.508, 45.008, -89.504, 45.005) + Dist(-89.504, 45.005, PE(0), PE(1))
                 Dim sourceLength = Dist(PS(0), PS(1), -89.508, 45.008) + Dist(-89.508, 45.008, v(0), v(1)) + Dist(v(0), v(1), -89.504, 45.005) + Dist(-89.504, 45.005, PE(0), PE(1))
@@ -272,7 +236,7 @@ Public Class ImportToEventsTests
                 Next
 
                 Import(form, "SrcAreas", "HEMAREA")
-                Dim area = Rows(app, "HEMAREA").Single()
+                Dim area = Rows(ClassOf(app, "HEMAREA")).Single()
                 Assert.Equal("07070003004502", CStr(Value(area, "ReachCode")))
                 Dim pondArea As Double = 0
                 For i As Integer = 0 To pond.Length - 1 Step 2
@@ -284,7 +248,7 @@ Public Class ImportToEventsTests
                 Assert.Equal(1, CInt(Value(area, "HEMCAC")))
 
                 Import(form, "SrcPoints", "HEMPOINT", Link("SiteName", "HEMLINKFIELD"))
-                Dim p = Rows(app, "HEMPOINT").Single()
+                Dim p = Rows(ClassOf(app, "HEMPOINT")).Single()
                 Assert.Equal("P1", CStr(Value(p, "HEMLINKFIELD")))
                 Assert.Equal(d, CDbl(Value(p, "HEMDIST1")), 6)
                 Assert.Equal(d, CDbl(Value(p, "HEMMAXDIST")), 6)

@@ -129,10 +129,6 @@ Public Class MetadataTests
         Return Application.OpenForms.OfType(Of T)().Single(Function(f) f.Visible)
     End Function
 
-    Private Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return CType(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
     Private Shared Sub Click(ByVal parent As Control, ByVal name As String)
         Ctl(Of Button)(parent, name).PerformClick()
         Application.DoEvents()
@@ -143,17 +139,6 @@ Public Class MetadataTests
         g.ClearSelection()
         g.Rows(index).Selected = True
     End Sub
-
-    Private Shared Function Rows(ByVal app As ArcMapApplication, ByVal table As String) As List(Of IRow)
-        Dim result As New List(Of IRow)
-        Dim c = CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenTable(table).Search(Nothing, False)
-        Dim r = c.NextRow()
-        Do Until r Is Nothing
-            result.Add(r)
-            r = c.NextRow()
-        Loop
-        Return result
-    End Function
 
     Private Shared Function Value(ByVal r As IRow, ByVal name As String) As String
         Return Convert.ToString(r.Value(r.Fields.FindField(name)))

@@ -14,23 +14,10 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' </summary>
 Public Class NetworkTests
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "network_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
     Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication, IFeatureClass))
         Dim app As New ArcMapApplication()
         Try
-            Dim ws = app.OpenWorkspace(SampleCopy())
+            Dim ws = app.OpenWorkspace(SampleCopy("network_"))
             test(app, CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline"))
         Finally
             app.Close()

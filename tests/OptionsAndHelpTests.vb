@@ -38,10 +38,6 @@ Public Class OptionsAndHelpTests
         app.Document.CommandBars.Find(New ESRI.ArcGIS.esriSystem.UID With {.Value = "VELVATEC.EVVALIN.DORDEZO." & progId}, False, False).Execute()
     End Sub
 
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Control, ByVal name As String) As T
-        Return CType(f.Controls.Find(name, True).Single(), T)
-    End Function
-
     Private Shared Function Posted(ByVal f As Form, ByVal button As String) As Action(Of Form)
         Return Sub(x) f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, button).PerformClick()))
     End Function

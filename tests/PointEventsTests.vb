@@ -49,16 +49,6 @@ Public Class PointEventsTests
         Return fw.CreateFeatureClass(name, fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
     End Function
 
-    Private Shared Function AddFeature(ByVal fc As IFeatureClass, ByVal wkt As String, ParamArray values As Object()) As IFeature
-        Dim f = fc.CreateFeature()
-        f.Shape = GeometryConvert.FromWkt(wkt)
-        For i As Integer = 0 To values.Length - 1 Step 2
-            f.Value(f.Fields.FindField(CStr(values(i)))) = values(i + 1)
-        Next
-        f.Store()
-        Return f
-    End Function
-
     ''' <summary>A flowline, a waterbody, the reach maintenance table, two point, one line and one area event class.</summary>
     Private Shared Function MakeWorkspace() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "pointevents_" & Guid.NewGuid().ToString("N"))
@@ -106,30 +96,6 @@ Public Class PointEventsTests
         End Using
         Return app
     End Function
-
-    Private Shared Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
-        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
-    End Function
-
-    Private Shared Function Rows(ByVal fc As IFeatureClass) As List(Of IFeature)
-        Dim result As New List(Of IFeature)
-        Dim cursor = fc.Search(Nothing, False)
-        Dim f = cursor.NextFeature()
-        Do Until f Is Nothing
-            result.Add(f)
-            f = cursor.NextFeature()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
-        Return f.Value(f.Fields.FindField(name))
-    End Function
-
-    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
-        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
-        cbo.SelectedItem = text
-    End Sub
 
     ''' <summary>Sets task and target and hands these features to SelEvents, as the Select tool does.</summary>
     Private Shared Sub SelectFeatures(ByVal task As String, ByVal target As String, ByVal features As IEnumerable(Of IFeature))

@@ -25,24 +25,11 @@ Public Class SketchToolTests
 
     ' ---- the workspace and the host ----
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "sketch_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
     ''' <summary>The host on a sample copy with the event classes HEMPOINT, HEMLINE (single-route) and HEMLINEM
     ''' (multi-route, with its _M table), editing.</summary>
     Private Shared Function StartHost() As ArcMapApplication
         Dim app As New ArcMapApplication()
-        Dim ws = app.OpenWorkspace(SampleCopy())
+        Dim ws = app.OpenWorkspace(SampleCopy("sketch_"))
         app.LoadAddIn(GetType(clsEditEvents).Assembly)
         ' The classes are made as the event table manager makes them, then added to the map.
         Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
@@ -72,11 +59,6 @@ Public Class SketchToolTests
                 app.Close()
             End Using
         End Try
-    End Sub
-
-    Private Shared Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
-        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
-        cbo.SelectedItem = text
     End Sub
 
     ''' <summary>Chooses task and target in the toolbar's combos and makes a tool current as its button does.</summary>
@@ -117,30 +99,6 @@ Public Class SketchToolTests
         line.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, p, False, near, along, off, right)
         Return near.M
     End Function
-
-    Private Shared Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
-        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
-    End Function
-
-    Private Shared Function Rows(ByVal fc As IFeatureClass) As List(Of IFeature)
-        Dim result As New List(Of IFeature)
-        Dim cursor = fc.Search(Nothing, False)
-        Dim f = cursor.NextFeature()
-        Do Until f Is Nothing
-            result.Add(f)
-            f = cursor.NextFeature()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Value(ByVal f As IFeature, ByVal name As String) As Object
-        Return f.Value(f.Fields.FindField(name))
-    End Function
-
-    ''' <summary>No error box among the modal windows seen.</summary>
-    Private Shared Sub NoError(ByVal answers As ModalAnswers)
-        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
-    End Sub
 
     ' ---- M4 create point event ----
 

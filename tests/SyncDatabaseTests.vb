@@ -25,19 +25,6 @@ Public Class SyncDatabaseTests
 
     ' ---- the workspace ----
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "syncdb_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
     ''' <summary>HEMPOINT, HEMLINE and HEMAREA as the event table manager makes them.</summary>
     Private Shared Function MakeClasses(ByVal app As ESRI.ArcGIS.Framework.IApplication, ByVal ws As IWorkspace) As Dictionary(Of String, IFeatureClass)
         Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
@@ -64,10 +51,6 @@ Public Class SyncDatabaseTests
         Next
         f.Store()
         Return f
-    End Function
-
-    Private Shared Function Value(ByVal r As IRow, ByVal name As String) As Object
-        Return r.Value(r.Fields.FindField(name))
     End Function
 
     ''' <summary>A Friend member of mdlShared (the dialog the editing code reaches).</summary>
@@ -120,7 +103,7 @@ Public Class SyncDatabaseTests
     Private Shared Sub RunArcMap(ByVal test As Action(Of ArcMapApplication, Dictionary(Of String, IFeatureClass)))
         Dim app As New ArcMapApplication()
         Try
-            Dim ws = app.OpenWorkspace(SampleCopy())
+            Dim ws = app.OpenWorkspace(SampleCopy("syncdb_"))
             app.LoadAddIn(GetType(clsEditEvents).Assembly)
             Dim classes = MakeClasses(app, ws)
             For Each fc In classes.Values
@@ -153,7 +136,7 @@ Public Class SyncDatabaseTests
     <Fact>
     Public Sub M28_BatchSyncOnTheArcCatalogToolbarReplacesTheStaleEventsAndWritesTheirSyncFields()
         Using app As New ArcCatalogApplication()
-            app.OpenWorkspace(SampleCopy(), selectIt:=True)
+            app.OpenWorkspace(SampleCopy("syncdb_"), selectIt:=True)
             app.LoadAddIn(GetType(clsEditEvents).Assembly)
             app.AddToolbar("VELVATEC.EVVALIN.DORDEZO.clsToolbarHEMCatalog")
             app.Show()

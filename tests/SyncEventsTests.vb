@@ -23,24 +23,11 @@ Public Class SyncEventsTests
 
     ' ---- the workspace and the host ----
 
-    Private Shared Function SampleCopy() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
-            dir = dir.Parent
-        Loop
-        Dim target As String = Path.Combine(Path.GetTempPath(), "sync_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(target)
-        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
-            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
-        Next
-        Return target
-    End Function
-
     ''' <summary>The host on a sample copy with HEMPOINT, HEMLINE, HEMLINEM (multi-route) and HEMAREA, editing.</summary>
     Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication))
         Dim app As New ArcMapApplication()
         Try
-            Dim ws = app.OpenWorkspace(SampleCopy())
+            Dim ws = app.OpenWorkspace(SampleCopy("sync_"))
             app.LoadAddIn(GetType(clsEditEvents).Assembly)
             Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
             Using New ModalAnswers()
@@ -68,29 +55,6 @@ Public Class SyncEventsTests
             End Using
         End Try
     End Sub
-
-    Private Shared Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
-        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
-    End Function
-
-    Private Shared Function Rows(ByVal table As ITable) As List(Of IRow)
-        Dim result As New List(Of IRow)
-        Dim cursor = table.Search(Nothing, False)
-        Dim r = cursor.NextRow()
-        Do Until r Is Nothing
-            result.Add(r)
-            r = cursor.NextRow()
-        Loop
-        Return result
-    End Function
-
-    Private Shared Function Rows(ByVal app As ArcMapApplication, ByVal name As String) As List(Of IRow)
-        Return Rows(CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenTable(name))
-    End Function
-
-    Private Shared Function Value(ByVal r As IRow, ByVal name As String) As Object
-        Return r.Value(r.Fields.FindField(name))
-    End Function
 
     Private Shared Function PID(ByVal r As IRow) As String
         Return CStr(Value(r, "Permanent_Identifier"))
@@ -194,10 +158,6 @@ Public Class SyncEventsTests
     Private Shared Sub Press(ByVal f As frmSyncEvents, ByVal text As String)
         ModalAnswers.FindButton(f, text).PerformClick()
         Application.DoEvents()
-    End Sub
-
-    Private Shared Sub NoError(ByVal answers As ModalAnswers)
-        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
     End Sub
 
     ' ---- the job ----

@@ -1,0 +1,100 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports StandIn.Hosts
+
+''' <summary>
+''' Helpers the test classes share: a copy of the sample workspace (stubs/data) in a temp folder, a new field, a feature
+''' added to a class, the rows of a class or table and a field's value by name, a combo box choice, a control found by
+''' name, the command items of a toolbar, and the check that no error box was shown.
+''' </summary>
+Friend Module TestData
+
+    ' The *.xml of stubs/data (found by walking up from the test binaries) copied to a new temp folder named prefix & a guid.
+    Function SampleCopy(ByVal prefix As String) As String
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(dir.FullName, "stubs", "data"))
+            dir = dir.Parent
+        Loop
+        Dim target As String = Path.Combine(Path.GetTempPath(), prefix & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(target)
+        For Each f In Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "data"), "*.xml")
+            File.Copy(f, Path.Combine(target, Path.GetFileName(f)))
+        Next
+        Return target
+    End Function
+
+    Function NewField(ByVal name As String, ByVal type As esriFieldType) As IFieldEdit
+        Dim f As IFieldEdit = New Field()
+        f.Name_2 = name
+        f.Type_2 = type
+        Return f
+    End Function
+
+    ' values: field name, value, field name, value, ...
+    Function AddFeature(ByVal fc As IFeatureClass, ByVal wkt As String, ParamArray values As Object()) As IFeature
+        Dim f = fc.CreateFeature()
+        f.Shape = GeometryConvert.FromWkt(wkt)
+        For i As Integer = 0 To values.Length - 1 Step 2
+            f.Value(f.Fields.FindField(CStr(values(i)))) = values(i + 1)
+        Next
+        f.Store()
+        Return f
+    End Function
+
+    Function ClassOf(ByVal app As ArcMapApplication, ByVal name As String) As IFeatureClass
+        Return CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass(name)
+    End Function
+
+    Function Rows(ByVal fc As IFeatureClass) As List(Of IFeature)
+        Dim result As New List(Of IFeature)
+        Dim cursor = fc.Search(Nothing, False)
+        Dim f = cursor.NextFeature()
+        Do Until f Is Nothing
+            result.Add(f)
+            f = cursor.NextFeature()
+        Loop
+        Return result
+    End Function
+
+    Function Rows(ByVal table As ITable) As List(Of IRow)
+        Dim result As New List(Of IRow)
+        Dim cursor = table.Search(Nothing, False)
+        Dim r = cursor.NextRow()
+        Do Until r Is Nothing
+            result.Add(r)
+            r = cursor.NextRow()
+        Loop
+        Return result
+    End Function
+
+    ' The rows of a table or class of the edit workspace.
+    Function Rows(ByVal app As ArcMapApplication, ByVal name As String) As List(Of IRow)
+        Return Rows(CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenTable(name))
+    End Function
+
+    Function Value(ByVal r As IRow, ByVal name As String) As Object
+        Return r.Value(r.Fields.FindField(name))
+    End Function
+
+    ' Selects text in the combo box, adding it to the items first when missing.
+    Sub Choose(ByVal cbo As ComboBox, ByVal text As String)
+        If Not cbo.Items.Contains(text) Then cbo.Items.Add(text)
+        cbo.SelectedItem = text
+    End Sub
+
+    Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return CType(parent.Controls.Find(name, True).Single(), T)
+    End Function
+
+    Function ItemsOf(ByVal items As ToolStripItemCollection) As List(Of CommandItem)
+        Return items.Cast(Of ToolStripItem)().Where(Function(v) TypeOf v.Tag Is CommandItem).Select(Function(v) CType(v.Tag, CommandItem)).ToList()
+    End Function
+
+    ' No error box among the modal windows seen.
+    Sub NoError(ByVal answers As ModalAnswers)
+        Assert.DoesNotContain(answers.Shown, Function(s) s.Contains("Error"))
+    End Sub
+
+End Module
