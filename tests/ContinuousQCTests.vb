@@ -50,10 +50,10 @@ Public Class ContinuousQCTests
     Private Shared Sub AddContinuousClass(ByVal app As ESRI.ArcGIS.Framework.IApplication, ByVal ws As IWorkspace, ByVal events As Object()())
         Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
         Dim fc As IFeatureClass
-        Using New ModalAnswers()
+        Using answers As New ModalAnswers()
             fc = mdlSharedNew.GenerateHemLayers(app, ws, "CONTLINE", "LINE", False, True, CType(flowlines, IGeoDataset).SpatialReference, flowlines.FeatureDataset)
+            Assert.True(fc IsNot Nothing, String.Join("; ", answers.Shown))
         End Using
-        Assert.NotNull(fc)
         Dim n As Integer = 0
         For Each e In events
             n += 1
