@@ -90,7 +90,7 @@ Public Class frmSyncDatabase
                 Exit Sub
             End If
             lblWorkspace.Text = "Workspace: " & m_pWorkspace.PathName
-            Dim pFeatureClass As IFeatureClass = OpenFeatureClass(m_pWorkspace, "NHDFlowline")
+            Dim pFeatureClass As IFeatureClass = GetFCByName("NHDFlowline", m_pWorkspace)
             ' A tolerance of about 50 m: degrees for geographic data, map units (metres) otherwise.
             If pFeatureClass IsNot Nothing AndAlso TypeOf CType(pFeatureClass, IGeoDataset).SpatialReference Is IGeographicCoordinateSystem Then
                 txtTolerance.Text = "0.0005"
@@ -138,7 +138,7 @@ Public Class frmSyncDatabase
             Dim pRow As IRow = pCursor.NextRow
             Do Until pRow Is Nothing
                 Dim sName As String = CStr(pRow.Value(pRow.Fields.FindField(ehem_FieldName.EVENT_NAME.ToString)))
-                If OpenFeatureClass(pWorkspace, sName) IsNot Nothing AndAlso Not pDict_Types.ContainsKey(sName) Then
+                If GetFCByName(sName, pWorkspace) IsNot Nothing AndAlso Not pDict_Types.ContainsKey(sName) Then
                     pColl_Names.Add(sName)
                     pDict_Types(sName) = UCase(CStr(pRow.Value(pRow.Fields.FindField(ehem_FieldName.EVENT_TYPE.ToString))))
                     pDict_Multi(sName) = CStr(pRow.Value(pRow.Fields.FindField(ehem_FieldName.MULTIROUTE_YN.ToString))) = "Y"
@@ -175,9 +175,9 @@ Public Class frmSyncDatabase
     ''' with a message, when the flowlines or the maintenance table are missing.
     ''' </summary>
     Private Function OpenNetwork(ByVal pWorkspace As IWorkspace) As Boolean
-        m_pFeatureClass_Flowline = OpenFeatureClass(pWorkspace, "NHDFlowline")
-        m_pFeatureClass_NHDPoint = OpenFeatureClass(pWorkspace, "NHDPoint")
-        m_pFeatureClass_Waterbody = OpenFeatureClass(pWorkspace, "NHDWaterbody")
+        m_pFeatureClass_Flowline = GetFCByName("NHDFlowline", pWorkspace)
+        m_pFeatureClass_NHDPoint = GetFCByName("NHDPoint", pWorkspace)
+        m_pFeatureClass_Waterbody = GetFCByName("NHDWaterbody", pWorkspace)
         m_pTable_Maintenance = GetTableByName2("NHDReachCodeMaintenance", pWorkspace, "", False)
         m_pTable_NhdFlow = GetTableByName2("NHDFlow", pWorkspace, "", False)
         If m_pFeatureClass_Flowline Is Nothing OrElse m_pTable_Maintenance Is Nothing Then
@@ -210,14 +210,14 @@ Public Class frmSyncDatabase
                                  ByVal pDict_Types As Dictionary(Of String, String), ByVal pDict_Multi As Dictionary(Of String, Boolean))
         ' The QC fields come first: a schema change cannot be part of the edit operation.
         For Each sName As String In pList_Names
-            If Not AddSyncFields(OpenFeatureClass(pWorkspace, sName)) Then Exit Sub
+            If Not AddSyncFields(GetFCByName(sName, pWorkspace)) Then Exit Sub
         Next
 
         ' The stale events of each class.
         Dim pDict_Stale As New Dictionary(Of String, List(Of IFeature))
         Dim iTotal As Integer = 0
         For Each sName As String In pList_Names
-            pDict_Stale(sName) = FindStaleEvents(pWorkspace, OpenFeatureClass(pWorkspace, sName), pDict_Multi(sName))
+            pDict_Stale(sName) = FindStaleEvents(pWorkspace, GetFCByName(sName, pWorkspace), pDict_Multi(sName))
             iTotal += pDict_Stale(sName).Count
         Next
 
@@ -236,7 +236,7 @@ Public Class frmSyncDatabase
             pWSEdit.StartEditOperation()
             Dim dtNow As Date = Now
             For Each sName As String In pList_Names
-                Dim pFeatureClass As IFeatureClass = OpenFeatureClass(pWorkspace, sName)
+                Dim pFeatureClass As IFeatureClass = GetFCByName(sName, pWorkspace)
                 Dim pAppTable As New ApplicationTable(CType(pFeatureClass, ITable))
                 Dim iMatched As Integer = 0
                 Dim iFailed As Integer = 0
@@ -524,14 +524,6 @@ Public Class frmSyncDatabase
             If pEditor IsNot Nothing AndAlso pEditor.EditState = esriEditState.esriStateEditing Then Return pEditor.EditWorkspace
         End If
         Return Nothing
-    End Function
-
-    Private Shared Function OpenFeatureClass(ByVal pWorkspace As IWorkspace, ByVal sName As String) As IFeatureClass
-        Try
-            Return CType(pWorkspace, IFeatureWorkspace).OpenFeatureClass(sName)
-        Catch
-            Return Nothing
-        End Try
     End Function
 
     ''' <summary>A sync point at pPoint with the features of pFeatureClass within the tolerance as targets.</summary>
