@@ -37,14 +37,14 @@ Public Class frmGetConfigKeyword
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Keyword = cboKeyword.Text
         OK = True
-        ' Hide ends ShowDialog and keeps the form, so the caller can still read OK and Keyword.
-        Me.Hide()
+        ' The result ends ShowDialog and keeps the form, so the caller can still read OK and Keyword.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Keyword = ""
         OK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
 End Class

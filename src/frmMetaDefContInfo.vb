@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.Framework
 Public Class frmMetaDefContInfo
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         ' Nothing is written, but edits stay in the boxes of this instance.
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub cmdSaveDef_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSaveDef.Click
@@ -74,9 +74,9 @@ Public Class frmMetaDefContInfo
             curVal = txtDatsetCredit.Text.Trim
             SetHEMConfigByKey(HEMConfig.MetaDatasetCredit, curVal)
 
-            ' The form is hidden rather than closed. Load runs only on first show, so a reused
+            ' The result ends ShowDialog and keeps the form. Load runs only on first show, so a reused
             ' instance keeps its on-screen text instead of rereading the stored values.
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
         Catch ex As Exception

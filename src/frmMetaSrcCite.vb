@@ -70,7 +70,7 @@ Public Class frmMetaSrcCite
     End Property
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         ''Show the parent form.
-        _pDialog_MetaCreateSess.Show(New Win32Window(Me.Handle))
+        _pDialog_MetaCreateSess.Show()
         Me.Hide()
     End Sub
 
@@ -134,7 +134,7 @@ Public Class frmMetaSrcCite
 
             MsgBox(sMsg, MsgBoxStyle.Information, "HEM Metadata")
             ''Show the parent form.
-            _pDialog_MetaCreateSess.Show(New Win32Window(Me.Handle))
+            _pDialog_MetaCreateSess.Show()
 
         Catch pCom As System.Runtime.InteropServices.COMException
             showErrorMessage(True, pCom, "COM Error.", Nothing)

@@ -311,13 +311,12 @@ Public Class frmOptionsTab
     End Sub
 
     ''' <summary>
-    ''' Hides the options form while the modal default-info dialog is open. Finally disposes that
-    ''' dialog and shows this form again, even on error.
+    ''' Opens the modal default-info dialog over the options form. Finally disposes that dialog,
+    ''' even on error.
     ''' </summary>
     Private Sub cmdSetDefContInfo_Click(sender As Object, e As EventArgs) Handles cmdSetDefContInfo.Click
 
         'open the form to edit the default
-        Me.Hide()
         Dim frmDefContInfo As frmMetaDefContInfo
         frmDefContInfo = New frmMetaDefContInfo
         Try
@@ -329,7 +328,6 @@ Public Class frmOptionsTab
         Finally
             frmDefContInfo.Hide()
             frmDefContInfo.Dispose()
-            Me.Show()
         End Try
 
     End Sub

@@ -180,7 +180,7 @@ Public Class frmSrcFeatID
       End If
 
       'Record user choice
-      Me.Hide()
+      Me.DialogResult = DialogResult.OK
     Catch excError As Exception
       'handles VB errors
 
@@ -269,8 +269,8 @@ Public Class frmSrcFeatID
 
       'record user input
       SrcFeatID = value
-      ' Hide, not Close, keeps the form and its values for reuse.
-      Me.Hide()
+      ' The result ends ShowDialog and keeps the form and its values for the caller.
+      Me.DialogResult = DialogResult.OK
 
     Catch COMExc As COMException
 
@@ -291,7 +291,7 @@ Public Class frmSrcFeatID
     Try
       SrcFeatIDCancel = True
 
-      Me.Hide()
+      Me.DialogResult = DialogResult.Cancel
 
     Catch COMExc As COMException
 

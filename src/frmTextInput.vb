@@ -11,12 +11,12 @@ Public Class frmTextInput
     End Sub
 
     ''' <summary>
-    ''' OK hides rather than closes, so the caller can still read InputText and UseText afterwards.
+    ''' OK ends ShowDialog through its result and keeps the form, so the caller can still read InputText and UseText afterwards.
     ''' </summary>
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Me.InputText = Me.txtInput.Text
         Me.UseText = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Public Property UseText() As Boolean

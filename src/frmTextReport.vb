@@ -20,7 +20,7 @@ Public Class frmTextReport
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
 
         'Close Form
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdSaveText_Click_1(ByVal sender As Object, ByVal e As EventArgs)

@@ -100,8 +100,8 @@ ElseIf rdoEnd.Checked Then
 else
     _sUpdatePoint = ""
 end if
-' Hide keeps the form alive so the caller can still read _sUpdatePoint.
-Me.Hide()
+' The result ends ShowDialog and keeps the form alive so the caller can still read _sUpdatePoint.
+Me.DialogResult = DialogResult.OK
 
 		Catch comExc As COMException
 			showErrorMessage(True, comExc, "COM Error.", Nothing)
@@ -114,7 +114,7 @@ Me.Hide()
 
 	Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 		_sUpdatePoint = ""
-		Me.Hide()
+		Me.DialogResult = DialogResult.Cancel
 	End Sub
 
 	Private Sub frmUpdateSelectEndpoint_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

@@ -89,7 +89,7 @@ Public Class ConversionTests
                                            If TypeOf f Is CatalogApp OrElse Not f.Visible OrElse Not f.Modal AndAlso TypeOf f IsNot frmTextReport Then Continue For
                                            If TypeOf f Is frmTextReport Then
                                                seen.Report = f.Controls.Find("txtTextReport", True).Single().Text
-                                               f.Close()
+                                               ModalAnswers.FindButton(f, "Close").PerformClick()
                                                Continue For
                                            End If
                                            Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)
@@ -103,6 +103,8 @@ Public Class ConversionTests
             watch.Start()
             result = job()
         End Using
+        ' A dialog that hid itself instead of ending leaves its owner disabled.
+        Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) Not f.Enabled)
         Return result
     End Function
 

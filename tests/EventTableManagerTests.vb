@@ -186,7 +186,7 @@ Public Class EventTableManagerTests
             Dim report As String = Nothing
             Dim readReport As Action(Of Form) = Sub(f)
                                                     report = f.Controls.Find("txtTextReport", True).Single().Text
-                                                    f.BeginInvoke(New Action(Sub() f.Close()))
+                                                    ModalAnswers.FindButton(f, "Close").PerformClick()
                                                 End Sub
             Using answers As New ModalAnswers(ModalAnswers.Click("OK"), readReport)
                 ClickCommand(app, "clsUpdateToGUID")

@@ -129,7 +129,7 @@ Public Class ImportTests
     Private Shared Function ReadReport(ByVal report As List(Of String)) As Action(Of Form)
         Return Sub(f)
                    report.Add(f.Text & " | " & FindAll(Of RichTextBox)(f).Single().Text)
-                   f.Close()
+                   ModalAnswers.FindButton(f, "Close").PerformClick()
                End Sub
     End Function
 

@@ -227,6 +227,7 @@ Public Class MetadataTests
                                       Using answers As New ModalAnswers()
                                           Dim create = CreateRecord(app)
                                           AddCitation(create, "Orthophotos 2010")
+                                          Assert.True(create.Visible AndAlso create.Owner.Visible)
                                           Click(create, "cmdCreate")
                                           Assert.Equal(2, answers.Shown.Count)
                                           Assert.StartsWith("HEM Metadata | New Metadata record added to table.", answers.Shown(1))
@@ -252,6 +253,10 @@ Public Class MetadataTests
                                          Dim create = CreateRecord(app)
                                          AddCitation(create, "Orthophotos 2010")
                                          AddCitation(create, "Field sheets")
+                                         ' A cancelled citation dialog brings the record back, over a window that is shown.
+                                         Click(create, "cmdCreateSrcCit")
+                                         Click(Shown(Of frmMetaSrcCite)(), "cmdCancel")
+                                         Assert.True(create.Visible AndAlso create.Owner.Visible)
                                          Assert.Equal(3, Rows(app, "HEMSourceCitation").Count)
                                          Click(create, "cmdCancel")
                                      End Using
@@ -368,7 +373,7 @@ Public Class MetadataTests
                                                      Dim report As String = Nothing
                                                      Using answers As New ModalAnswers(Sub(f)
                                                                                            report = Ctl(Of RichTextBox)(f, "txtTextReport").Text
-                                                                                           f.Close()
+                                                                                           ModalAnswers.FindButton(f, "Close").PerformClick()
                                                                                        End Sub)
                                                          ClickMenu(app, 4)
                                                          Assert.Equal({"HEM: Metadata Report | "}, answers.Shown)

@@ -4,7 +4,8 @@ Imports System.Windows.Forms
 ''' Answers the modal windows (message boxes and the project's dialogs) that a job opens while a
 ''' test runs it: a timer on the UI thread ticks inside the modal loop, records each new modal
 ''' window and hands it the next queued answer. A modal window with no answer left is closed with
-''' Cancel, so a test never hangs; Shown tells what appeared.
+''' Cancel, so a test never hangs; Shown tells what appeared. A dialog that hides itself instead of
+''' ending by its DialogResult (under Mono the windows below it stay disabled) fails the test at Dispose.
 ''' </summary>
 Public NotInheritable Class ModalAnswers
     Implements IDisposable
@@ -14,6 +15,7 @@ Public NotInheritable Class ModalAnswers
     Private ReadOnly m_seen As New HashSet(Of Form)
     ''' <summary>"caption | message" of every modal window seen, in order.</summary>
     Public ReadOnly Shown As New List(Of String)
+    Private ReadOnly m_hidden As New List(Of String)
 
     Public Sub New(ParamArray answers As Action(Of Form)())
         For Each a In answers
@@ -50,10 +52,25 @@ Public NotInheritable Class ModalAnswers
                 f.Close()
             End If
         Next
+        CheckOwners()
+    End Sub
+
+    ' With no enabled modal window open, a disabled window is one that a hidden dialog left locked. It is unlocked (a
+    ' locked dialog is ended, or the test would hang) and the test fails at Dispose.
+    Private Sub CheckOwners()
+        Dim forms = Application.OpenForms.Cast(Of Form)().ToList()
+        If forms.Any(Function(f) f.Modal AndAlso f.Visible AndAlso f.Enabled) Then Return
+        For Each f In forms.Where(Function(x) Not x.Enabled)
+            m_hidden.Add(f.Text & " left disabled")
+            f.Enabled = True
+            If f.Modal AndAlso f.Visible Then f.DialogResult = DialogResult.Cancel
+        Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_timer.Stop()
         m_timer.Dispose()
+        CheckOwners()
+        If m_hidden.Count > 0 Then Throw New InvalidOperationException("A dialog was hidden instead of ended: " & String.Join(", ", m_hidden))
     End Sub
 End Class

@@ -75,13 +75,19 @@ Public Class OptionsAndHelpTests
     <Fact>
     Public Sub DefaultContactInfoIsSavedToTheUserConfig()
         Run(Sub(app)
-                ' The dialog that the options' "Set Default Metadata Info" button opens.
+                ' The options' "Set Default Metadata Info" button opens the dialog over the options, which then close.
                 Using New ModalAnswers(Sub(f)
+                                           Ctl(Of CheckBox)(f, "chkUseDefContInfo").Checked = True
+                                           f.BeginInvoke(New Action(Sub()
+                                                                        ModalAnswers.FindButton(f, "Set Default Metadata Info").PerformClick()
+                                                                        ModalAnswers.FindButton(f, "Cancel").PerformClick()
+                                                                    End Sub))
+                                       End Sub,
+                                       Sub(f)
                                            Ctl(Of TextBox)(f, "txtContOrg").Text = "River Office"
                                            f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, "Save as Default").PerformClick()))
                                        End Sub)
-                    mdlShared.GetConfigfileLocation()
-                    Call New frmMetaDefContInfo().ShowDialog(New Win32Window(app.hWnd))
+                    Click(app, "clsOptionsTab")
                 End Using
                 Assert.Equal("River Office", System.Xml.Linq.XDocument.Load(UserConfig).Root.Element("ContInfoContOrg").Value)
             End Sub)

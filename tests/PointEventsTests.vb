@@ -210,7 +210,7 @@ Public Class PointEventsTests
         Run(Sub(app)
                 Dim flowline = Rows(ClassOf(app, "NHDFlowline")).Single()
                 ' The picker, then Import Selected Flowlines' report.
-                Using answers As New ModalAnswers(Pick("Create", 0))
+                Using answers As New ModalAnswers(Pick("Create", 0), ModalAnswers.Click("Close"))
                     SelectFeatures("Create Line Event", "LineEvt", {flowline})
                     Assert.Equal(2, answers.Shown.Count)
                 End Using

@@ -269,6 +269,20 @@ Public Class SketchToolTests
                     NoError(answers)
                 End Using
                 Assert.Equal({Span(REACH6, MeasureAt(app, 6, c), MeasureAt(app, 6, a))}, LineRows(app))
+                ' A Ctrl+click on the line itself (a vertex of flowline 6, at the centre of the map) asks which end moves:
+                ' End Point, then OK.
+                ZoomTo(app, -89.504, 45.005, 0.007)
+                UseTool(app, "HEM_Event_Select", "Update Line Event", "HEMLINE")
+                Using answers As New ModalAnswers(Sub(f)
+                                                      Ctl(Of RadioButton)(f, "rdoEnd").Checked = True
+                                                      ModalAnswers.FindButton(f, "OK").PerformClick()
+                                                  End Sub)
+                    Click(app, -89.504, 45.005)
+                    a = Click(app, -89.504, 45.005, 2)
+                    Assert.Equal(1, answers.Shown.Count)
+                End Using
+                ' The line is stored downstream first: its end point is the upstream end.
+                Assert.Equal({Span(REACH6, MeasureAt(app, 6, c), MeasureAt(app, 6, a))}, LineRows(app))
             End Sub)
     End Sub
 
