@@ -557,6 +557,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
             ' NewHEMID holds only the last successful event. OnClick selects it when reports are
             ' suppressed.
             NewHEMID = sFinalID
+            If Not Dialog_RepairCont Is Nothing Then Dialog_RepairCont.RemoveErrFromGrid()
 
             Return True
         Catch ex As COMException

@@ -493,10 +493,10 @@ Public Class frmImportToEvents
             SetValue(pEvent, pAppTable_Target, ehem_FieldName.HEMLENGTHPERCCHANGE, pResult.LengthPercChange)
             SetValue(pEvent, pAppTable_Target, ehem_FieldName.HEMAREAPERCCHANGE, pResult.AreaPercChange)
             SetValue(pEvent, pAppTable_Target, ehem_FieldName.HEMLINKFIELD, sLinkValue)
-            pEvent.Store()
             If pAppField_LinkSource IsNot Nothing AndAlso pAppField_LinkTarget IsNot Nothing Then
                 CalcLinkField(pFeature_Source, pEvent, pAppField_LinkSource, pAppField_LinkTarget)
             End If
+            pEvent.Store()
         Next
     End Sub
 #End Region

@@ -442,8 +442,9 @@ Public Class frmSyncDatabase
         Dim pPieces As New List(Of clsSyncPolyline)
         If Not pSyncPolyline.CrossesMultipleRchs Then
             If pSyncPolyline.NewPolyline Is Nothing Then Return pResult
-            pSyncPolyline.FromM = pFromPoint.NewMeasure
-            pSyncPolyline.ToM = pToPoint.NewMeasure
+            ' On one reach FMeasure is kept at or below TMeasure, as the interactive update stores it.
+            pSyncPolyline.FromM = Math.Min(pFromPoint.NewMeasure, pToPoint.NewMeasure)
+            pSyncPolyline.ToM = Math.Max(pFromPoint.NewMeasure, pToPoint.NewMeasure)
             pPieces.Add(pSyncPolyline)
         Else
             For Each pPiece As clsSyncPolyline In pSyncPolyline.NewSyncPolylineColl
@@ -470,8 +471,8 @@ Public Class frmSyncDatabase
             WriteMultiRouteRows(CType(pFeature.Class, IFeatureClass), sPermID, pPieces)
         Else
             pFeature.Value(pFeature.Fields.FindField("ReachCode")) = pFromPoint.NewReach
-            pFeature.Value(pFeature.Fields.FindField("FMeasure")) = pFromPoint.NewMeasure
-            pFeature.Value(pFeature.Fields.FindField("TMeasure")) = pToPoint.NewMeasure
+            pFeature.Value(pFeature.Fields.FindField("FMeasure")) = Math.Min(pFromPoint.NewMeasure, pToPoint.NewMeasure)
+            pFeature.Value(pFeature.Fields.FindField("TMeasure")) = Math.Max(pFromPoint.NewMeasure, pToPoint.NewMeasure)
             SetReachDate(pFeature, pFromPoint.NewReach)
         End If
         pResult.Success = True

@@ -390,10 +390,12 @@ Partial Public Module mdlShared
         End If
         'to refresh grid without requerying database
         If Not Dialog_QAQC Is Nothing Then
+          Dialog_QAQC.NewOIDs.Add(pFeature_Update.OID) ' drops the row of a deleted original
           Dialog_QAQC.UpdateDataGrid()
           Dialog_QAQC.NewOIDs.RemoveAll()
         End If
         If Not Dialog_ImportToEventsQC Is Nothing Then
+          Dialog_ImportToEventsQC.NewOIDs.Add(pFeature_Update.OID)
           Dialog_ImportToEventsQC.UpdateDataGrid()
           Dialog_ImportToEventsQC.NewOIDs.RemoveAll()
         End If

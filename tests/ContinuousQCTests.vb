@@ -318,6 +318,20 @@ Public Class ContinuousQCTests
             Assert.DoesNotContain(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) CStr(r.Cells(2).Value) = "GAPS")
             Assert.Equal(GAP_REACH & " GAPS (40-60) |  | 1", ErrRows(gdb)(0))
 
+            ' The empty reach is filled with a whole-reach event (Shift+Ctrl+click): its row goes too, marked repaired.
+            Using answers As New ModalAnswers()
+                Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "NOEVENTS")
+                grid.CurrentCell = row.Cells(1)
+                row.Selected = True
+                Application.DoEvents()
+                Click(app, CType(mdlShared.GetRouteGeom(flowlines, EMPTY_REACH, "ReachCode", 50), IPoint), 3)
+                NoError(answers)
+            End Using
+            Dim filled = Rows(CType(app.Editor.EditWorkspace, IFeatureWorkspace).OpenFeatureClass("CONTLINE")).Where(Function(r) CStr(Value(r, "ReachCode")) = EMPTY_REACH).Single()
+            Assert.Equal({0.0, 100.0}, {CDbl(Value(filled, "FMeasure")), CDbl(Value(filled, "TMeasure"))})
+            Assert.Equal({OVERLAP_REACH & " OVERLAPS 50-60"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(1).Value & " " & r.Cells(2).Value & " " & r.Cells(3).Value).ToArray())
+            Assert.Equal(EMPTY_REACH & " NOEVENTS |  | 1", ErrRows(gdb)(2))
+
             Ctl(Of Button)(f, "cmdClose").PerformClick()
             Application.DoEvents()
             Assert.Null(RepairDialog())

@@ -247,8 +247,10 @@ Public Class ImportToEventsTests
                 Assert.Equal((Math.Abs(pondArea) - sourceArea) / sourceArea * 100, CDbl(Value(area, "HEMAREAPERCCHANGE")), 3)
                 Assert.Equal(1, CInt(Value(area, "HEMCAC")))
 
-                Import(form, "SrcPoints", "HEMPOINT", Link("SiteName", "HEMLINKFIELD"))
+                Import(form, "SrcPoints", "HEMPOINT", Link("SiteName", "SOURCE_FEATUREID"))
+                app.Editor.SaveEdits()
                 Dim p = Rows(ClassOf(app, "HEMPOINT")).Single()
+                Assert.Equal("P1", CStr(Value(p, "SOURCE_FEATUREID")))
                 Assert.Equal("P1", CStr(Value(p, "HEMLINKFIELD")))
                 Assert.Equal(d, CDbl(Value(p, "HEMDIST1")), 6)
                 Assert.Equal(d, CDbl(Value(p, "HEMMAXDIST")), 6)

@@ -161,6 +161,16 @@ Public Class SyncDatabaseTests
             Assert.Equal(REACH6_DATE, CDate(Value(point, "ReachSMDate")))
             Assert.Equal(REACH6_DATE, CDate(Value(line, "ReachSMDate")))
             Assert.Equal(LOON_DATE, CDate(Value(area, "ReachSMDate")))
+            ' The line runs downstream, from about M 84 to 51: on its one reach FMeasure is the lower measure.
+            Dim measures = {CType(line.ShapeCopy, IPolyline).FromPoint, CType(line.ShapeCopy, IPolyline).ToPoint}.Select(
+                Function(p)
+                    Dim near As IPoint = New Point, along, off As Double, right As Boolean
+                    CType(flowline6, IPolyline).QueryPointAndDistance(esriSegmentExtension.esriNoExtension, p, False, near, along, off, right)
+                    Return near.M
+                End Function).ToArray()
+            Assert.True(measures(0) > measures(1) + 30)
+            Assert.Equal(measures(1), CDbl(Value(line, "FMeasure")), 3)
+            Assert.Equal(measures(0), CDbl(Value(line, "TMeasure")), 3)
             For Each r In {point, line, area}
                 Assert.Equal("Matched", CStr(Value(r, "SYNCSTATUS")))
                 Assert.Equal(1, CInt(Value(r, "SYNCSUCC")))
@@ -362,6 +372,31 @@ Public Class SyncDatabaseTests
                       End Using
                       Assert.Equal(1, CInt(Value(Again(events(1)), "SYNCAPPROVED")))
                       Assert.Equal(1, CInt(grid.Rows(0).Cells("SYNCAPPROVED").Value))
+
+                      ' Update Event on the line (single-route: written anew, the original deleted) by a click and a
+                      ' Shift+click on flowline 6: the original's row leaves the list, the new event's takes its place.
+                      Using answers As New ModalAnswers()
+                          ModalAnswers.FindButton(f, "Update Event").PerformClick()
+                          Assert.Equal("Update Line Event", CStr(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single().SelectedItem))
+                          Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
+                          For Each c In {Tuple.Create(-89.5056, 45.0062, 0), Tuple.Create(-89.5024, 45.0042, 1)}
+                              Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(c.Item1, c.Item2)
+                              tool.OnMouseMove(0, c.Item3, CInt(s.X), CInt(s.Y))
+                              tool.OnMouseDown(1, c.Item3, CInt(s.X), CInt(s.Y))
+                              tool.OnMouseUp(1, c.Item3, CInt(s.X), CInt(s.Y))
+                              Application.DoEvents()
+                          Next
+                          Assert.Empty(answers.Shown)
+                      End Using
+                      Dim updated = Rows(classes("HEMLINE")).Single()
+                      Assert.NotEqual(events(1).OID, updated.OID)
+                      Assert.Equal({updated.OID}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CInt(r.Cells("OBJECTID").Value)).ToArray())
+                      Assert.Equal(1, CInt(grid.Rows(0).Cells("SYNCAPPROVED").Value))
+                      Using answers As New ModalAnswers()
+                          grid.Rows(0).Selected = True
+                          Application.DoEvents()
+                          Assert.Empty(answers.Shown)
+                      End Using
 
                       f.Close()
                       Assert.Null(ModuleValue("Dialog_QAQC"))
