@@ -133,13 +133,18 @@ Public Class AreaEventsTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Clicks the vertices with the sketch tool and finishes the sketch with a double-click.</summary>
+    ''' <summary>Clicks the vertices with the sketch tool and finishes the sketch with a double-click on the last one: the
+    ''' map panel gets its second mouse-down, the double-click and the mouse-up.</summary>
     Private Shared Sub Sketch(ByVal app As ArcMapApplication, ParamArray xy As Double())
         Assert.Equal("HEM_Event_Sketch_Tool_10", CurrentTool(app))
         For i As Integer = 0 To xy.Length - 1 Step 2
             Click(app, xy(i), xy(i + 1))
         Next
-        CType(app.CurrentTool.Command, ITool).OnDblClick()
+        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(xy(xy.Length - 2), xy(xy.Length - 1))
+        For Each name In {"OnMouseDown", "OnDoubleClick", "OnMouseUp"}
+            GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(app.MapPanel,
+                {New MouseEventArgs(MouseButtons.Left, 2, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0)})
+        Next
         Application.DoEvents()
     End Sub
 
@@ -252,6 +257,7 @@ Public Class AreaEventsTests
                         Sketch(app, 20, 20, 70, 20, 70, 70, 20, 70)
                     End If
                     NoError(answers)
+                    Assert.Single(answers.Shown)
                 End Using
                 Dim ev = Rows(ClassOf(app, "AreaEvt")).Single()
                 Assert.Equal("{A1}", CStr(Value(ev, "Permanent_Identifier")))
@@ -274,6 +280,7 @@ Public Class AreaEventsTests
                     Click(app, 20, 20)
                     Sketch(app, 30, 0, 30, 60)
                     NoError(answers)
+                    Assert.Equal(2, answers.Shown.Count)
                     Assert.StartsWith("HEM: Split Event |", answers.Shown.Last())
                 End Using
                 Dim pieces = Rows(ClassOf(app, "AreaEvt"))

@@ -2,8 +2,9 @@
 '
 ' MapPanel (host-neutral, used by ArcMap): shows one ESRI.ArcGIS.Carto.Map. It draws every visible feature layer (bottom
 ' layer first), the selected features, the map's graphics elements and an envelope feedback being dragged, and passes
-' mouse and key events (screen coordinates) to the tool that CurrentTool returns; the wheel zooms. No renderer: one
-' colour per layer.
+' mouse and key events (screen coordinates) to the tool that CurrentTool returns, a mouse-up only to the tool that had
+' its mouse-down (as mouse capture does) and none after a double-click; the wheel zooms. No renderer: one colour per
+' layer.
 ' Painter draws an ESRI geometry with an ESRI symbol on a Graphics, through GeometryConvert.ToNts and a
 ' DisplayTransformation.
 
@@ -21,6 +22,7 @@ Namespace StandIn.Hosts
 
         Private Shared ReadOnly Palette As Color() = {Color.SteelBlue, Color.SeaGreen, Color.Sienna, Color.SlateBlue, Color.OliveDrab, Color.Peru, Color.CadetBlue}
         Private ReadOnly _map As ESRI.ArcGIS.Carto.Map
+        Private _downTool As ITool
 
         ''' <summary>Gives the tool that gets the mouse and key events (Nothing: none).</summary>
         Public Property CurrentTool As Func(Of ITool)
@@ -117,6 +119,7 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
             Focus()
+            _downTool = If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing)
             If e.Button = MouseButtons.Right Then
                 Dim handled As Boolean = False
                 ToolCall(Sub(tool) handled = tool.OnContextMenu(e.X, e.Y))
@@ -135,6 +138,7 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
+            If _downTool IsNot If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing) Then Return
             ToolCall(Sub(tool) tool.OnMouseUp(ButtonCode(e.Button), ShiftCode(), e.X, e.Y))
         End Sub
 
@@ -150,6 +154,7 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
             MyBase.OnDoubleClick(e)
+            _downTool = Nothing
             ToolCall(Sub(tool) tool.OnDblClick())
         End Sub
 
