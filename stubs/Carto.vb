@@ -30,7 +30,18 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
+        ''' <summary>The extent of the members (empty without any); a geometry set is not kept.</summary>
         Public Property Geometry As ESRI.ArcGIS.Geometry.IGeometry Implements IElement.Geometry
+            Get
+                Dim env As New ESRI.ArcGIS.Geometry.Envelope()
+                For Each el In _elements
+                    If el.Geometry IsNot Nothing Then env.Union(el.Geometry.Envelope)
+                Next
+                Return env
+            End Get
+            Set(value As ESRI.ArcGIS.Geometry.IGeometry)
+            End Set
+        End Property
         Public Property Name As String Implements IElementProperties.Name
         Public Property CustomProperty As Object Implements IElementProperties.CustomProperty
 

@@ -201,6 +201,9 @@ Public Class SyncEventsTests
                     ' Preview Trace and Accept Match of the multi-route line.
                     ClickRow(f, PID(lineM))
                     Press(f, "Preview Trace")
+                    ' Zoom to Record clears the trace and the outlines and outlines the event anew.
+                    Press(f, "Zoom to Record")
+                    Assert.Equal({"NHD_SYNC_EVENT"}, app.Map.Elements.Select(Function(el) CType(el, IElementProperties).Name))
                     Press(f, "Accept Match")
                     NoError(answers)
                 End Using
