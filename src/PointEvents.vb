@@ -696,6 +696,7 @@ Public Class PointEvents
         Dim pNetworkFlags As INetworkAnalysisExtFlags = pApp.FindExtensionByName("Utility Network Analyst")
         If pNetworkFlags IsNot Nothing Then pNetworkFlags.ClearFlags()
         Dim pActiveView As IActiveView = GetAV()
+        pActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
         For Each pFlag As clsEMFlag In pFlags
             If pNetworkFlags IsNot Nothing Then pNetworkFlags.AddEdgeFlag(pFlag)
             Try
@@ -708,7 +709,6 @@ Public Class PointEvents
                 logError(ex)
             End Try
         Next
-        pActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, Nothing)
     End Sub
 
     ''' <summary>Clears the last trace and sets StartLineFlag at the click; False when no flowline is there.</summary>

@@ -318,7 +318,7 @@ Namespace ESRI.ArcGIS.Display
     End Class
 
     ''' <summary>The screen display of a map: StartDrawing/SetSymbol/Draw*/FinishDrawing paint straight onto the map panel
-    ''' (Target); the panel's next repaint wipes it, as XOR feedback would be wiped.</summary>
+    ''' (Target), over a refresh asked for before; the panel's next repaint wipes it, as XOR feedback would be wiped.</summary>
     Public Class ScreenDisplay
         Implements IScreenDisplay
 
@@ -354,6 +354,7 @@ Namespace ESRI.ArcGIS.Display
         Public Sub StartDrawing(hDC As Integer, cacheID As Short) Implements IDisplay.StartDrawing
             FinishDrawing()
             If Target IsNot Nothing AndAlso Target.IsHandleCreated AndAlso Not Target.IsDisposed Then
+                Target.Update()
                 _graphics = Target.CreateGraphics()
                 _graphics.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
             End If

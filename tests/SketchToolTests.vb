@@ -198,6 +198,13 @@ Public Class SketchToolTests
                 Dim a, b As IPoint
                 Using answers As New ModalAnswers()
                     a = Click(app, -89.531, 45.0258)
+                    ' The green start flag is seen on the map at its point.
+                    Dim flag = CType(mdlShared.StartLineFlag.Geometry, IPoint)
+                    Dim at = app.MapPanel.PointToScreen(System.Drawing.Point.Round(app.Map.ScreenDisplay.Transformation.FromMapPoint(flag.X, flag.Y)))
+                    Using shot As New System.Drawing.Bitmap(1, 1), g = System.Drawing.Graphics.FromImage(shot)
+                        g.CopyFromScreen(at, System.Drawing.Point.Empty, New System.Drawing.Size(1, 1))
+                        Assert.Equal(System.Drawing.Color.Lime.ToArgb(), shot.GetPixel(0, 0).ToArgb())
+                    End Using
                     b = Click(app, -89.502, 45.004, 1)
                     NoError(answers)
                 End Using
