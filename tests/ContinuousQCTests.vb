@@ -50,6 +50,8 @@ Public Class ContinuousQCTests
     Private Shared Sub AddContinuousClass(ByVal app As ESRI.ArcGIS.Framework.IApplication, ByVal ws As IWorkspace, ByVal events As Object()())
         Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
         Dim fc As IFeatureClass
+        ' The tracking table is looked up through the module's host: the one that runs this set-up, not a test's before.
+        mdlShared.Application = app
         Using answers As New ModalAnswers()
             fc = mdlSharedNew.GenerateHemLayers(app, ws, "CONTLINE", "LINE", False, True, CType(flowlines, IGeoDataset).SpatialReference, flowlines.FeatureDataset)
             Assert.True(fc IsNot Nothing, String.Join("; ", answers.Shown))
