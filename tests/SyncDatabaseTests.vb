@@ -125,6 +125,16 @@ Public Class SyncDatabaseTests
         End Try
     End Sub
 
+    ''' <summary>A left click (iShift 1: Shift) of the current tool at the screen position of a map point.</summary>
+    Private Shared Sub Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0)
+        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
+        Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
+        tool.OnMouseMove(0, iShift, CInt(s.X), CInt(s.Y))
+        tool.OnMouseDown(1, iShift, CInt(s.X), CInt(s.Y))
+        tool.OnMouseUp(1, iShift, CInt(s.X), CInt(s.Y))
+        Application.DoEvents()
+    End Sub
+
     Private Shared Sub StartEditing(ByVal app As ArcMapApplication)
         Using New ModalAnswers()
             app.Editor.StartEditing()
@@ -349,12 +359,7 @@ Public Class SyncDatabaseTests
                           Assert.True(CType(Again(events(0)).ShapeCopy, IRelationalOperator).Within(app.Map.Extent))
                           ModalAnswers.FindButton(f, "Update Event").PerformClick()
                           Assert.Equal("Update Point Event", CStr(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single().SelectedItem))
-                          Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(-89.5055, 45.0062)
-                          Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
-                          tool.OnMouseMove(0, 0, CInt(s.X), CInt(s.Y))
-                          tool.OnMouseDown(1, 0, CInt(s.X), CInt(s.Y))
-                          tool.OnMouseUp(1, 0, CInt(s.X), CInt(s.Y))
-                          Application.DoEvents()
+                          Click(app, -89.5055, 45.0062)
                           Assert.Empty(answers.Shown)
                       End Using
                       Assert.Equal(1, CInt(Value(Again(events(0)), "SYNCAPPROVED")))
@@ -378,14 +383,8 @@ Public Class SyncDatabaseTests
                       Using answers As New ModalAnswers()
                           ModalAnswers.FindButton(f, "Update Event").PerformClick()
                           Assert.Equal("Update Line Event", CStr(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single().SelectedItem))
-                          Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
-                          For Each c In {Tuple.Create(-89.5056, 45.0062, 0), Tuple.Create(-89.5024, 45.0042, 1)}
-                              Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(c.Item1, c.Item2)
-                              tool.OnMouseMove(0, c.Item3, CInt(s.X), CInt(s.Y))
-                              tool.OnMouseDown(1, c.Item3, CInt(s.X), CInt(s.Y))
-                              tool.OnMouseUp(1, c.Item3, CInt(s.X), CInt(s.Y))
-                              Application.DoEvents()
-                          Next
+                          Click(app, -89.5056, 45.0062)
+                          Click(app, -89.5024, 45.0042, 1)
                           Assert.Empty(answers.Shown)
                       End Using
                       Dim updated = Rows(classes("HEMLINE")).Single()

@@ -97,8 +97,12 @@ Namespace StandIn.Hosts
             ToolCall(Sub(tool) tool.Refresh(0))
         End Sub
 
+        Private Function ActiveTool() As ITool
+            Return If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing)
+        End Function
+
         Private Sub ToolCall(ByVal action As Action(Of ITool))
-            Dim tool As ITool = If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing)
+            Dim tool As ITool = ActiveTool()
             If tool Is Nothing Then Return
             Try
                 action(tool)
@@ -119,7 +123,7 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
             Focus()
-            _downTool = If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing)
+            _downTool = ActiveTool()
             If e.Button = MouseButtons.Right Then
                 Dim handled As Boolean = False
                 ToolCall(Sub(tool) handled = tool.OnContextMenu(e.X, e.Y))
@@ -130,7 +134,7 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
             MyBase.OnMouseMove(e)
-            Dim tool As ITool = If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing)
+            Dim tool As ITool = ActiveTool()
             Dim bt = TryCast(tool, ESRI.ArcGIS.ADF.BaseClasses.BaseTool)
             Cursor = If(bt IsNot Nothing AndAlso bt.CursorObject IsNot Nothing, bt.CursorObject, Cursors.Default)
             ToolCall(Sub(x) x.OnMouseMove(ButtonCode(e.Button), ShiftCode(), e.X, e.Y))
@@ -138,7 +142,7 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
             MyBase.OnMouseUp(e)
-            If _downTool IsNot If(CurrentTool IsNot Nothing, CurrentTool.Invoke(), Nothing) Then Return
+            If _downTool IsNot ActiveTool() Then Return
             ToolCall(Sub(tool) tool.OnMouseUp(ButtonCode(e.Button), ShiftCode(), e.X, e.Y))
         End Sub
 
