@@ -462,6 +462,9 @@ Public NotInheritable Class clsImportAreas
 
 								Next pFld
 
+								' The ID picked in the Select Feature ID dialog, as CalcAttributes stores it in the other branch.
+								If CalcSrcFeatID AndAlso pAtTabTgt.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 Then pFeatTgt.Value(pAtTabTgt.FieldIndex(ehem_FieldName.SOURCE_FEATUREID)) = If(String.IsNullOrEmpty(SrcFeatID), CObj(DBNull.Value), SrcFeatID)
+
 								sNewGuid = UCase(GetNewGuid)
 
 								If pAtTabTgt.FieldIndex(ehem_FieldName.PERMANENT_IDENTIFIER) > -1 Then

@@ -265,8 +265,8 @@ Public NotInheritable Class clsMetadataCmds
                         Dialog_MetaSelSession.Activate()
                     End If
                 Else
-                    ' Stopping clears the shared tables and the selected session row. Dropping the
-                    ' dialog reference makes the next start create a new dialog.
+                    ' Stopping clears the shared tables and the selected session row. The dialog is
+                    ' closed and its reference dropped, so the next start creates a new dialog.
                     Table_FeatureToMetadata = Nothing
                     Table_Metadata = Nothing
                     Table_SourceCitation = Nothing
@@ -275,6 +275,7 @@ Public NotInheritable Class clsMetadataCmds
                     m_sCapt = "Start Session"
                     metadataSessionOn = False
                     MetadataSessRow = Nothing
+                    If Not Dialog_MetaSelSession Is Nothing Then Dialog_MetaSelSession.Close()
                     Dialog_MetaSelSession = Nothing
                 End If
 

@@ -133,19 +133,29 @@ Public Class AreaEventsTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Clicks the vertices with the sketch tool and finishes the sketch with a double-click on the last one: the
-    ''' map panel gets its second mouse-down, the double-click and the mouse-up.</summary>
-    Private Shared Sub Sketch(ByVal app As ArcMapApplication, ParamArray xy As Double())
-        Assert.Equal("HEM_Event_Sketch_Tool_10", CurrentTool(app))
-        For i As Integer = 0 To xy.Length - 1 Step 2
-            Click(app, xy(i), xy(i + 1))
-        Next
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(xy(xy.Length - 2), xy(xy.Length - 1))
-        For Each name In {"OnMouseDown", "OnDoubleClick", "OnMouseUp"}
+    ''' <summary>Mouse events of the map panel at the screen position of a map point, each with this click count (0: a move with no button).</summary>
+    Private Shared Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())
+        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
+        For Each name In names
             GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(app.MapPanel,
-                {New MouseEventArgs(MouseButtons.Left, 2, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0)})
+                {New MouseEventArgs(If(clicks = 0, MouseButtons.None, MouseButtons.Left), clicks, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0)})
         Next
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>A double-click on the map panel as Windows sends it: down, up, the second down with the double-click, up.</summary>
+    Private Shared Sub DoubleClick(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double)
+        Panel(app, x, y, 1, "OnMouseDown", "OnMouseUp")
+        Panel(app, x, y, 2, "OnMouseDown", "OnDoubleClick", "OnMouseUp")
+    End Sub
+
+    ''' <summary>Clicks the vertices with the sketch tool and finishes the sketch with a double-click on the last one.</summary>
+    Private Shared Sub Sketch(ByVal app As ArcMapApplication, ParamArray xy As Double())
+        Assert.Equal("HEM_Event_Sketch_Tool_10", CurrentTool(app))
+        For i As Integer = 0 To xy.Length - 3 Step 2
+            Click(app, xy(i), xy(i + 1))
+        Next
+        DoubleClick(app, xy(xy.Length - 2), xy(xy.Length - 1))
     End Sub
 
     Private Shared Function Area(ByVal f As IFeature) As Double
@@ -180,6 +190,24 @@ Public Class AreaEventsTests
         UseSelect(app, "Create Area Event - Partial Waterbody")
         Click(app, wbX, wbY)
         Sketch(app, xy)
+    End Sub
+
+    ' ---- M8 entire waterbody ----
+
+    <Fact>
+    Public Sub M8_ADoubleClickOnAWaterbodyMakesOneEventAndTheNextClickOnEmptyMapSelectsNothing()
+        Run(Sub(app)
+                Using answers As New ModalAnswers()
+                    UseSelect(app, "Create Area Event - Entire Waterbody")
+                    DoubleClick(app, 250, 50)
+                    Panel(app, 150, 150, 0, "OnMouseMove")
+                    Panel(app, 150, 150, 1, "OnMouseDown", "OnMouseUp")
+                    NoError(answers)
+                End Using
+                Dim ev = NewEvents(app).Single()
+                Assert.Equal(R2, CStr(Value(ev, "ReachCode")))
+                AssertArea(10000.0, Area(ev))
+            End Sub)
     End Sub
 
     ' ---- M9 partial waterbody ----

@@ -400,9 +400,12 @@ Public Class ImportTests
             Sub(app)
                 AddLayer(app, "Beds")
                 Choose("Create Area Event - Partial Waterbody", "HEMAREA")
+                Using New ModalAnswers(SrcSetup("No file"))
+                    ToggleItem(app).Execute()
+                End Using
                 SelectIn(app, "Beds", "OBJECTID > 0")
-                Dim report As New List(Of String)
-                Using answers As New ModalAnswers(Link("BedNo", "Source_DataDesc"), ReadReport(report))
+                Dim report As New List(Of String), listed As New List(Of String)
+                Using answers As New ModalAnswers(Link("BedNo", "Source_DataDesc"), PickId("BED-17", listed), PickId("BED-18", listed), ReadReport(report))
                     ClickCustomize(app, "clsImportAreas")
                     NoError(answers)
                 End Using
@@ -413,6 +416,8 @@ Public Class ImportTests
                 Assert.Equal(LOON, CStr(Value(ev, "ReachCode")))
                 Assert.Equal("Lake survey", CStr(Value(ev, "Source_Originator")))
                 Assert.Equal("17", CStr(Value(ev, "Source_DataDesc")))
+                ' The ID picked for the polygon, from capture's dialog.
+                Assert.Equal("BED-17", CStr(Value(ev, "Source_FeatureID")))
                 Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(ev, "Permanent_Identifier")))
                 Assert.Equal(0.000004, CType(CType(ev, IFeature).Shape, IArea).Area, 9)
             End Sub)

@@ -216,6 +216,12 @@ Public Class MetadataTests
                                      ClickMenu(app, 1)
                                      Assert.False(mdlShared.metadataSessionOn)
                                      Assert.Null(mdlShared.Table_Metadata)
+                                     ' Stopping with the session window left open closes it.
+                                     ClickMenu(app, 1)
+                                     Dim open = Shown(Of frmMetaSelSess)()
+                                     ClickMenu(app, 1)
+                                     Assert.False(mdlShared.metadataSessionOn)
+                                     Assert.True(open.IsDisposed)
                                  End Sub)
     End Sub
 

@@ -123,7 +123,9 @@ Namespace StandIn.Hosts
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
             Focus()
-            _downTool = ActiveTool()
+            ' As in ArcMap, the second press of a double-click is no mouse-down: the tool gets OnDblClick, and no mouse-up after it.
+            _downTool = If(e.Clicks > 1, Nothing, ActiveTool())
+            If e.Clicks > 1 Then Return
             If e.Button = MouseButtons.Right Then
                 Dim handled As Boolean = False
                 ToolCall(Sub(tool) handled = tool.OnContextMenu(e.X, e.Y))
