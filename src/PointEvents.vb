@@ -133,6 +133,7 @@ Public Class PointEvents
             If CalcSrcFeatID AndAlso pFeatureClass_Event.Fields.FindField("Source_FeatureID") > -1 Then
                 Dim frm As New frmSrcFeatID
                 frm.ShowDialog(New Win32Window(pApp.hWnd))
+                frm.Dispose()
             End If
 
             Dim pShape As IGeometry = Candidate.Feature.ShapeCopy
@@ -346,6 +347,7 @@ Public Class PointEvents
 
             Dim frm As New frmSelAtts With {.Feature1 = pFeature1, .Feature2 = pFeature2}
             frm.ShowDialog(New Win32Window(pApp.hWnd))
+            frm.Dispose()
             If Not frm.m_bOK Then Exit Sub
             Dim pKeep As IFeature = frm.SelectedFeat
             Dim pOther As IFeature = If(pKeep Is pFeature1, pFeature2, pFeature1)
@@ -438,6 +440,7 @@ Public Class PointEvents
             pApp.StatusBar.Message(0) = String.Format("Measured length: {0} {1}", Math.Round(dLength, 5), sUOM)
             Dim frm As New frmMeasureResults(sUOM, dLength)
             frm.ShowDialog(New Win32Window(pApp.hWnd))
+            frm.Dispose()
 
         Catch ex As COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)

@@ -210,6 +210,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
                         fFCRep.Text = "HEM: Convert HEM to NHD Summary"
                         ' Win32Window makes the report modal to the application window.
                         fFCRep.ShowDialog(New Win32Window(m_pApp.hWnd))
+                        fFCRep.Dispose()
 
                     End If
                 Else
@@ -297,6 +298,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHD
                     fFCRep.txtTextReport.Text = m_sSummaryText
                     fFCRep.Text = "HEM: Convert HEM to NHD Summary"
                     fFCRep.ShowDialog(New Win32Window(m_pApp.hWnd))
+                    fFCRep.Dispose()
 
                     Return True
                 End If

@@ -192,6 +192,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             frmTextOutput.Text = "HEM: Undo Convert HEM to NHD Summary"
             ' The report is shown modally and owned by the host application window.
             frmTextOutput.ShowDialog(New Win32Window(m_pApp.hWnd))
+            frmTextOutput.Dispose()
             Return True
 
         Catch ex As System.Runtime.InteropServices.COMException
@@ -295,6 +296,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             frmTextOutput.txtTextReport.Text = m_sSummaryText
             frmTextOutput.Text = "HEM: Undo Convert HEM to NHD Summary"
             frmTextOutput.ShowDialog(New Win32Window(m_pApp.hWnd))
+            frmTextOutput.Dispose()
             'update completed
 
             'cleanup

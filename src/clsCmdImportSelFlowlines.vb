@@ -231,6 +231,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
                         ' Parenting the dialog to the application window keeps it modal over the
                         ' application.
                         pGetSrcFeatTab.ShowDialog(New Win32Window(_pApplication.hWnd))
+                        pGetSrcFeatTab.Dispose()
                     End If
                 End If
             End If
@@ -403,6 +404,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
                 pTextReport.txtTextReport.Text = sReport
                 pTextReport.Text = "HEM: Import Flowlines Report"
                 pTextReport.ShowDialog(New Win32Window(_pApplication.hWnd))
+                pTextReport.Dispose()
             Else
                 If NewHEMID.Trim = "" Then
                 Else
@@ -517,11 +519,13 @@ Public NotInheritable Class clsCmdImportSelFlowlines
                 If String.IsNullOrEmpty(SrcFeatID.Trim) = True AndAlso SrcFeatIDCancel = False AndAlso CalcSrcFeatID = True AndAlso pAppTable_Event.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 Then
                     Dim GetSrcFeatTab As New frmSrcFeatID
                     GetSrcFeatTab.ShowDialog(New Win32Window(_pApplication.hWnd))
+                    GetSrcFeatTab.Dispose()
                 End If
             Else
                 If SrcFeatIDCancel = False AndAlso CalcSrcFeatID = True AndAlso pAppTable_Event.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 Then
                     Dim GetSrcFeatTab As New frmSrcFeatID
                     GetSrcFeatTab.ShowDialog(New Win32Window(_pApplication.hWnd))
+                    GetSrcFeatTab.Dispose()
                 End If
             End If
 
@@ -687,6 +691,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
             If CalcSrcFeatID = True AndAlso pAppTable_Event.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 Then
                 Dim GetSrcFeatTab As New frmSrcFeatID
                 GetSrcFeatTab.ShowDialog(New Win32Window(_pApplication.hWnd))
+                GetSrcFeatTab.Dispose()
             End If
 
             'event date

@@ -156,6 +156,7 @@ Public NotInheritable Class clsCmdSetSrcFeatID
                     ' CalcSrcFeatID as the form left it. If the form does not set it, the button
                     ' stays unchecked.
                     calcSrcFeatIdForm.ShowDialog(New Win32Window(m_pApp.hWnd))
+                    calcSrcFeatIdForm.Dispose()
                     m_bChecked = CalcSrcFeatID
                 End If
             Else

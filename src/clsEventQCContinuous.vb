@@ -258,6 +258,7 @@ Public Class clsEventQCContinuous
                     'if the form was closed in the normal manner.
                     Collection_EditFeatureClasses = Nothing
                     pSelEvtTabs.ShowDialog(New Win32Window(m_pApp.hWnd))
+                    pSelEvtTabs.Dispose()
                     'Abort if user clicks on the form's X
                     If Collection_EditFeatureClasses Is Nothing Then Exit Sub
                     'Use the SDE.Default version from the form and set the workspace to it.
@@ -389,6 +390,7 @@ Public Class clsEventQCContinuous
             'Use a global collection to hold user's selection in the form, then set global collection to empty before calling form.
             If Not Collection_EditFeatureClasses Is Nothing Then Collection_EditFeatureClasses.Clear()
             pSelEvtTabs.ShowDialog(New Win32Window(m_pApp.hWnd))
+            pSelEvtTabs.Dispose()
             'Use collection of user selected continuous event featureclasses to check.
             pEditFCs = Collection_EditFeatureClasses
             If pEditFCs Is Nothing Then Exit Sub

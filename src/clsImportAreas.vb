@@ -219,6 +219,7 @@ Public NotInheritable Class clsImportAreas
 			frmLink.FromLinkFC = pFLSrc.FeatureClass
 			frmLink.ToLinkFC = pFCTgt
 			frmLink.ShowDialog(New Win32Window(_pApplication.hWnd))
+			frmLink.Dispose()
 			' Waits one second after the link dialog closes before going on.
 			System.Threading.Thread.Sleep(1000)
 
@@ -246,6 +247,7 @@ Public NotInheritable Class clsImportAreas
 
 						frmObj = New frmGetSrcFeatIDTab
 						frmObj.ShowDialog(New Win32Window(_pApplication.hWnd))
+						frmObj.Dispose()
 
 					End If
 				End If
@@ -323,6 +325,7 @@ Public NotInheritable Class clsImportAreas
 
 								pFrmSrcID = New frmSrcFeatID
 								pFrmSrcID.ShowDialog(New Win32Window(_pApplication.hWnd))
+								pFrmSrcID.Dispose()
 
 							End If
 
@@ -549,6 +552,7 @@ GetNextFeature:
 			frmTxt.txtTextReport.Text = sResultsReport
 			frmTxt.Text = "HEM: Import Areas"
 			frmTxt.ShowDialog(New Win32Window(_pApplication.hWnd))
+			frmTxt.Dispose()
 
 		Catch ex1 As COMException
 			showErrorMessage(True, ex1, "COM Error.", Nothing)

@@ -264,6 +264,7 @@ Public NotInheritable Class clsImportLines
             pFormLinkFields.FromLinkFC = pFeatureLayer.FeatureClass
             pFormLinkFields.ToLinkFC = pFeatureClass_Target
             pFormLinkFields.ShowDialog(New Win32Window(_pApplication.hWnd))
+            pFormLinkFields.Dispose()
             System.Threading.Thread.Sleep(1000)
 
             ' Cancelling the link-field dialog only turns off linking, and the import still runs.
@@ -282,6 +283,7 @@ Public NotInheritable Class clsImportLines
                 If SrcFeatIdIsSet = False Then
                     pFormSrcFeatID_Tab = New frmGetSrcFeatIDTab()
                     pFormSrcFeatID_Tab.ShowDialog(New Win32Window(_pApplication.hWnd))
+                    pFormSrcFeatID_Tab.Dispose()
                 End If
             End If
 
@@ -375,6 +377,7 @@ Public NotInheritable Class clsImportLines
                                                 ' for every imported line.
                                                 pFormSrcFeatID = New frmSrcFeatID()
                                                 pFormSrcFeatID.ShowDialog(New Win32Window(_pApplication.hWnd))
+                                                pFormSrcFeatID.Dispose()
                                             End If
                                         End If
 
@@ -523,6 +526,7 @@ Public NotInheritable Class clsImportLines
             myReportForm.txtTextReport.Text = strLineImportReport
             myReportForm.Text = "HEM: Import Lines"
             myReportForm.ShowDialog(New Win32Window(_pApplication.hWnd))
+            myReportForm.Dispose()
         Catch ex As COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
         Catch ex As Exception

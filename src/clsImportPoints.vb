@@ -246,6 +246,7 @@ Public Class clsImportPoints
                 ' SrcFeatIdIsSet becomes True.
                 Dim frm As New frmGetSrcFeatIDTab
                 frm.ShowDialog(New Win32Window(_pApplication.hWnd))
+                frm.Dispose()
             End If
 
             'Clear existing flags from the flag Rubber Band
@@ -338,6 +339,7 @@ Public Class clsImportPoints
             frm.FromLinkFC = pFeatureLayer.FeatureClass
             frm.ToLinkFC = pFeatureClass_Target
             frm.ShowDialog(New Win32Window(_pApplication.hWnd))
+            frm.Dispose()
 
             System.Threading.Thread.Sleep(1000)
 
@@ -447,6 +449,7 @@ Public Class clsImportPoints
             frmTXT.txtTextReport.Text = sResults
             frmTXT.Text = "HEM: Import Points"
             Call frmTXT.ShowDialog(New Win32Window(_pApplication.hWnd))
+            frmTXT.Dispose()
 
         Catch cEx As COMException
             mdlShared.showErrorMessage(True, cEx, "COM Error.", Nothing)
@@ -558,6 +561,7 @@ Public Class clsImportPoints
             frmTXT.txtTextReport.Text = sResults
             frmTXT.Text = "HEM: Import Points"
             Call frmTXT.ShowDialog(New Win32Window(_pApplication.hWnd))
+            frmTXT.Dispose()
 
         Catch cEx As COMException
             mdlShared.showErrorMessage(True, cEx, "COM Error.", Nothing)

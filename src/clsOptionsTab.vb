@@ -109,6 +109,7 @@ Public NotInheritable Class clsOptionsTab
         ' The dialog is owned by the application's main window through its hWnd, so it stays above
         ' ArcMap and blocks it until closed.
         pfrmOptionsTab.ShowDialog(New Win32Window(m_application.hWnd))
+        pfrmOptionsTab.Dispose()
 
     End Sub
 

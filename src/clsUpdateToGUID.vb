@@ -169,6 +169,7 @@ Public NotInheritable Class clsUpdateToGUID
             fReport.Text = "HEM: Convert HEM Events to latest format Summary"
             ' Win32Window makes the report modal to the application window.
             fReport.ShowDialog(New Win32Window(m_pApp.hWnd))
+            fReport.Dispose()
 
         Catch comEx As COMException
             Cursor.Current = Cursors.Default

@@ -167,6 +167,7 @@ Public Class frmImportToEvents
         pFormLinkFields.FromLinkFC = pFeatureLayer.FeatureClass
         pFormLinkFields.ToLinkFC = pFeatureClass_Target
         pFormLinkFields.ShowDialog(New Win32Window(Application.hWnd))
+        pFormLinkFields.Dispose()
         If pFormLinkFields.StopImport Then Exit Sub
         Dim pAppField_LinkSource As ApplicationField = Nothing
         Dim pAppField_LinkTarget As ApplicationField = Nothing
@@ -177,6 +178,7 @@ Public Class frmImportToEvents
         If CalcSrcFeatID AndAlso pAppTable_Target.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 AndAlso Not SrcFeatIdIsSet Then
             Dim pFormSrcFeatIDTab As New frmGetSrcFeatIDTab
             pFormSrcFeatIDTab.ShowDialog(New Win32Window(Application.hWnd))
+            pFormSrcFeatIDTab.Dispose()
         End If
 
         ' The features are read first: the count sizes the progress bar, and no cursor stays open
@@ -425,6 +427,7 @@ Public Class frmImportToEvents
         If CalcSrcFeatID AndAlso pAppTable_Target.FieldIndex(ehem_FieldName.SOURCE_FEATUREID) > -1 Then
             Dim pFormSrcFeatID As New frmSrcFeatID
             pFormSrcFeatID.ShowDialog(New Win32Window(Application.hWnd))
+            pFormSrcFeatID.Dispose()
         End If
         MakeAware(pShape_Best, False, False)
         Dim pFeature As IFeature = pFeatureClass_Target.CreateFeature

@@ -186,6 +186,7 @@ Public Class frmMetaDefContInfo
             ' box that reaches here needs a Tag.
             showInputForm.fraText.Text = " " & txtBox.Tag & "   Max Char: " & txtBox.MaxLength
             showInputForm.ShowDialog(New Win32Window(Me.Handle))
+            showInputForm.Dispose()
 
             ' On cancel the current text comes back unchanged, so the caller's assignment leaves
             ' the box as it was.

@@ -124,6 +124,7 @@ Public Class frmMetaSelSess
             ' Lets the hide take effect before ShowDialog blocks this thread.
             System.Windows.Forms.Application.DoEvents()
             pFrm.ShowDialog()
+            pFrm.Dispose()
             ' Shown again owned by the application window so it stays in front of the map.
             Me.Show(New Win32Window(m_pApp.hWnd))
 

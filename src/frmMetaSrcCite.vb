@@ -570,6 +570,7 @@ Public Class frmMetaSrcCite
             frm.fraText.Text = " " & txtBox.Tag & "   Max Char: " & txtBox.MaxLength
 
             frm.ShowDialog(New Win32Window(Me.Handle))
+            frm.Dispose()
 
             ' A cancelled dialog returns "", which the caller reads as "keep the current text".
             If frm.UseText Then

@@ -121,6 +121,7 @@ Public Class frmSyncDatabase
                 Dim pSelVer As New frmSelVer
                 pSelVer.EnumVer = CType(pWorkspace, IVersionedWorkspace).Versions
                 pSelVer.ShowDialog(Me)
+                pSelVer.Dispose()
                 If String.IsNullOrEmpty(pSelVer.SelVer) Then Exit Sub
                 pWorkspace = CType(pWorkspace, IVersionedWorkspace).FindVersion(pSelVer.SelVer)
             End If
@@ -152,6 +153,7 @@ Public Class frmSyncDatabase
             Collection_EditFeatureClasses = Nothing
             Dim pSelEvtTabs As New frmSelEventTabs(pColl_Names, "Select Event Featureclasses for Batch Synchronization:")
             pSelEvtTabs.ShowDialog(Me)
+            pSelEvtTabs.Dispose()
             If Collection_EditFeatureClasses Is Nothing OrElse Collection_EditFeatureClasses.Count = 0 Then Exit Sub
             Dim pList_Names As New List(Of String)
             For Each sName As String In Collection_EditFeatureClasses

@@ -522,6 +522,7 @@ Public Class frmSyncEvents
             ' The selection dialog fills Collection_EditFeatureClasses; Nothing there means it was
             ' dismissed without a choice.
             pFrmSelEvtTab.ShowDialog(New Win32Window(Me.Handle))
+            pFrmSelEvtTab.Dispose()
 
             'Before I did this, if a user clicked X on the Select Editable Layers for Update
             'form they would get the form again.  This section will ensure that if the user
@@ -1270,9 +1271,13 @@ Public Class frmSyncEvents
             ' Rows added with Rows.Add and never accepted are in the Added state, so Delete
             ' removes them from the table outright. Rows.Count below already excludes this row; 5
             ' rows become 4.
+            ' The grid keeps its current row index, so when that is the last row the grid moves up one first and stays
+            ' inside the remaining rows.
+            Dim intLast As Integer = pRow.Table.Rows.Count - 1
+            If intLast > 0 AndAlso grdEvents.CurrentRowIndex = intLast Then grdEvents.CurrentRowIndex = intLast - 1
             pRow.Delete()
 
-            'Get the view of the event records, set the position in the grid to the position of the deleted row, and show the deleted row field values.
+            'Get the view of the event records and show their count.
             Dim pDS As DataSet
             Dim pDT As DataTable
             pDS = CType(grdEvents.DataSource, DataSet)

@@ -135,6 +135,7 @@ Partial Public Module mdlShared
             If CalcSrcFeatID = True And pFeature.Fields.FindField("Source_FeatureID") > -1 Then
                 Dim fSrcID As New frmSrcFeatID
                 fSrcID.ShowDialog(New Win32Window(m_pApp.hWnd))
+                fSrcID.Dispose()
             End If
 
             Dim sNewID As String
@@ -415,6 +416,7 @@ Partial Public Module mdlShared
                             .WBFeat = pWBFeat
                             .InputAuto = bAuto
                             .ShowDialog(New Win32Window(m_pApp.hWnd))
+                            .Dispose()
                             bValidate = .SuccessfulValidation
                         End With
                     End If

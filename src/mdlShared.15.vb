@@ -248,6 +248,7 @@ Partial Public Module mdlShared
                     ' The dialog is owned by the host application window, so it stays modal over
                     ' that window.
                     frmConfig.ShowDialog(New Win32Window(m_pApp.hWnd))   'HWND parent of this dialog
+                    frmConfig.Dispose()
                     ' If the user cancels, sKey remains empty and the default keyword is used.
                     If frmConfig.OK Then sKey = Trim(frmConfig.Keyword)
                     Return sKey

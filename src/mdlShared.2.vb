@@ -354,6 +354,7 @@ Partial Public Module mdlShared
                 ' Moves the caret to the start so the dialog opens scrolled to the top.
                 .txtTextReport.Select(0, 0)
                 .ShowDialog(New Win32Window(m_pApp.hWnd))
+                .Dispose()
             End With
 
         Catch ex As System.Runtime.InteropServices.COMException

@@ -307,6 +307,7 @@ Partial Public Module mdlShared
 
                 Dim frm As New frmSrcFeatID
                 frm.ShowDialog(New Win32Window(m_pApp.hWnd))
+                frm.Dispose()
             End If
 
 
@@ -615,6 +616,7 @@ Partial Public Module mdlShared
 
                 Dim frm As New frmSrcFeatID
                 frm.ShowDialog(New Win32Window(m_pApp.hWnd))
+                frm.Dispose()
             End If
 
             ' cast class to dataset interface

@@ -376,6 +376,7 @@ Partial Module mdlShared
                     ' The dialog is owned by the application's main window so it stays modal in
                     ' front of it.
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidates = Collection_MultiSelect
                         Exit Function
@@ -409,6 +410,7 @@ Partial Module mdlShared
                     .cmdOK.Text = "Delete"
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidates = Collection_MultiSelect
                         Exit Function
@@ -441,6 +443,7 @@ Partial Module mdlShared
                     .cmdOK.Text = "Copy"
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidates = Collection_MultiSelect
                         Exit Function
@@ -463,6 +466,7 @@ Partial Module mdlShared
                     .cmdOK.Text = "Create"
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidates = Collection_MultiSelect
                         Exit Function
@@ -484,6 +488,7 @@ Partial Module mdlShared
                     .cmdOK.Text = "Create"
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidates = Collection_MultiSelect
                         Exit Function
@@ -522,6 +527,7 @@ Partial Module mdlShared
                     .lblCandidates.Text = "More than one feature is within the search tolerance. Please select which geometry you would like the input point to snap to."
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ' The result is read from the shared Candidate value rather than from the
                         ' form. The EVENT types below read Candidate_EventSelect instead.
@@ -571,6 +577,7 @@ Partial Module mdlShared
                     .cmdOK.Text = "Create"
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidate = Candidate
                         Exit Function
@@ -592,6 +599,7 @@ Partial Module mdlShared
                     .m_Coll = pCollection_Candidates
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidate = Candidate_EventSelect
                         Exit Function
@@ -657,6 +665,7 @@ Partial Module mdlShared
                     .m_Coll = pCollection_Candidates
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidate = Candidate_EventSelect
                         Exit Function
@@ -687,6 +696,7 @@ Partial Module mdlShared
                     .m_Coll = pCollection_Candidates
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidate = Candidate_EventSelect
                         Exit Function
@@ -714,6 +724,7 @@ Partial Module mdlShared
                     .m_Coll = pCollection_Candidates
                     .LoadList()
                     .ShowDialog(New Win32Window(m_pApp.hWnd))
+                    .Dispose()
                     If .m_bOK Then
                         ChooseCandidate = Candidate_EventSelect
                         Exit Function

@@ -5,7 +5,8 @@ Imports System.Windows.Forms
 ''' test runs it: a timer on the UI thread ticks inside the modal loop, records each new modal
 ''' window and hands it the next queued answer. A modal window with no answer left is closed with
 ''' Cancel, so a test never hangs; Shown tells what appeared. A dialog that hides itself instead of
-''' ending by its DialogResult (under Mono the windows below it stay disabled) fails the test at Dispose.
+''' ending by its DialogResult (under Mono the windows below it stay disabled), or a project dialog left undisposed
+''' once the job is done, fails the test at Dispose.
 ''' </summary>
 Public NotInheritable Class ModalAnswers
     Implements IDisposable
@@ -72,5 +73,10 @@ Public NotInheritable Class ModalAnswers
         m_timer.Dispose()
         CheckOwners()
         If m_hidden.Count > 0 Then Throw New InvalidOperationException("A dialog was hidden instead of ended: " & String.Join(", ", m_hidden))
+        ' A project dialog dropped undisposed is finalised later, and under Mono that ends the process.
+        ' frmFlagBarrier is the project's default instance, kept for reuse.
+        Dim dropped = m_seen.Where(Function(f) Not f.IsDisposed AndAlso f.GetType().Assembly Is GetType(VELVATEC.EVVALIN.DORDEZO.clsEditEvents).Assembly AndAlso
+                                       TypeOf f IsNot VELVATEC.EVVALIN.DORDEZO.frmFlagBarrier).ToList()
+        If dropped.Count > 0 Then Throw New InvalidOperationException("A dialog was left undisposed: " & String.Join(", ", dropped.Select(Function(f) f.GetType().Name)))
     End Sub
 End Class

@@ -198,6 +198,8 @@ Public Class SyncEventsTests
                     ClickRow(f, PID(area))
                     Press(f, "Auto-Match")
                     Assert.Equal({PID(lineM)}, Listed(f))
+                    ' The grid takes the focus, as a click on the remaining row gives it, with its current row inside the rows.
+                    GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid(f), {EventArgs.Empty})
                     ' Preview Trace and Accept Match of the multi-route line.
                     ClickRow(f, PID(lineM))
                     Press(f, "Preview Trace")
