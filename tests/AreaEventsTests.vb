@@ -122,16 +122,6 @@ Public Class AreaEventsTests
         Return app.CurrentTool.Command.Name
     End Function
 
-    ''' <summary>A left click of the current tool at the screen position of a map point.</summary>
-    Private Shared Sub Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double)
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
-        Dim sx As Integer = CInt(Math.Round(s.X)), sy As Integer = CInt(Math.Round(s.Y))
-        Dim tool = CType(app.CurrentTool.Command, ITool)
-        tool.OnMouseMove(0, 0, sx, sy)
-        tool.OnMouseDown(1, 0, sx, sy)
-        tool.OnMouseUp(1, 0, sx, sy)
-        Application.DoEvents()
-    End Sub
 
     ''' <summary>Mouse events of the map panel at the screen position of a map point, each with this click count (0: a move with no button).</summary>
     Private Shared Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())

@@ -241,13 +241,7 @@ Public Class ContinuousQCTests
 
     ''' <summary>A left click (iShift 1: Shift) of the current tool at the screen position of a map point.</summary>
     Private Shared Sub Click(ByVal app As ArcMapApplication, ByVal p As IPoint, Optional ByVal iShift As Integer = 0)
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(p.X, p.Y)
-        Dim sx As Integer = CInt(Math.Round(s.X)), sy As Integer = CInt(Math.Round(s.Y))
-        Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
-        tool.OnMouseMove(0, iShift, sx, sy)
-        tool.OnMouseDown(1, iShift, sx, sy)
-        tool.OnMouseUp(1, iShift, sx, sy)
-        Application.DoEvents()
+        TestData.Click(app, p.X, p.Y, iShift)
     End Sub
 
     ''' <summary>mdlShared.Dialog_RepairCont (Friend), which the event code calls.</summary>

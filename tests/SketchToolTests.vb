@@ -78,19 +78,6 @@ Public Class SketchToolTests
         app.Map.Extent = New Envelope With {.XMin = x - r, .XMax = x + r, .YMin = y - r, .YMax = y + r}
     End Sub
 
-    ''' <summary>A left click (iShift: 1 Shift, 2 Ctrl) of the current tool at the screen position of a map point; the map
-    ''' point that position stands for.</summary>
-    Private Shared Function Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0) As IPoint
-        Dim t = app.Map.ScreenDisplay.Transformation
-        Dim s = t.FromMapPoint(x, y)
-        Dim sx As Integer = CInt(Math.Round(s.X)), sy As Integer = CInt(Math.Round(s.Y))
-        Dim tool = CType(app.CurrentTool.Command, ITool)
-        tool.OnMouseMove(0, iShift, sx, sy)
-        tool.OnMouseDown(1, iShift, sx, sy)
-        tool.OnMouseUp(1, iShift, sx, sy)
-        Application.DoEvents()
-        Return t.ToMapPoint(sx, sy)
-    End Function
 
     ''' <summary>The measure of flowline oid at its point nearest p.</summary>
     Private Shared Function MeasureAt(ByVal app As ArcMapApplication, ByVal oid As Integer, ByVal p As IPoint) As Double

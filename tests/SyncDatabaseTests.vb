@@ -125,15 +125,6 @@ Public Class SyncDatabaseTests
         End Try
     End Sub
 
-    ''' <summary>A left click (iShift 1: Shift) of the current tool at the screen position of a map point.</summary>
-    Private Shared Sub Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0)
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
-        Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
-        tool.OnMouseMove(0, iShift, CInt(s.X), CInt(s.Y))
-        tool.OnMouseDown(1, iShift, CInt(s.X), CInt(s.Y))
-        tool.OnMouseUp(1, iShift, CInt(s.X), CInt(s.Y))
-        Application.DoEvents()
-    End Sub
 
     Private Shared Sub StartEditing(ByVal app As ArcMapApplication)
         Using New ModalAnswers()

@@ -65,15 +65,6 @@ Public Class SyncEventsTests
         r.Store()
     End Sub
 
-    ''' <summary>A click (Shift+click with iShift 1) of the sketch tool at a map point.</summary>
-    Private Shared Sub Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0)
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
-        Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
-        tool.OnMouseMove(0, iShift, CInt(s.X), CInt(s.Y))
-        tool.OnMouseDown(1, iShift, CInt(s.X), CInt(s.Y))
-        tool.OnMouseUp(1, iShift, CInt(s.X), CInt(s.Y))
-        Application.DoEvents()
-    End Sub
 
     ''' <summary>Chooses task and target in the toolbar's combos and takes the sketch tool.</summary>
     Private Shared Sub UseSketch(ByVal app As ArcMapApplication, ByVal task As String, ByVal target As String)

@@ -7,7 +7,7 @@ Imports StandIn.Hosts
 ''' <summary>
 ''' Helpers the test classes share: a copy of the sample workspace (stubs/data) in a temp folder, a new field, a feature
 ''' added to a class, the rows of a class or table and a field's value by name, a combo box choice, a control found by
-''' name, the command items of a toolbar, and the check that no error box was shown.
+''' name, the command items of a toolbar, a click of the current tool at a map point, and the check that no error box was shown.
 ''' </summary>
 Friend Module TestData
 
@@ -90,6 +90,20 @@ Friend Module TestData
 
     Function ItemsOf(ByVal items As ToolStripItemCollection) As List(Of CommandItem)
         Return items.Cast(Of ToolStripItem)().Where(Function(v) TypeOf v.Tag Is CommandItem).Select(Function(v) CType(v.Tag, CommandItem)).ToList()
+    End Function
+
+    ' A left click (iShift: 1 Shift, 2 Ctrl) of the current tool at the screen position of a map point; the map point that
+    ' position stands for.
+    Function Click(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, Optional ByVal iShift As Integer = 0) As IPoint
+        Dim t = app.Map.ScreenDisplay.Transformation
+        Dim s = t.FromMapPoint(x, y)
+        Dim sx As Integer = CInt(Math.Round(s.X)), sy As Integer = CInt(Math.Round(s.Y))
+        Dim tool = CType(app.CurrentTool.Command, ESRI.ArcGIS.SystemUI.ITool)
+        tool.OnMouseMove(0, iShift, sx, sy)
+        tool.OnMouseDown(1, iShift, sx, sy)
+        tool.OnMouseUp(1, iShift, sx, sy)
+        Application.DoEvents()
+        Return t.ToMapPoint(sx, sy)
     End Function
 
     ' No error box among the modal windows seen.
