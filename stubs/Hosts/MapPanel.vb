@@ -124,8 +124,11 @@ Namespace StandIn.Hosts
             MyBase.OnMouseDown(e)
             Focus()
             ' As in ArcMap, the second press of a double-click is no mouse-down: the tool gets OnDblClick, and no mouse-up after it.
-            _downTool = If(e.Clicks > 1, Nothing, ActiveTool())
-            If e.Clicks > 1 Then Return
+            If e.Clicks > 1 Then
+                _downTool = Nothing
+                Return
+            End If
+            _downTool = ActiveTool()
             If e.Button = MouseButtons.Right Then
                 Dim handled As Boolean = False
                 ToolCall(Sub(tool) handled = tool.OnContextMenu(e.X, e.Y))
@@ -160,7 +163,6 @@ Namespace StandIn.Hosts
 
         Protected Overrides Sub OnDoubleClick(e As EventArgs)
             MyBase.OnDoubleClick(e)
-            _downTool = Nothing
             ToolCall(Sub(tool) tool.OnDblClick())
         End Sub
 
