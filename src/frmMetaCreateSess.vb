@@ -910,7 +910,6 @@ Public Class frmMetaCreateSess
             ' editor keeps the same length limit as the box.
             pDialog_ti.fraText.Text = " " & txtBox.Tag & "   Max Char: " & txtBox.MaxLength
             pDialog_ti.ShowDialog(New Win32Window(Me.Handle))
-            pDialog_ti.Dispose()
 
             ' When the editor is closed without accepting, the box keeps its current text.
             If pDialog_ti.UseText Then
@@ -918,6 +917,7 @@ Public Class frmMetaCreateSess
             Else
                 sInput = txtBox.Text
             End If
+            pDialog_ti.Dispose()
 
             Return sInput
 

@@ -186,11 +186,12 @@ Public Class frmMetaDefContInfo
             ' box that reaches here needs a Tag.
             showInputForm.fraText.Text = " " & txtBox.Tag & "   Max Char: " & txtBox.MaxLength
             showInputForm.ShowDialog(New Win32Window(Me.Handle))
+            Dim bUseText As Boolean = showInputForm.UseText
             showInputForm.Dispose()
 
             ' On cancel the current text comes back unchanged, so the caller's assignment leaves
             ' the box as it was.
-            If showInputForm.UseText Then
+            If bUseText Then
                 Return showInputForm.InputText
             Else
                 Return txtBox.Text

@@ -570,7 +570,6 @@ Public Class frmMetaSrcCite
             frm.fraText.Text = " " & txtBox.Tag & "   Max Char: " & txtBox.MaxLength
 
             frm.ShowDialog(New Win32Window(Me.Handle))
-            frm.Dispose()
 
             ' A cancelled dialog returns "", which the caller reads as "keep the current text".
             If frm.UseText Then
@@ -578,6 +577,7 @@ Public Class frmMetaSrcCite
             Else
                 sText = ""
             End If
+            frm.Dispose()
 
             Return sText
 

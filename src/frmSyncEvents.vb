@@ -1272,9 +1272,11 @@ Public Class frmSyncEvents
             ' removes them from the table outright. Rows.Count below already excludes this row; 5
             ' rows become 4.
             ' The grid keeps its current row index, so when that is the last row the grid moves up one first and stays
-            ' inside the remaining rows.
+            ' inside the remaining rows. When the only row goes, the grid's list allows no new row, so a click in the
+            ' empty grid starts no edit.
             Dim intLast As Integer = pRow.Table.Rows.Count - 1
             If intLast > 0 AndAlso grdEvents.CurrentRowIndex = intLast Then grdEvents.CurrentRowIndex = intLast - 1
+            If intLast = 0 Then CType(CType(grdEvents.BindingContext(grdEvents.DataSource, grdEvents.DataMember), CurrencyManager).List, DataView).AllowNew = False
             pRow.Delete()
 
             'Get the view of the event records and show their count.

@@ -6,10 +6,11 @@ Namespace ESRI.ArcGIS.Geometry
         esriGeometry2Dimension = 0
     End Enum
 
+    <Flags>
     Public Enum esriGeometryHitPartType
-        esriGeometryPartVertex = 0
-        esriGeometryPartBoundary = 1
-        esriGeometryPartEndpoint = 2
+        esriGeometryPartVertex = 1
+        esriGeometryPartBoundary = 2
+        esriGeometryPartEndpoint = 4
     End Enum
 
     Public Enum esriGeometryType

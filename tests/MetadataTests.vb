@@ -230,18 +230,20 @@ Public Class MetadataTests
     <Fact>
     Public Sub CreateWritesTheRecordAndLinksItsNewCitationToIt()
         Run(MakeWorkspace(False), Sub(app)
-                                      Using answers As New ModalAnswers()
+                                      Using answers As New ModalAnswers(EditorOK(", stereo"))
                                           Dim create = CreateRecord(app)
+                                          ' The text editor's OK text reaches the box.
+                                          PressCtrlE(Ctl(Of TextBox)(create, "txtProcDesc"))
                                           AddCitation(create, "Orthophotos 2010")
                                           Assert.True(create.Visible AndAlso create.Owner.Visible)
                                           Click(create, "cmdCreate")
-                                          Assert.Equal(2, answers.Shown.Count)
-                                          Assert.StartsWith("HEM Metadata | New Metadata record added to table.", answers.Shown(1))
+                                          Assert.Equal(3, answers.Shown.Count)
+                                          Assert.StartsWith("HEM Metadata | New Metadata record added to table.", answers.Shown(2))
                                       End Using
                                       Dim record = Rows(app, "HEMMetadata").Single()
                                       Dim id = Value(record, "META_PROCESSID")
                                       Assert.Matches("^\{[0-9A-F-]{36}\}$", id)
-                                      Assert.Equal("Digitized from 2010 photos", Value(record, "PROCESSDESCRIPTION"))
+                                      Assert.Equal("Digitized from 2010 photos, stereo", Value(record, "PROCESSDESCRIPTION"))
                                       Assert.Equal(New Date(2024, 3, 15), CDate(record.Value(record.Fields.FindField("PROCESSDATE"))))
                                       Dim cite = Rows(app, "HEMSourceCitation").Single()
                                       Assert.Equal("Orthophotos 2010", Value(cite, "TITLE"))
@@ -276,7 +278,7 @@ Public Class MetadataTests
     <Fact>
     Public Sub EditingACitationKeepsItsRecordAndIdentifier()
         Run(MakeWorkspace(True), Sub(app)
-                                     Using New ModalAnswers()
+                                     Using New ModalAnswers(EditorOK(", revised"))
                                          ClickMenu(app, 1)
                                          Dim sel = Shown(Of frmMetaSelSess)()
                                          SelectGridRow(sel, "dgMetaSess", 0)
@@ -287,7 +289,7 @@ Public Class MetadataTests
                                          Click(edit, "cmdEdit")
                                          Dim cite = Shown(Of frmMetaSrcCite)()
                                          Assert.Equal("Survey notes", Ctl(Of TextBox)(cite, "txtTitle").Text)
-                                         Ctl(Of TextBox)(cite, "txtTitle").Text = "Survey notes, revised"
+                                         PressCtrlE(Ctl(Of TextBox)(cite, "txtTitle"))
                                          Click(cite, "cmdOK")
                                          Click(edit, "cmdCreate")
                                      End Using

@@ -85,11 +85,17 @@ Public Class OptionsAndHelpTests
                                        End Sub,
                                        Sub(f)
                                            Ctl(Of TextBox)(f, "txtContOrg").Text = "River Office"
-                                           f.BeginInvoke(New Action(Sub() ModalAnswers.FindButton(f, "Save as Default").PerformClick()))
-                                       End Sub)
+                                           Ctl(Of TextBox)(f, "txtMetaVersion").Text = "FGDC"
+                                           f.BeginInvoke(New Action(Sub()
+                                                                        PressCtrlE(Ctl(Of TextBox)(f, "txtMetaVersion"))
+                                                                        ModalAnswers.FindButton(f, "Save as Default").PerformClick()
+                                                                    End Sub))
+                                       End Sub,
+                                       EditorOK("-STD-001"))
                     Click(app, "clsOptionsTab")
                 End Using
                 Assert.Equal("River Office", System.Xml.Linq.XDocument.Load(UserConfig).Root.Element("ContInfoContOrg").Value)
+                Assert.Equal("FGDC-STD-001", mdlShared.GetHEMConfigByKey(HEMConfig.MetaStandardVersion))
             End Sub)
     End Sub
 

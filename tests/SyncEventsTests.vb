@@ -190,7 +190,8 @@ Public Class SyncEventsTests
                     Press(f, "Auto-Match")
                     Assert.Equal({PID(lineM)}, Listed(f))
                     ' The grid takes the focus, as a click on the remaining row gives it, with its current row inside the rows.
-                    GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid(f), {EventArgs.Empty})
+                    Dim focus = Sub() GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid(f), {EventArgs.Empty})
+                    focus()
                     ' Preview Trace and Accept Match of the multi-route line.
                     ClickRow(f, PID(lineM))
                     Press(f, "Preview Trace")
@@ -199,9 +200,11 @@ Public Class SyncEventsTests
                     Assert.Equal({"NHD_SYNC_EVENT"}, app.Map.Elements.Select(Function(el) CType(el, IElementProperties).Name))
                     Press(f, "Accept Match")
                     NoError(answers)
+                    Assert.Empty(Listed(f))
+                    Assert.Equal("Events to synchronize (0):", Grid(f).CaptionText)
+                    ' A click in the emptied grid gives it the focus too.
+                    focus()
                 End Using
-                Assert.Empty(Listed(f))
-                Assert.Equal("Events to synchronize (0):", Grid(f).CaptionText)
 
                 ' The events carry their reach's latest date now.
                 For Each r In Rows(CType(ClassOf(app, "HEMPOINT"), ITable)).Concat(Rows(CType(ClassOf(app, "HEMLINE"), ITable))).Concat(Rows(app, "HEMLINEM_M"))
