@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Geodatabase
 Imports StandIn.Hosts
@@ -154,8 +153,7 @@ Public Class ArcMapHostTests
             Dim t = app.Map.ScreenDisplay.Transformation
             Dim p = t.FromMapPoint(50, 0)
             For Each name In {"OnMouseDown", "OnMouseUp"}
-                GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app.MapPanel,
-                    {New MouseEventArgs(MouseButtons.Left, 1, CInt(p.X), CInt(p.Y), 0)})
+                Raise(app.MapPanel, name, New MouseEventArgs(MouseButtons.Left, 1, CInt(p.X), CInt(p.Y), 0))
             Next
             Assert.InRange(tool.Clicked.X, 50 - 2 * t.Resolution, 50 + 2 * t.Resolution)
             Assert.InRange(tool.Clicked.Y, -2 * t.Resolution, 2 * t.Resolution)

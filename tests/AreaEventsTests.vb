@@ -127,8 +127,7 @@ Public Class AreaEventsTests
     Private Shared Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())
         Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
         For Each name In names
-            GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(app.MapPanel,
-                {New MouseEventArgs(If(clicks = 0, MouseButtons.None, MouseButtons.Left), clicks, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0)})
+            Raise(app.MapPanel, name, New MouseEventArgs(If(clicks = 0, MouseButtons.None, MouseButtons.Left), clicks, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0))
         Next
         Application.DoEvents()
     End Sub

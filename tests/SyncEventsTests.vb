@@ -143,7 +143,7 @@ Public Class SyncEventsTests
         Dim cm = CType(g.BindingContext(g.DataSource, g.DataMember), CurrencyManager)
         Dim view = CType(cm.List, DataView)
         cm.Position = Enumerable.Range(0, view.Count).Single(Function(i) CStr(view(i)("Permanent_Identifier")) = sPID)
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
+        Raise(g, "OnClick", EventArgs.Empty)
     End Sub
 
     Private Shared Sub Press(ByVal f As frmSyncEvents, ByVal text As String)
@@ -190,8 +190,7 @@ Public Class SyncEventsTests
                     Press(f, "Auto-Match")
                     Assert.Equal({PID(lineM)}, Listed(f))
                     ' The grid takes the focus, as a click on the remaining row gives it, with its current row inside the rows.
-                    Dim focus = Sub() GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid(f), {EventArgs.Empty})
-                    focus()
+                    Raise(Grid(f), "OnEnter", EventArgs.Empty)
                     ' Preview Trace and Accept Match of the multi-route line.
                     ClickRow(f, PID(lineM))
                     Press(f, "Preview Trace")
@@ -203,7 +202,7 @@ Public Class SyncEventsTests
                     Assert.Empty(Listed(f))
                     Assert.Equal("Events to synchronize (0):", Grid(f).CaptionText)
                     ' A click in the emptied grid gives it the focus too.
-                    focus()
+                    Raise(Grid(f), "OnEnter", EventArgs.Empty)
                 End Using
 
                 ' The events carry their reach's latest date now.

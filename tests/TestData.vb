@@ -7,7 +7,7 @@ Imports StandIn.Hosts
 ''' <summary>
 ''' Helpers the test classes share: a copy of the sample workspace (stubs/data) in a temp folder, a new field, a feature
 ''' added to a class, the rows of a class or table and a field's value by name, a combo box choice, a control found by
-''' name, the command items of a toolbar, a click of the current tool at a map point, Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
+''' name, the command items of a toolbar, a click of the current tool at a map point, a control's event raised, Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
 ''' </summary>
 Friend Module TestData
 
@@ -106,9 +106,14 @@ Friend Module TestData
         Return t.ToMapPoint(sx, sy)
     End Function
 
+    ' Raises a control's event through its protected On... method (e.g. "OnMouseDown"), as the user's input does.
+    Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
     ' Ctrl+E in a metadata box opens the text editor; the answer EditorOK adds text to the editor's and presses OK.
     Sub PressCtrlE(ByVal box As TextBox)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.E Or Keys.Control)})
+        Raise(box, "OnKeyDown", New KeyEventArgs(Keys.E Or Keys.Control))
     End Sub
 
     Function EditorOK(ByVal more As String) As Action(Of Form)
