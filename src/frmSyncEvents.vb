@@ -784,8 +784,9 @@ Public Class frmSyncEvents
             'Set the binding of the datagrid to the dataset.
             pGrid.SetDataBinding(pDS, "EventRecords")
             ' Read-only so the Status and identifier values used as lookup keys cannot be edited
-            ' in the grid.
+            ' in the grid; its list allows no new row, so a click in the grid starts no edit.
             pGrid.ReadOnly = True
+            CType(CType(pGrid.BindingContext(pGrid.DataSource, pGrid.DataMember), CurrencyManager).List, DataView).AllowNew = False
 
             'CLEAR THE COLLECTION OF EVENTS THAT CAN BE SYNCHRONIZED (THOSE SHOWN ON THE GRID) **************
             m_collSyncEvents = New Collection
@@ -1272,11 +1273,9 @@ Public Class frmSyncEvents
             ' removes them from the table outright. Rows.Count below already excludes this row; 5
             ' rows become 4.
             ' The grid keeps its current row index, so when that is the last row the grid moves up one first and stays
-            ' inside the remaining rows. When the only row goes, the grid's list allows no new row, so a click in the
-            ' empty grid starts no edit.
+            ' inside the remaining rows.
             Dim intLast As Integer = pRow.Table.Rows.Count - 1
             If intLast > 0 AndAlso grdEvents.CurrentRowIndex = intLast Then grdEvents.CurrentRowIndex = intLast - 1
-            If intLast = 0 Then CType(CType(grdEvents.BindingContext(grdEvents.DataSource, grdEvents.DataMember), CurrencyManager).List, DataView).AllowNew = False
             pRow.Delete()
 
             'Get the view of the event records and show their count.

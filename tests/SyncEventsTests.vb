@@ -217,10 +217,22 @@ Public Class SyncEventsTests
                 Assert.True(CType(CType(areaNow.ShapeCopy, ITopologicalOperator).Buffer(-0.00001), IRelationalOperator).Within(lake))
                 Assert.True(CType(areaNow.Shape, IArea).Area < CType(area.ShapeCopy, IArea).Area)
 
-                ' Closing the dialog and clicking again lists nothing.
+                ' Closing the dialog and clicking again lists nothing, and a click in that empty grid starts no new row,
+                ' whose empty Status the grid could not paint.
                 f.Close()
                 SelectAllEvents(app)
-                Assert.Empty(Listed(OpenSync(app)))
+                f = OpenSync(app)
+                Assert.Empty(Listed(f))
+                Dim g = Grid(f)
+                Dim x = g.RowHeaderWidth + g.TableStyles(0).GridColumnStyles(0).Width + 5
+                Dim y = Enumerable.Range(0, g.Height).Last(Function(v) g.HitTest(x, v).Type = DataGrid.HitTestType.ColumnHeader) + 5
+                Dim failed As Exception = Nothing
+                Dim onFail As Threading.ThreadExceptionEventHandler = Sub(s, e) failed = e.Exception
+                AddHandler Application.ThreadException, onFail
+                Raise(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+                g.Refresh()
+                RemoveHandler Application.ThreadException, onFail
+                Assert.Null(failed)
             End Sub)
     End Sub
 
