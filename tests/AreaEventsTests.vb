@@ -122,7 +122,6 @@ Public Class AreaEventsTests
         Return app.CurrentTool.Command.Name
     End Function
 
-
     ''' <summary>Mouse events of the map panel at the screen position of a map point, each with this click count (0: a move with no button).</summary>
     Private Shared Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())
         Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)

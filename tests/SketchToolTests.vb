@@ -78,7 +78,6 @@ Public Class SketchToolTests
         app.Map.Extent = New Envelope With {.XMin = x - r, .XMax = x + r, .YMin = y - r, .YMax = y + r}
     End Sub
 
-
     ''' <summary>The measure of flowline oid at its point nearest p.</summary>
     Private Shared Function MeasureAt(ByVal app As ArcMapApplication, ByVal oid As Integer, ByVal p As IPoint) As Double
         Dim line = CType(ClassOf(app, "NHDFlowline").GetFeature(oid).ShapeCopy, IPolyline)

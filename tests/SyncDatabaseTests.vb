@@ -125,7 +125,6 @@ Public Class SyncDatabaseTests
         End Try
     End Sub
 
-
     Private Shared Sub StartEditing(ByVal app As ArcMapApplication)
         Using New ModalAnswers()
             app.Editor.StartEditing()

@@ -65,7 +65,6 @@ Public Class SyncEventsTests
         r.Store()
     End Sub
 
-
     ''' <summary>Chooses task and target in the toolbar's combos and takes the sketch tool.</summary>
     Private Shared Sub UseSketch(ByVal app As ArcMapApplication, ByVal task As String, ByVal target As String)
         mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single().SelectedItem = task
