@@ -957,6 +957,8 @@ Public Class frmSyncEvents
             'Set the column style of the datagrid
             pGrid.TableStyles.Add(pDGT)
             pGrid.CaptionText = "Events to synchronize (" & pDT.Rows.Count.ToString & "):"
+            ' A grid with no rows takes no focus, so no key moves its current cell.
+            pGrid.Enabled = pDT.Rows.Count > 0
 
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
@@ -1286,6 +1288,7 @@ Public Class frmSyncEvents
             Dim intCount As Integer
             intCount = pDT.Rows.Count
             grdEvents.CaptionText = "Events to synchronize (" & intCount.ToString & "):"
+            grdEvents.Enabled = intCount > 0
 
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)

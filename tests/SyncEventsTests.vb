@@ -200,8 +200,8 @@ Public Class SyncEventsTests
                     NoError(answers)
                     Assert.Empty(Listed(f))
                     Assert.Equal("Events to synchronize (0):", Grid(f).CaptionText)
-                    ' A click in the emptied grid gives it the focus too.
-                    Raise(Grid(f), "OnEnter", EventArgs.Empty)
+                    ' The emptied grid refuses the focus, so no key reaches it.
+                    Assert.False(Grid(f).Focus())
                 End Using
 
                 ' The events carry their reach's latest date now.
@@ -216,13 +216,14 @@ Public Class SyncEventsTests
                 Assert.True(CType(CType(areaNow.ShapeCopy, ITopologicalOperator).Buffer(-0.00001), IRelationalOperator).Within(lake))
                 Assert.True(CType(areaNow.Shape, IArea).Area < CType(area.ShapeCopy, IArea).Area)
 
-                ' Closing the dialog and clicking again lists nothing, and a click in that empty grid starts no new row,
-                ' whose empty Status the grid could not paint.
+                ' Closing the dialog and clicking again lists nothing; that empty grid refuses the focus, and a click in it
+                ' starts no new row, whose empty Status the grid could not paint.
                 f.Close()
                 SelectAllEvents(app)
                 f = OpenSync(app)
                 Assert.Empty(Listed(f))
                 Dim g = Grid(f)
+                Assert.False(g.Focus())
                 Dim x = g.RowHeaderWidth + g.TableStyles(0).GridColumnStyles(0).Width + 5
                 Dim y = Enumerable.Range(0, g.Height).Last(Function(v) g.HitTest(x, v).Type = DataGrid.HitTestType.ColumnHeader) + 5
                 Dim failed As Exception = Nothing
