@@ -201,6 +201,8 @@ Public Class PointEvents
                 Candidate_EventSelect.SuccessfulEdit = True
                 ' The next update starts from a new selection.
                 SelEventComplete = False
+                'Check to see if HEM sync tool is currently running.  If so, refresh grid
+                If Not Dialog_SyncEvents Is Nothing Then Dialog_SyncEvents.RefreshGridRow()
             End If
 
         Catch ex As COMException

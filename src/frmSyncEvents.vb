@@ -1279,6 +1279,8 @@ Public Class frmSyncEvents
             Dim intLast As Integer = pRow.Table.Rows.Count - 1
             If intLast > 0 AndAlso grdEvents.CurrentRowIndex = intLast Then grdEvents.CurrentRowIndex = intLast - 1
             pRow.Delete()
+            ' The buttons act on no event until another row is clicked.
+            m_CurrSelectedEvent = Nothing
 
             'Get the view of the event records and show their count.
             Dim pDS As DataSet

@@ -253,6 +253,7 @@ Partial Public Module mdlShared
                     ' NewOIDs holds this OID only for the grid refresh and is emptied straight
                     ' afterwards.
                     Dialog_QAQC.NewOIDs.Add(CStr(pFeature.OID))
+                    Dialog_QAQC.NewOIDs.Add(CStr(m_pOrigAreaFeat.OID)) ' drops the row of the deleted original
                     Dialog_QAQC.UpdateDataGrid()
                     Dialog_QAQC.NewOIDs.RemoveAll()
                 End If
@@ -264,6 +265,7 @@ Partial Public Module mdlShared
                         pFeature.Store()
                     End If
                     Dialog_ImportToEventsQC.NewOIDs.Add(CStr(pFeature.OID))
+                    Dialog_ImportToEventsQC.NewOIDs.Add(CStr(m_pOrigAreaFeat.OID))
                     Dialog_ImportToEventsQC.UpdateDataGrid()
                     Dialog_ImportToEventsQC.NewOIDs.RemoveAll()
                 End If
@@ -321,6 +323,7 @@ Partial Public Module mdlShared
                 Exit Try
             Else
                 m_pOrigAreaFeat = Candidate_EventSelect.Feature
+                UpdateAreaEventClass = CType(m_pOrigAreaFeat.Class, IFeatureClass)
                 SelEventComplete = True
                 'Set Sketch tool
                 pCmdItem = Application.Document.CommandBars.Find("HEM_Event_Sketch_Tool_10", False, False)

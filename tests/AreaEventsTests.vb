@@ -90,10 +90,7 @@ Public Class AreaEventsTests
                 app.Editor.StartEditing()
             End Using
             ' The user picks the area class in the Editor toolbar's Target list.
-            Dim target = EditorList(app, "Target")
-            target.ComboBox.DroppedDown = True
-            target.SelectedItem = "AreaEvt"
-            target.ComboBox.DroppedDown = False
+            ChooseTarget(app, "AreaEvt")
             app.Map.Extent = New Envelope With {.XMin = -20, .XMax = 320, .YMin = -20, .YMax = 320}
             mdlShared.ValidateAreaEvents = True
             mdlShared.AllowNullBlankReach = False
@@ -107,43 +104,11 @@ Public Class AreaEventsTests
         End Try
     End Sub
 
-    Private Shared Function EditorList(ByVal app As ArcMapApplication, ByVal name As String) As ToolStripComboBox
-        Return app.Toolbars.First().Items.OfType(Of ToolStripComboBox)().Single(Function(c) c.ToolTipText = name)
-    End Function
-
     ''' <summary>Chooses task and target in the toolbar's combos and makes the Select tool current as its button does.</summary>
     Private Shared Sub UseSelect(ByVal app As ArcMapApplication, ByVal task As String)
         Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task)
         Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), "AreaEvt")
         app.CommandBars.Find("HEM_Event_Select").Execute()
-    End Sub
-
-    Private Shared Function CurrentTool(ByVal app As ArcMapApplication) As String
-        Return app.CurrentTool.Command.Name
-    End Function
-
-    ''' <summary>Mouse events of the map panel at the screen position of a map point, each with this click count (0: a move with no button).</summary>
-    Private Shared Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())
-        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
-        For Each name In names
-            Raise(app.MapPanel, name, New MouseEventArgs(If(clicks = 0, MouseButtons.None, MouseButtons.Left), clicks, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0))
-        Next
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>A double-click on the map panel as Windows sends it: down, up, the second down with the double-click, up.</summary>
-    Private Shared Sub DoubleClick(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double)
-        Panel(app, x, y, 1, "OnMouseDown", "OnMouseUp")
-        Panel(app, x, y, 2, "OnMouseDown", "OnDoubleClick", "OnMouseUp")
-    End Sub
-
-    ''' <summary>Clicks the vertices with the sketch tool and finishes the sketch with a double-click on the last one.</summary>
-    Private Shared Sub Sketch(ByVal app As ArcMapApplication, ParamArray xy As Double())
-        Assert.Equal("HEM_Event_Sketch_Tool_10", CurrentTool(app))
-        For i As Integer = 0 To xy.Length - 3 Step 2
-            Click(app, xy(i), xy(i + 1))
-        Next
-        DoubleClick(app, xy(xy.Length - 2), xy(xy.Length - 1))
     End Sub
 
     Private Shared Function Area(ByVal f As IFeature) As Double

@@ -387,6 +387,21 @@ Public Class SyncDatabaseTests
                           Assert.Empty(answers.Shown)
                       End Using
 
+                      ' Update Event on the area by a polygon drawn inside Loon Lake on the area class: the original's
+                      ' row leaves the list, the new event's takes its place.
+                      layers.SelectedIndex = 2
+                      Dim original = CInt(grid.Rows(0).Cells("OBJECTID").Value)
+                      Using answers As New ModalAnswers()
+                          grid.Rows(0).Selected = True
+                          ModalAnswers.FindButton(f, "Update Event").PerformClick()
+                          ChooseTarget(app, "HEMAREA")
+                          Sketch(app, -89.524, 45.019, -89.52, 45.019, -89.52, 45.022, -89.524, 45.022)
+                          Assert.Empty(answers.Shown)
+                      End Using
+                      Dim area = Rows(classes("HEMAREA")).Single()
+                      Assert.NotEqual(original, area.OID)
+                      Assert.Equal({area.OID}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CInt(r.Cells("OBJECTID").Value)).ToArray())
+
                       f.Close()
                       Assert.Null(ModuleValue("Dialog_QAQC"))
                       Assert.False(mdlShared.SyncQCIsOn)

@@ -157,9 +157,11 @@ Public Class SyncEventsTests
         Run(Sub(app)
                 MakeLineAndPointEvents(app)
                 ' Events made in 2009: those on reach ...105 (the _M row for it on the multi-route event) and an area
-                ' event on Loon Lake reaching beyond its shore. Mud Pond's area event is up to date.
+                ' event on Loon Lake reaching beyond its shore; the point on ...101 has no date. Mud Pond's area event is up to date.
                 Dim points = Rows(CType(ClassOf(app, "HEMPOINT"), ITable))
                 Dim point6 = points.Single(Function(r) CStr(Value(r, "ReachCode")) = REACH6)
+                Dim point1 = points.Single(Function(r) CStr(Value(r, "ReachCode")) = "07070003000101")
+                SetDate(point1, DBNull.Value)
                 Dim line6 = Rows(CType(ClassOf(app, "HEMLINE"), ITable)).Single()
                 Dim lineM = Rows(CType(ClassOf(app, "HEMLINEM"), ITable)).Single()
                 Assert.Equal(REACH6_DATE, CDate(Value(point6, "ReachSMDate")))
@@ -171,8 +173,8 @@ Public Class SyncEventsTests
                 SelectAllEvents(app)
 
                 Dim f = OpenSync(app)
-                Assert.Equal({PID(point6), PID(line6), PID(lineM), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(f))
-                Assert.Equal("Events to synchronize (4):", Grid(f).CaptionText)
+                Assert.Equal({PID(point6), PID(point1), PID(line6), PID(lineM), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(f))
+                Assert.Equal("Events to synchronize (5):", Grid(f).CaptionText)
 
                 Using answers As New ModalAnswers()
                     ' A row click flashes the event and outlines it; Zoom to Record shows it.
@@ -187,6 +189,10 @@ Public Class SyncEventsTests
                     Press(f, "Auto-Match")
                     ClickRow(f, PID(area))
                     Press(f, "Auto-Match")
+                    ' Edit Points of the point by a click on flowline 1 rewrites it and takes it off the list.
+                    ClickRow(f, PID(point1))
+                    Press(f, "Edit Points")
+                    Click(app, -89.532, 45.0265)
                     Assert.Equal({PID(lineM)}, Listed(f))
                     ' The grid takes the focus, as a click on the remaining row gives it, with its current row inside the rows.
                     Raise(Grid(f), "OnEnter", EventArgs.Empty)
@@ -199,6 +205,11 @@ Public Class SyncEventsTests
                     Press(f, "Accept Match")
                     NoError(answers)
                     Assert.Empty(Listed(f))
+                    ' The accepted event is no longer the one the buttons act on: nothing is written again.
+                    Press(f, "Preview Trace")
+                    Press(f, "Accept Match")
+                    Assert.Contains(answers.Shown, Function(s) s.Contains("No feature is currently selected."))
+                    Assert.Single(Rows(CType(ClassOf(app, "HEMLINEM"), ITable)))
                     Assert.Equal("Events to synchronize (0):", Grid(f).CaptionText)
                     ' The emptied grid refuses the focus, so no key reaches it.
                     Assert.False(Grid(f).Focus())
@@ -240,7 +251,7 @@ Public Class SyncEventsTests
 
     ''' <summary>An event is out of date when its ReachSMDate is null or earlier than its reach's latest date; an equal
     ''' date is not. A multi-route event goes by its _M rows, and one null or earlier row is enough. A null date does
-    ''' not stop the search.</summary>
+    ''' not stop the search. Edit Points of a listed area event writes the polygon drawn in its place.</summary>
     <Fact>
     Public Sub M20_NullDatesAndEachMultiRouteRowAreComparedWithTheLatestReachDate()
         Run(Sub(app)
@@ -257,7 +268,23 @@ Public Class SyncEventsTests
                 SetDate(Rows(app, "HEMLINEM_M").Single(Function(r) CStr(Value(r, "ReachCode")) = "07070003000103"), DBNull.Value)
                 SetDate(area, New Date(2012, 6, 13))
                 SelectAllEvents(app)
-                Assert.Equal({PID(point1), PID(lineM), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(OpenSync(app)))
+                Dim f = OpenSync(app)
+                Assert.Equal({PID(point1), PID(lineM), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(f))
+
+                ' Edit Points of the area event with no Select Event pass before it: the polygon drawn on the area
+                ' class takes the original's place and its row leaves the list.
+                Using answers As New ModalAnswers()
+                    ClickRow(f, PID(area))
+                    Press(f, "Edit Points")
+                    ChooseTarget(app, "HEMAREA")
+                    Sketch(app, -89.505, 45.0215, -89.503, 45.0215, -89.503, 45.023, -89.505, 45.023)
+                    Assert.Empty(answers.Shown)
+                End Using
+                Assert.Equal({PID(point1), PID(lineM)}.OrderBy(Function(s) s).ToArray(), Listed(f))
+                Dim areaNow = Rows(ClassOf(app, "HEMAREA")).Single()
+                Assert.Equal(PID(area), PID(areaNow))
+                Assert.NotEqual(area.OID, areaNow.OID)
+                Assert.InRange(CType(areaNow.Shape, IArea).Area, 0.0000027, 0.0000033)
             End Sub)
     End Sub
 

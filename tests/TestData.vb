@@ -7,7 +7,8 @@ Imports StandIn.Hosts
 ''' <summary>
 ''' Helpers the test classes share: a copy of the sample workspace (stubs/data) in a temp folder, a new field, a feature
 ''' added to a class, the rows of a class or table and a field's value by name, a combo box choice, a control found by
-''' name, the command items of a toolbar, a click of the current tool at a map point, a control's event raised, Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
+''' name, the command items of a toolbar, the Editor toolbar's lists and its Target choice, the current tool, a click of the current tool at a map point,
+''' map panel mouse events, a double-click and a sketch, a control's event raised, Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
 ''' </summary>
 Friend Module TestData
 
@@ -105,6 +106,47 @@ Friend Module TestData
         Application.DoEvents()
         Return t.ToMapPoint(sx, sy)
     End Function
+
+    ' The Editor toolbar's combo box with this tooltip (Task, Target).
+    Function EditorList(ByVal app As ArcMapApplication, ByVal name As String) As ToolStripComboBox
+        Return app.Toolbars.First().Items.OfType(Of ToolStripComboBox)().Single(Function(c) c.ToolTipText = name)
+    End Function
+
+    ' The user picks the layer in the Editor toolbar's Target list.
+    Sub ChooseTarget(ByVal app As ArcMapApplication, ByVal layer As String)
+        Dim target = EditorList(app, "Target")
+        target.ComboBox.DroppedDown = True
+        target.SelectedItem = layer
+        target.ComboBox.DroppedDown = False
+    End Sub
+
+    Function CurrentTool(ByVal app As ArcMapApplication) As String
+        Return app.CurrentTool.Command.Name
+    End Function
+
+    ' Mouse events of the map panel at the screen position of a map point, each with this click count (0: a move with no button).
+    Sub Panel(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double, ByVal clicks As Integer, ParamArray names As String())
+        Dim s = app.Map.ScreenDisplay.Transformation.FromMapPoint(x, y)
+        For Each name In names
+            Raise(app.MapPanel, name, New MouseEventArgs(If(clicks = 0, MouseButtons.None, MouseButtons.Left), clicks, CInt(Math.Round(s.X)), CInt(Math.Round(s.Y)), 0))
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ' A double-click on the map panel as Windows sends it: down, up, the second down with the double-click, up.
+    Sub DoubleClick(ByVal app As ArcMapApplication, ByVal x As Double, ByVal y As Double)
+        Panel(app, x, y, 1, "OnMouseDown", "OnMouseUp")
+        Panel(app, x, y, 2, "OnMouseDown", "OnDoubleClick", "OnMouseUp")
+    End Sub
+
+    ' Clicks the vertices with the sketch tool and finishes the sketch with a double-click on the last one.
+    Sub Sketch(ByVal app As ArcMapApplication, ParamArray xy As Double())
+        Assert.Equal("HEM_Event_Sketch_Tool_10", CurrentTool(app))
+        For i As Integer = 0 To xy.Length - 3 Step 2
+            Click(app, xy(i), xy(i + 1))
+        Next
+        DoubleClick(app, xy(xy.Length - 2), xy(xy.Length - 1))
+    End Sub
 
     ' Raises a control's event through its protected On... method (e.g. "OnMouseDown"), as the user's input does.
     Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
