@@ -250,7 +250,7 @@ Partial Public Module mdlShared
                         pFeature.Value(pFeature.Fields.FindField("SyncApproved")) = 1
                         pFeature.Store()
                     End If
-                    ' NewOIDs holds this OID only for the grid refresh and is emptied straight
+                    ' NewOIDs holds these OIDs only for the grid refresh and is emptied straight
                     ' afterwards.
                     Dialog_QAQC.NewOIDs.Add(CStr(pFeature.OID))
                     Dialog_QAQC.NewOIDs.Add(CStr(m_pOrigAreaFeat.OID)) ' drops the row of the deleted original
