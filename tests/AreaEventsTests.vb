@@ -125,11 +125,6 @@ Public Class AreaEventsTests
         Return Rows(ClassOf(app, "AreaEvt")).Where(Function(f) CStr(Value(f, "Permanent_Identifier")) <> "{A1}").ToList()
     End Function
 
-    ''' <summary>No error box among the modal windows seen.</summary>
-    Private Shared Sub NoError(ByVal answers As ModalAnswers)
-        Assert.False(answers.Shown.Any(Function(s) s.Contains("Error")), String.Join(Environment.NewLine, answers.Shown))
-    End Sub
-
     ''' <summary>An answer for frmValidateArea: click this button of it.</summary>
     Private Shared Function Validate(ByVal button As String) As Action(Of Form)
         Return Sub(f)

@@ -109,10 +109,8 @@ Public Class ImportTests
     End Sub
 
     Private Shared Sub Choose(ByVal task As String, ByVal target As String)
-        For Each pair In {Tuple.Create(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task), Tuple.Create(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), target)}
-            If Not pair.Item1.Items.Contains(pair.Item2) Then pair.Item1.Items.Add(pair.Item2)
-            pair.Item1.SelectedItem = pair.Item2
-        Next
+        TestData.Choose(mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single(), task)
+        TestData.Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), target)
     End Sub
 
     ''' <summary>Clicks a command of the Customize menu, as a user reaches the imports that sit on no toolbar.</summary>

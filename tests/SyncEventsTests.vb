@@ -68,9 +68,7 @@ Public Class SyncEventsTests
     ''' <summary>Chooses task and target in the toolbar's combos and takes the sketch tool.</summary>
     Private Shared Sub UseSketch(ByVal app As ArcMapApplication, ByVal task As String, ByVal target As String)
         mdlShared.EditTask.Controls.OfType(Of ComboBox)().Single().SelectedItem = task
-        Dim cboTarget = mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single()
-        If Not cboTarget.Items.Contains(target) Then cboTarget.Items.Add(target)
-        cboTarget.SelectedItem = target
+        Choose(mdlShared.EditTarget.Controls.OfType(Of ComboBox)().Single(), target)
         app.CommandBars.Find("HEM_Event_Sketch_Tool_10").Execute()
     End Sub
 

@@ -7,8 +7,9 @@ Imports StandIn.Hosts
 ''' <summary>
 ''' Helpers the test classes share: a copy of the sample workspace (stubs/data) in a temp folder, a new field, a feature
 ''' added to a class, the rows of a class or table and a field's value by name, a combo box choice, a control found by
-''' name, the command items of a toolbar, the Editor toolbar's lists and its Target choice, the current tool, a click of the current tool at a map point,
-''' map panel mouse events, a double-click and a sketch, a control's event raised, Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
+''' name, the command items of a toolbar, the Editor toolbar's lists and its Target choice, the current tool, a click
+''' of the current tool at a map point, map panel mouse events, a double-click and a sketch, a control's event raised,
+''' Ctrl+E in a metadata box and its editor's OK, and the check that no error box was shown.
 ''' </summary>
 Friend Module TestData
 
