@@ -781,13 +781,6 @@ Public Class frmSyncEvents
             'Add the documents table to the dataset.
             pDS.Tables.Add(pDT)
 
-            'Set the binding of the datagrid to the dataset.
-            pGrid.SetDataBinding(pDS, "EventRecords")
-            ' Read-only so the Status and identifier values used as lookup keys cannot be edited
-            ' in the grid; its list allows no new row, so a click in the grid starts no edit.
-            pGrid.ReadOnly = True
-            CType(CType(pGrid.BindingContext(pGrid.DataSource, pGrid.DataMember), CurrencyManager).List, DataView).AllowNew = False
-
             'CLEAR THE COLLECTION OF EVENTS THAT CAN BE SYNCHRONIZED (THOSE SHOWN ON THE GRID) **************
             m_collSyncEvents = New Collection
 
@@ -862,10 +855,18 @@ Public Class frmSyncEvents
                 pSyncEvent = New SyncEvent(pEvtFeature.Value(pEvtFeature.Fields.FindField("Permanent_Identifier")), pEvtFeature, pDataRowEvent)
                 ' The Collection is keyed by Permanent_Identifier and its keys are compared
                 ' without regard to case. A duplicate identifier raises here after its row was
-                ' already added to pDT, so the Catch shows an error. The grid then holds the rows
-                ' so far with no table style and no caption.
+                ' already added to pDT, so the Catch shows an error. The grid is then left
+                ' unbound, with no rows, no table style and no caption.
                 m_collSyncEvents.Add(pSyncEvent, pEvtFeature.Value(pEvtFeature.Fields.FindField("Permanent_Identifier")))
             Next
+
+            ' Read-only so the Status and identifier values used as lookup keys cannot be edited
+            ' in the grid; its list allows no new row, so a click in the grid starts no edit.
+            ' Bound once the rows are in, so the grid draws them all, even a single one.
+            pGrid.ReadOnly = True
+            'Set the binding of the datagrid to the dataset.
+            pGrid.SetDataBinding(pDS, "EventRecords")
+            CType(CType(pGrid.BindingContext(pGrid.DataSource, pGrid.DataMember), CurrencyManager).List, DataView).AllowNew = False
 
             'SET THE DATAGID PRESENTATION
             Dim pDGT As DataGridTableStyle

@@ -249,7 +249,8 @@ Public Class SyncEventsTests
 
     ''' <summary>An event is out of date when its ReachSMDate is null or earlier than its reach's latest date; an equal
     ''' date is not. A multi-route event goes by its _M rows, and one null or earlier row is enough. A null date does
-    ''' not stop the search. Edit Points of a listed area event writes the polygon drawn in its place.</summary>
+    ''' not stop the search. A list of one event opens with its row drawn. Edit Points of a listed area event writes the
+    ''' polygon drawn in its place.</summary>
     <Fact>
     Public Sub M20_NullDatesAndEachMultiRouteRowAreComparedWithTheLatestReachDate()
         Run(Sub(app)
@@ -262,12 +263,26 @@ Public Class SyncEventsTests
                 ' Every date is its reach's latest: the point, the line and the _M rows got them when made.
                 Assert.Empty(Listed(OpenSync(app)))
 
-                SetDate(point1, DBNull.Value)
+                ' One null _M row lists the event. The grid opens with that one row drawn, and Preview Trace and
+                ' Accept Match write the event and empty the list.
                 SetDate(Rows(app, "HEMLINEM_M").Single(Function(r) CStr(Value(r, "ReachCode")) = "07070003000103"), DBNull.Value)
-                SetDate(area, New Date(2012, 6, 13))
                 SelectAllEvents(app)
                 Dim f = OpenSync(app)
-                Assert.Equal({PID(point1), PID(lineM), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(f))
+                Assert.Equal({PID(lineM)}, Listed(f))
+                Assert.Equal(1, Grid(f).VisibleRowCount)
+                Using answers As New ModalAnswers()
+                    ClickRow(f, PID(lineM))
+                    Press(f, "Preview Trace")
+                    Press(f, "Accept Match")
+                    NoError(answers)
+                End Using
+                Assert.Empty(Listed(f))
+
+                SetDate(point1, DBNull.Value)
+                SetDate(area, New Date(2012, 6, 13))
+                SelectAllEvents(app)
+                f = OpenSync(app)
+                Assert.Equal({PID(point1), PID(area)}.OrderBy(Function(s) s).ToArray(), Listed(f))
 
                 ' Edit Points of the area event with no Select Event pass before it: the polygon drawn on the area
                 ' class takes the original's place and its row leaves the list.
@@ -278,7 +293,7 @@ Public Class SyncEventsTests
                     Sketch(app, -89.505, 45.0215, -89.503, 45.0215, -89.503, 45.023, -89.505, 45.023)
                     Assert.Empty(answers.Shown)
                 End Using
-                Assert.Equal({PID(point1), PID(lineM)}.OrderBy(Function(s) s).ToArray(), Listed(f))
+                Assert.Equal({PID(point1)}, Listed(f))
                 Dim areaNow = Rows(ClassOf(app, "HEMAREA")).Single()
                 Assert.Equal(PID(area), PID(areaNow))
                 Assert.NotEqual(area.OID, areaNow.OID)
