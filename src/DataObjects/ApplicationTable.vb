@@ -317,9 +317,8 @@ Namespace DataObjects
     Public ReadOnly Property FieldIndexByAlias(ByVal sFieldAlias As String) As Integer
       Get
         Try
-          ' Every entry checked before the match must have a bound Field. The first entry whose
-          ' Field is Nothing ends the search with -1.
-          Return Find(Function(pValue As ApplicationField) pValue.Field.AliasName.Equals(sFieldAlias, StringComparison.OrdinalIgnoreCase)).Index
+          ' Entries whose Field is Nothing are skipped. No match returns -1.
+          Return Find(Function(pValue As ApplicationField) pValue.Field IsNot Nothing AndAlso pValue.Field.AliasName.Equals(sFieldAlias, StringComparison.OrdinalIgnoreCase)).Index
         Catch
           Return -1
         End Try
@@ -348,10 +347,12 @@ Namespace DataObjects
           pField.SetField(-1, Nothing)
         Else
           Dim iIndexField As Integer = pTable.FindField(pField.Name)
-          ' A configured field that is absent from this table keeps whatever binding it had
-          ' before.
+          ' A configured field that is absent from this table is reset to index -1 with no
+          ' IField.
           If iIndexField > -1 Then
             pField.SetField(iIndexField, pTable.Fields.Field(iIndexField))
+          Else
+            pField.SetField(-1, Nothing)
           End If
         End If
       Next
