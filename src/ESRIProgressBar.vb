@@ -300,6 +300,7 @@ Public NotInheritable Class ESRIProgressBar
         _bCanceled = False
         If _pProgressDialog2 IsNot Nothing Then
             'dialog has already been created
+            Call _pCancelTracker.Reset()
             Call RestoreState()
         End If
     End Sub 'Initialize progress bar
@@ -397,6 +398,7 @@ Public NotInheritable Class ESRIProgressBar
         If _pProgressDialog2 IsNot Nothing Then
             _pProgressDialog2.Title = Me._sTitle
             _pProgressDialog2.Description = Me._sMessage
+            _pProgressDialog2.CancelEnabled = Me._bShowCancel
             _pStepProgressor.MinRange = Me._iMin
             _pStepProgressor.MaxRange = Me._iMax
             _pStepProgressor.Position = Convert.ToInt32(Me._dValue)
