@@ -9,7 +9,7 @@ Public Class Feature2MetadataItemComparer
             Return True
         ElseIf pFeature2MetadataItem1 Is Nothing OrElse pFeature2MetadataItem2 Is Nothing Then
             Return False
-        Else : Return pFeature2MetadataItem1.Feature2MetaKey.Equals(pFeature2MetadataItem2.Feature2MetaKey)
+        Else : Return Object.Equals(pFeature2MetadataItem1.PermID, pFeature2MetadataItem2.PermID) AndAlso Object.Equals(pFeature2MetadataItem1.MetaProcessID, pFeature2MetadataItem2.MetaProcessID)
         End If
     End Function
 
