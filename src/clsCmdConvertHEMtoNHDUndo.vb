@@ -307,6 +307,8 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
             SetHourglass(False)
+        Finally
+            SetHourglass(False)
         End Try
     End Sub
 
@@ -353,10 +355,10 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             End If
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
-            Return False
+            Return True
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
-            Return False
+            Return True
         Finally
             pFieldsEdit = Nothing
         End Try
@@ -446,10 +448,10 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
                 'get old values out of the Backup fc and put them back into the real fc
                 Dim pBackupQF As IQueryFilter
                 pBackupQF = New QueryFilter
-                pEventQF.WhereClause = "Permanent_Identifier is not null"
+                pBackupQF.WhereClause = "Permanent_Identifier is not null"
                 Dim pFCBackupCursor As IFeatureCursor
-                ' pBackupQF carries no where clause, so every feature in the backup class is read
-                ' and copied.
+                ' pBackupQF selects every backup feature that has a Permanent_Identifier, and each
+                ' of those is read and copied.
                 pFCBackupCursor = pEventFCBackup.Search(pBackupQF, False)
 
                 ' This is a buffered insert cursor. Rows may stay in memory until Flush, so the
@@ -493,7 +495,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
                 'get old values out of the Backup fc and put them back into the real fc
                 Dim pBackupQF As IQueryFilter
                 pBackupQF = New QueryFilter
-                pEventQF.WhereClause = "Permanent_Identifier is not null"
+                pBackupQF.WhereClause = "Permanent_Identifier is not null"
                 Dim pFCBackupCursor As IFeatureCursor
                 pFCBackupCursor = pEventFCBackup.Search(pBackupQF, False)
 
@@ -534,7 +536,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
                 'get old values out of the Backup fc and put them back into the real fc
                 Dim pBackupQF As IQueryFilter
                 pBackupQF = New QueryFilter
-                pEventQF.WhereClause = "Permanent_Identifier is not null"
+                pBackupQF.WhereClause = "Permanent_Identifier is not null"
                 Dim pFCBackupCursor As IFeatureCursor
                 pFCBackupCursor = pEventFCBackup.Search(pBackupQF, False)
 
@@ -573,7 +575,7 @@ Public NotInheritable Class clsCmdConvertHEMtoNHDUndo
             m_sSummaryText += vbCrLf & "Cleaned up the NHD Processing Parameters table."
 
             'clear the conversion dates in the HEM_EVENT_TABLES
-            ResetHEMtoNHDDateField()
+            If ResetHEMtoNHDDateField() = False Then Return False
 
             ' The edit operation is closed before the session is stopped. StopEditing(True) saves
             ' all changes as one unit.
