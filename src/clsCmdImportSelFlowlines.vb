@@ -275,7 +275,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
                 ' the whole operation.
                 _pEditor.StartOperation()
                 For r = 0 To pStrArray.Count - 1
-                    _pApplication.StatusBar.Message(0) = String.Format("Importing Selected Flowlines:  {0} of {1} unique Reachcodes and {2} ComIDs.", iPass, pStrArray.Count, pFSel.SelectionSet.Count)
+                    _pApplication.StatusBar.Message(0) = String.Format("Importing Selected Flowlines:  {0} of {1} unique Reachcodes and {2} ComIDs.", r + 1, pStrArray.Count, pFSel.SelectionSet.Count)
                     sReachcode = pStrArray.Element(r)
                     ' Quotes are doubled so a reach code containing an apostrophe does not break
                     ' the where clause.
@@ -637,7 +637,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
             pAV = GetAV()
 
             ' TypeOf is False for Nothing, so a candidate with no feature exits quietly.
-            If TypeOf Candidate_EventSelect.Feature Is IFeature Then
+            If Not Candidate_EventSelect Is Nothing AndAlso TypeOf Candidate_EventSelect.Feature Is IFeature Then
                 pFeat = Candidate_EventSelect.Feature
             Else
                 Exit Sub
@@ -703,7 +703,7 @@ Public NotInheritable Class clsCmdImportSelFlowlines
             If pAppTable_Update.FieldIndex(ehem_FieldName.PERMANENT_IDENTIFIER) > -1 Then
                 ' An existing permanent ID is kept. A new GUID is made only when the field is
                 ' blank.
-                sUID = CStr(pFeat.Value(pAppTable_Update.FieldIndex(ehem_FieldName.PERMANENT_IDENTIFIER)))
+                sUID = Convert.ToString(pFeat.Value(pAppTable_Update.FieldIndex(ehem_FieldName.PERMANENT_IDENTIFIER)))
                 If String.IsNullOrEmpty(sUID.Trim) = True Then
                     sUID = GetNewGuid()
                     pFeat.Value(pAppTable_Update.FieldIndex(ehem_FieldName.PERMANENT_IDENTIFIER)) = sUID
