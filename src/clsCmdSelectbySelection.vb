@@ -158,15 +158,19 @@ Public Class clsCmdSelectbySelection
                                         ' because it keeps every feature after the cursor moves
                                         ' on.
                                         selectionset.Search(Nothing, False, featCursor)
-                                        Dim feature As IFeature
-                                        feature = featCursor.NextFeature
-                                        Do Until feature Is Nothing
-                                            eSet.Add(feature)
+                                        Try
+                                            Dim feature As IFeature
                                             feature = featCursor.NextFeature
-                                        Loop
+                                            Do Until feature Is Nothing
+                                                eSet.Add(feature)
+                                                feature = featCursor.NextFeature
+                                            Loop
+                                        Finally
+                                            If featCursor IsNot Nothing Then ComReleaser.ReleaseCOMObject(featCursor)
+                                        End Try
                                         featCursor = Nothing
-                                        ' The cursor is dropped before the next layer is searched,
-                                        ' so its COM object can be released early.
+                                        ' The cursor is released before the next layer is searched,
+                                        ' so its COM object does not wait for finalization.
                                         GC.Collect()
                                     End If
                                 End If
@@ -186,7 +190,8 @@ Public Class clsCmdSelectbySelection
             End If
 
         Catch ex As Exception
-            ' Any failure ends the click with no message, and no candidates are selected.
+            ' Any failure ends the click with a message, and no candidates are selected.
+            showErrorMessage(True, ex, "HEM Error", Nothing)
             Return
         End Try
     End Sub
