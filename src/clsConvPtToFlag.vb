@@ -117,17 +117,18 @@ Public NotInheritable Class clsConvPtToFlag
     ''' Occurs when this command is clicked
     ''' </summary>
     Public Overrides Sub OnClick()
+        Dim pFeatureCursor As IFeatureCursor = Nothing
         Try
             Dim pDocument As IMxDocument = CType(m_application.Document, IMxDocument)
             Dim pActiveView As IActiveView = CType(pDocument.FocusMap, IActiveView)
             ' The layer highlighted in the table of contents is the input. Only point feature
             ' classes pass the checks below.
-            Dim pLayer As IFeatureLayer = CType(pDocument.SelectedLayer, IFeatureLayer)
-            If pLayer Is Nothing Then
-                MsgBox("Must select a single point layer in the map's TOC.", MsgBoxStyle.Information, "HEM: Convert to Flag/Barrier")
-                Return
-            ElseIf TypeOf pLayer Is IGroupLayer Then
+            Dim pLayer As IFeatureLayer = TryCast(pDocument.SelectedLayer, IFeatureLayer)
+            If TypeOf pDocument.SelectedLayer Is IGroupLayer Then
                 MsgBox("A group layer is selected in the maps TOC. You need to  select a single point layer in the map's TOC.", MsgBoxStyle.Information, "HEM: Convert to Flag/Barrier")
+                Return
+            ElseIf pLayer Is Nothing Then
+                MsgBox("Must select a single point layer in the map's TOC.", MsgBoxStyle.Information, "HEM: Convert to Flag/Barrier")
                 Return
             ElseIf pLayer.FeatureClass.ShapeType <> esriGeometryType.esriGeometryPoint Then
                 MsgBox("Must select a single point layer in the map's TOC.", MsgBoxStyle.Information, "HEM: Convert to Flag/Barrier")
@@ -160,7 +161,6 @@ Public NotInheritable Class clsConvPtToFlag
                 ' view extent, so the map distance changes with zoom.
                 .SnapTolerance = Pixels2MapUnits(pNetworkAnalysisExt.SnapTolerance, pActiveView)
             End With
-            Dim pFeatureCursor As IFeatureCursor
             ' With no features selected, every point in the layer is converted.
             If pFeatureSelection.SelectionSet.Count = 0 Then
                 pFeatureCursor = pLayer.FeatureClass.Search(Nothing, True)
@@ -232,6 +232,10 @@ Public NotInheritable Class clsConvPtToFlag
             showErrorMessage(True, COMExcept, "COM Error.", Nothing)
         Catch excep As Exception
             showErrorMessage(True, excep, "HEM Error", Nothing)
+        Finally
+            If Not pFeatureCursor Is Nothing Then
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFeatureCursor)
+            End If
         End Try
     End Sub
 
