@@ -47,6 +47,7 @@ Public Class clsFeedback
         pProx = m_Display.DisplayTransformation.ToMapPoint( _
         x - m_MxDoc.SearchTolerancePixels, _
         y - m_MxDoc.SearchTolerancePixels)
+        m_Polygon = pTopo.Buffer(pProx.ReturnDistance(pPoint))
         Call DrawIt(0)
     End Sub
     ''' <summary>
@@ -71,7 +72,6 @@ Public Class clsFeedback
         Dim sSym As ISimpleFillSymbol
         Dim pLineSym As ISimpleLineSymbol
         Dim pSym As ISymbol
-        Dim oSym As Object
         sSym = New SimpleFillSymbol
         ' A null fill leaves only the outline visible.
         sSym.Style = esriSimpleFillStyle.esriSFSNull
@@ -86,7 +86,7 @@ Public Class clsFeedback
         sSym.Outline = pSym
         pSym = sSym
         pSym.ROP2 = esriRasterOpCode.esriROPNotXOrPen
-        oSym = pSym
+        m_Sym = pSym
     End Sub
     Public Function MakeColor(ByRef lRGB As Integer) As IRgbColor
         Dim pColor As IRgbColor
