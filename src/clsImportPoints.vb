@@ -436,6 +436,8 @@ Public Class clsImportPoints
                 pEditor.StopOperation("HEM: import point(s) from generic dataset")
             Catch ex0 As Exception
                 pEditor.AbortOperation()
+                ClearElements()
+                SetHourglass(False)
                 Throw New ApplicationException("error during point import from gemeric dataset...", ex0)
             End Try
 
@@ -487,6 +489,7 @@ Public Class clsImportPoints
                 Dim pFeature As IFeature = pFeatureCursor.NextFeature
                 While Not pFeature Is Nothing
                     If Not pFeature.Shape.IsEmpty Then
+                        Dim pFeature_New As IFeature = Nothing
                         ' A failure on one feature is logged and counted, and the loop goes on.
                         ' The other features stay in the edit operation and are committed by
                         ' StopOperation.
@@ -506,7 +509,7 @@ Public Class clsImportPoints
                             mdlShared.MakeAware(pPointGeometry, False, False)
 
                             'Create the new feature then assign attributes and geometry
-                            Dim pFeature_New As IFeature = pFeatureClass_Target.CreateFeature
+                            pFeature_New = pFeatureClass_Target.CreateFeature
                             pFeature_New.Shape = CType(pPointGeometry, IGeometry)
 
                             ' Every editable target field whose name also exists in the source is
@@ -534,6 +537,7 @@ Public Class clsImportPoints
                             iCountFeatures += 1
 
                         Catch ex As Exception
+                            If pFeature_New IsNot Nothing Then pFeature_New.Delete()
                             iCountNoCreate += 1
                             logError(ex, Nothing)
                         End Try
@@ -549,6 +553,8 @@ Public Class clsImportPoints
                 pEditor.StopOperation("HEM: import point(s) from HEM dataset")
             Catch ex0 As Exception
                 pEditor.AbortOperation()
+                ClearElements()
+                SetHourglass(False)
                 Throw New ApplicationException("error during point import from HEM dataset...", ex0)
             End Try
 
