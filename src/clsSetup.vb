@@ -546,7 +546,7 @@ Public Class clsToolEventTableManager
 
     Public Overrides ReadOnly Property Checked() As Boolean
         Get
-            Return True
+            Return False
         End Get
     End Property
 
