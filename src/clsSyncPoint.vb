@@ -235,6 +235,8 @@ Public Class clsSyncPoint
       ' These are reset so that every call starts a new search. Any real hit distance is smaller
       ' than this value.
       m_dClosestDist = 99999999999.0
+      m_pClosestPoint = Nothing
+      m_pClosestRoute = Nothing
       m_iClosestSeg = 0
       m_iClosestIndex = 0
       ' The forced path tests only the endpoints of FullRoutePolyline, with a tolerance of 1000000
@@ -431,6 +433,8 @@ Public Class clsSyncPoint
       Dim pTestPt As IPoint
 
       m_dClosestDist = 99999999999.0
+      m_pClosestPoint = Nothing
+      m_pClosestRoute = Nothing
       m_iClosestSeg = 0
       m_iClosestIndex = 0
 
@@ -529,6 +533,8 @@ Public Class clsSyncPoint
       Dim pTestPt As IPoint
 
       m_dClosestDist = 99999999999.0
+      m_pClosestPoint = Nothing
+      m_pClosestRoute = Nothing
       m_iClosestSeg = 0
       m_iClosestIndex = 0
 
