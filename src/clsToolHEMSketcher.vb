@@ -166,7 +166,7 @@ Public Class clsToolHEMSketcher
             Return _pSketchTool.AngleConstraint
         End Get
         Set(ByVal Value As Double)
-            _pSketchTool.Constraint = Value
+            _pSketchTool.AngleConstraint = Value
         End Set
     End Property
 
@@ -256,7 +256,7 @@ Public Class clsToolHEMSketcher
                 End Select
 
             Catch ex As Exception
-
+                showErrorMessage(True, ex, "HEM Error", Nothing)
             Finally
 
             End Try
@@ -270,6 +270,9 @@ Public Class clsToolHEMSketcher
         If SyncQCIsOn = False Then
 
         End If
+        ' Sketch-finished events are wired before the spatial reference check, so a failed check
+        ' does not stop finished sketches from being processed.
+        EditorEvents = _pEditor2
         'we also want to check that the data frame's spatial reference is the same as the stream network.
         'if, for instance, the streams are in geographic and the data frame is in UTM, we can create events, they just won't appear in the right place.
         Try
@@ -280,10 +283,6 @@ Public Class clsToolHEMSketcher
             If pField.GeometryDef.SpatialReference.FactoryCode <> pMxDoc.FocusMap.SpatialReference.FactoryCode Then
                 MsgBox("The spatial reference for the map frame does not match the stream network dataset. " & vbCrLf & "You will be unable to correctly create events.", MsgBoxStyle.Exclamation, "HEM Error")
             End If
-            ' This assignment sits inside the Try after the spatial reference check. If the ROUTE
-            ' layer isn't found, that check throws and sketch-finished events are never wired for
-            ' this activation.
-            EditorEvents = _pEditor2
         Catch ex As Exception
         End Try
 
@@ -335,7 +334,7 @@ Public Class clsToolHEMSketcher
 #End Region
 #Region "ISketchTool Implementations"
     Public Sub AddPoint(ByVal point As ESRI.ArcGIS.Geometry.IPoint, ByVal Clone As Boolean, ByVal allowUndo As Boolean) Implements ESRI.ArcGIS.Editor.ISketchTool.AddPoint
-        _pSketchTool.AddPoint(point, Clone, True)
+        _pSketchTool.AddPoint(point, Clone, allowUndo)
     End Sub
 #End Region
 
@@ -592,6 +591,7 @@ Public Class clsToolHEMSketcher
                                 setStartorEndDialog.ShowDialog(New Win32Window(Application.hWnd))
                                 closestPoint = setStartorEndDialog._sUpdatePoint
                                 setStartorEndDialog.Close()
+                                setStartorEndDialog.Dispose()
                             End If
 
                             Select Case closestPoint
