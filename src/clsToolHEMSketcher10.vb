@@ -196,7 +196,7 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
 
     ''' <summary>
     ''' Runs the finishing step for the area tasks and polygon splits once a sketch is done. Any
-    ''' error is swallowed, so a failed step leaves no message.
+    ''' error aborts the open edit operation and is shown to the user.
     ''' </summary>
     Private Sub OnSketchFinished()
 
@@ -255,7 +255,11 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
 
             End Select
         Catch ex As Exception
-
+            Dim pWorkspaceEdit As IWorkspaceEdit2 = TryCast(_pEditor3.EditWorkspace, IWorkspaceEdit2)
+            If pWorkspaceEdit IsNot Nothing AndAlso pWorkspaceEdit.IsInEditOperation Then
+                _pEditor3.AbortOperation()
+            End If
+            showErrorMessage(True, ex, "HEM Error", Nothing)
         End Try
     End Sub
 
