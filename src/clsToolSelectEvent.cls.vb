@@ -196,7 +196,7 @@ Public Class clsToolSelectEvent
             ' below only if it was selectable before.
             If (EditTask.cboEditTask.SelectedItem = "Split Event") And (CurrTargetShapeType = esriGeometryType.esriGeometryPolygon) Then
                 nhdWBTOCLayer = GetLayerFromTOC("NHDWATERBODY", "", Nothing)
-                bLayerSelectable = nhdWBTOCLayer.Selectable
+                bLayerSelectable = (Not nhdWBTOCLayer Is Nothing) AndAlso nhdWBTOCLayer.Selectable
                 If bLayerSelectable = True Then
                     nhdWBTOCLayer.Selectable = False
                 End If
@@ -389,7 +389,7 @@ Public Class clsToolSelectEvent
                 selSet = New ESRI.ArcGIS.esriSystem.Set
                 Dim pRouteLayer As ILayer
                 pRouteLayer = GetLayerFromTOC("ROUTE", "", Nothing)
-                If pRouteLayer.Valid Then
+                If (Not pRouteLayer Is Nothing) AndAlso pRouteLayer.Valid Then
                     Dim pFeatureLayer As IFeatureLayer = pRouteLayer
                     Dim pFeatureSelection As IFeatureSelection = pFeatureLayer
                     Dim pSelectionSet As ISelectionSet = pFeatureSelection.SelectionSet
