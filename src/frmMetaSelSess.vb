@@ -164,6 +164,7 @@ Public Class frmMetaSelSess
     End Sub
 
     Private Sub cmdCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCopy.Click
+        Dim bCopyOp As Boolean = False
         Try
             Dim pSrcRow As IRow
             Dim sMetaProcID As String = ""
@@ -186,10 +187,11 @@ Public Class frmMetaSelSess
                 pSrcRow = GetSelectedMetaSessRow(lMeta)
                 ' The source Meta_ProcessID is kept so its source citations can be found after the
                 ' copy.
-                If pSrcRow.Fields.FindField("META_PROCESSID") > -1 Then sMetaProcID = CType(pSrcRow.Value(pSrcRow.Fields.FindField("META_PROCESSID")), String)
+                If pSrcRow IsNot Nothing AndAlso pSrcRow.Fields.FindField("META_PROCESSID") > -1 Then sMetaProcID = CType(pSrcRow.Value(pSrcRow.Fields.FindField("META_PROCESSID")), String)
 
                 If pSrcRow Is Nothing = False Then
                     m_pEditor.StartOperation()
+                    bCopyOp = True
                     pNewMetaRow = Table_Metadata.CreateRow
                     Dim aRow() As Object
                     Dim rowAdded As Integer
@@ -212,6 +214,7 @@ Public Class frmMetaSelSess
                     ' The metadata row and each of its citations are stored in separate edit
                     ' operations, so each undoes on its own.
                     m_pEditor.StopOperation("Copy Metadata")
+                    bCopyOp = False
                     CopySourceCitation(sMetaProcID, sNewMetaProcID)
 
                     'Add copy to the datagrid - scroll to it and give it focus
@@ -232,11 +235,11 @@ Public Class frmMetaSelSess
 
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
-            ' Closes an edit operation that may still be open if the copy failed partway.
-            Editor.StopOperation("Copy Metadata")
+            ' Abandons an edit operation that may still be open if the copy failed partway.
+            If bCopyOp Then Editor.AbortOperation()
         Catch ex As System.Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
-            Editor.StopOperation("Copy Metadata")
+            If bCopyOp Then Editor.AbortOperation()
         Finally
 
         End Try
@@ -530,7 +533,7 @@ Public Class frmMetaSelSess
         Dim pCursor As ICursor
         Dim pRow As IRow
         Dim aRow() As Object
-        Dim lTargetRow As Long = 0
+        Dim lTargetRow As Long = -1
         Dim pTableSort As ITableSort
 
         Try
@@ -571,10 +574,10 @@ Public Class frmMetaSelSess
                 For r = 0 To dgMetaSess.Rows.Count - 1
                     sMetaProcID = CStr(dgMetaSess.Rows(r).Cells(1).Value)
                     If InCurrMetaIDList(sMetaProcID) = True Then
-                        ' Remembers the first matching row for scrolling. A match on row 0 also
-                        ' leaves 0, and no scroll is needed because that row is already at the
+                        ' Remembers the first matching row for scrolling. A match on row 0
+                        ' sets 0, and no scroll is needed because that row is already at the
                         ' top.
-                        If lTargetRow = 0 Then lTargetRow = r
+                        If lTargetRow = -1 Then lTargetRow = r
                         dgMetaSess.Rows(r).Selected = True
                     End If
                 Next
@@ -682,6 +685,7 @@ Public Class frmMetaSelSess
         ' count.
         Dim aRowVals(12) As Object
         Dim sCurVal As String
+        Dim bCiteOp As Boolean = False
 
         Try
 
@@ -697,6 +701,7 @@ Public Class frmMetaSelSess
                 If aRowVals Is Nothing = False Then
 
                     Editor.StartOperation()
+                    bCiteOp = True
                     pNewRow = Table_SourceCitation.CreateRow
                     For iFld = 1 To pNewRow.Fields.FieldCount - 1
                         ' Values arrive as text from GetValue and are written back through
@@ -713,6 +718,7 @@ Public Class frmMetaSelSess
                     Next
                     pNewRow.Store()
                     Editor.StopOperation("Copy SourceCitation")
+                    bCiteOp = False
 
                 End If
 
@@ -721,10 +727,10 @@ Public Class frmMetaSelSess
 
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)
-            Editor.StopOperation("Copy SourceCitation")
+            If bCiteOp Then Editor.AbortOperation()
         Catch ex As System.Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
-            Editor.StopOperation("Copy SourceCitation")
+            If bCiteOp Then Editor.AbortOperation()
         Finally
             pCursor = Nothing
             pNewRow = Nothing
