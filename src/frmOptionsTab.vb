@@ -106,7 +106,7 @@ Public Class frmOptionsTab
             SetHEMConfigByKey(HEMConfig.DrawHEMGraphics, Me.chkDisplayHEMElements.Checked)
             SetHEMConfigByKey(HEMConfig.AreaEventsValidate, Me.chkValidateAreaEvents.Checked)
             SetHEMConfigByKey(HEMConfig.MetadataAutoStart, Me.chkStartEditingStartsMetadata.Checked)
-            SetHEMConfigByKey(HEMConfig.MetadataRequiredFields, Me.cboMetadataReqFields.SelectedItem.ToString)
+            SetHEMConfigByKey(HEMConfig.MetadataRequiredFields, If(Me.cboMetadataReqFields.SelectedItem Is Nothing, MetadataReqFields, Me.cboMetadataReqFields.SelectedItem.ToString))
             SetHEMConfigByKey(HEMConfig.ToggleSrcFtrAutoStart, Me.chkStartEditingStartsSrcFtr.Checked)
             SetHEMConfigByKey(HEMConfig.MetadataUseDefaultContInfo, Me.chkUseDefContInfo.Checked)
 
