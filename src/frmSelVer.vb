@@ -6,12 +6,22 @@ Public Class frmSelVer
 
     Private _sVersion As String
     Private _pEnumVersionInfo As IEnumVersionInfo
+    Private _bOK As Boolean
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 
         ' An empty SelVer tells the caller no version was chosen.
         _sVersion = ""
         Me.Close()
+
+    End Sub
+
+
+    Private Sub frmSelVer_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+
+        ' Any close other than OK means no version was chosen.
+        If Not _bOK Then _sVersion = ""
+        _bOK = False
 
     End Sub
 
@@ -31,6 +41,7 @@ Public Class frmSelVer
             Exit Sub
         End If
 
+        _bOK = True
         Me.Close()
 
     End Sub

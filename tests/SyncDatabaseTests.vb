@@ -62,16 +62,16 @@ Public Class SyncDatabaseTests
         Return CType(f.Class, IFeatureClass).GetFeature(f.OID)
     End Function
 
-    ''' <summary>Clicks the command, answers the version picker (DEFAULT) and the class picker (the HEM classes) and
-    ''' runs Synchronize; returns the report.</summary>
-    Private Shared Function BatchSync(ByVal bars As ESRI.ArcGIS.Framework.ICommandBars) As String
+    ''' <summary>Clicks the command, answers the version picker (DEFAULT, or closes it) and the class picker (the HEM
+    ''' classes) and runs Synchronize; returns the report.</summary>
+    Private Shared Function BatchSync(ByVal bars As ESRI.ArcGIS.Framework.ICommandBars, Optional ByVal closeVersionPicker As Boolean = False) As String
         bars.Find(New UID With {.Value = "VELVATEC.EVVALIN.DORDEZO.clsCmdSyncDatabase"}, False, False).Execute()
         Application.DoEvents()
         Dim f = Application.OpenForms.OfType(Of frmSyncDatabase)().Single()
         Try
             Using answers As New ModalAnswers(Sub(d)
                                                   Assert.Equal({"DEFAULT"}, d.Controls.Find("lstVer", True).OfType(Of ListBox)().Single().Items.Cast(Of String)().ToArray())
-                                                  ModalAnswers.FindButton(d, "OK").PerformClick()
+                                                  If closeVersionPicker Then d.Close() Else ModalAnswers.FindButton(d, "OK").PerformClick()
                                               End Sub,
                                               Sub(d)
                                                   Dim list = d.Controls.Find("clstEvtFC", True).OfType(Of CheckedListBox)().Single()
@@ -82,7 +82,7 @@ Public Class SyncDatabaseTests
                                               End Sub)
                 ModalAnswers.FindButton(f, "Synchronize").PerformClick()
                 Application.DoEvents()
-                Assert.Equal(2, answers.Shown.Count)
+                Assert.Equal(If(closeVersionPicker, 1, 2), answers.Shown.Count)
             End Using
             Return f.Controls.Find("txtReport", True).Single().Text
         Finally
@@ -148,6 +148,8 @@ Public Class SyncDatabaseTests
             Dim flowline6 = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline").GetFeature(6).ShapeCopy
             Dim lake = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDWaterbody").GetFeature(1).ShapeCopy
 
+            ' closing the version picker by its window instead of OK chooses no version and synchronizes nothing
+            Assert.Equal("", BatchSync(app.CommandBars, closeVersionPicker:=True))
             Dim report = BatchSync(app.CommandBars)
             Assert.Contains("HEMPOINT: 1 stale event(s), 1 matched, 0 unable to match", report)
             Assert.Contains("HEMLINE: 1 stale event(s), 1 matched", report)
