@@ -82,17 +82,21 @@ Public Class frmSrcFeatID
         Dim value As String 'lines read
 
         pCursor = table.Search(Nothing, False) 'open search
-        pRow = pCursor.NextRow 'get first row
+        Try
+          pRow = pCursor.NextRow 'get first row
 
-        Do Until pRow Is Nothing 'read rows
+          Do Until pRow Is Nothing 'read rows
 
-          'Store field values as program variables
-          value = pRow.Value(pRow.Fields.FindField(SrcFeatIDFieldName))
-          If value.Length < 101 Then cboSrcID.Items.Add(value) 'add line
+            'Store field values as program variables
+            value = pRow.Value(pRow.Fields.FindField(SrcFeatIDFieldName))
+            If value.Length < 101 Then cboSrcID.Items.Add(value) 'add line
 
-          pRow = pCursor.NextRow 'get next row
+            pRow = pCursor.NextRow 'get next row
 
-        Loop
+          Loop
+        Finally
+          ComReleaser.ReleaseCOMObject(pCursor)
+        End Try
 
       Else 'shapefile, featureclass or layer
         'future use
