@@ -60,12 +60,12 @@ Public Class frmTextReport
                     Dim sOrig = "ERROR"
 
                     ' If "ERROR" appears anywhere in the report, or in the pattern, each match is
-                    ' selected from two characters earlier with the same length; e.g. index 10,
-                    ' length 5 selects 8 to 12.
+                    ' selected at its own index with the same length; e.g. index 10,
+                    ' length 5 selects 10 to 14.
                     If pRTB.Text.Contains(sOrig) Then
                         'This searches for a match anywhere BUT the beginning of the text.                    
 
-                        pRTB.Select(pMatch.Index - 2, pMatch.Length)
+                        pRTB.Select(pMatch.Index, pMatch.Length)
                         '********************************************
 
                         '********************************************
@@ -74,7 +74,7 @@ Public Class frmTextReport
                     ElseIf pTxt.Contains(sOrig) Then
                         'This searches for a match anywhere BUT the beginning of the text.                    
 
-                        pRTB.Select(pMatch.Index - 2, pMatch.Length)
+                        pRTB.Select(pMatch.Index, pMatch.Length)
                         '********************************************
                     Else
                         pRTB.Select(pMatch.Index, pMatch.Length)
