@@ -90,7 +90,7 @@ Partial Public Module mdlShared
 
                 ' An empty reachcode on update falls back to the waterbody the user picked;
                 ' otherwise the waterbody is looked up from the reachcode.
-                If String.IsNullOrEmpty(sRch.Trim) Then
+                If sRch Is Nothing OrElse String.IsNullOrEmpty(sRch.Trim) Then
                     pWBFeat = Candidate.Feature
                 Else
                     'Find waterbody feature for given reachcode
@@ -109,7 +109,7 @@ Partial Public Module mdlShared
             'Assign reachcode value to new event or delete
             If Not AllowNullBlankReach Then
                 'Verify that reachcode is not null or blank
-                If String.IsNullOrEmpty(sRch.Trim) Then
+                If sRch Is Nothing OrElse String.IsNullOrEmpty(sRch.Trim) Then
                     'If no reachcode, delete feature
                     sMOD = "delete record with null or blank reachcode"
                     MsgBox("Null or Blank values for Reachcode are not permitted." & vbCr &
@@ -167,6 +167,7 @@ Partial Public Module mdlShared
                         Dim p As New PointEvents
                         p.DeleteEvent(GetHEMApp, pFeature)
                         p = Nothing
+                        Return False
                     End If
                 End If
 
@@ -287,10 +288,11 @@ Partial Public Module mdlShared
                 Application.CurrentTool = pCmdItem
             End If
         Catch eArgExcept As COMException
-            ' On error sMOD is blanked, so the operation stopped in Finally gets an empty label.
-            ' Finally stops the operation rather than aborting it.
+            ' On error sMOD is blanked and an operation started here is aborted, discarding its edits.
+            ' Finally then finds no open operation to stop.
             If bStartEdit Then
                 sMOD = ""
+                pEditor2.AbortOperation()
             End If
             SelEventComplete = False
             showErrorMessage(True, eArgExcept, "COM Error.", Nothing)
@@ -298,6 +300,7 @@ Partial Public Module mdlShared
         Catch eArgExcept As Exception
             If bStartEdit Then
                 sMOD = ""
+                pEditor2.AbortOperation()
             End If
             showErrorMessage(True, eArgExcept, "HEM Error", Nothing)
             SelEventComplete = False
@@ -569,8 +572,8 @@ Partial Public Module mdlShared
         Catch eArgExcept As Exception
             Return False
         Finally
-            ' Dropping the reference and forcing a collection frees the COM cursor before the
-            ' caller continues editing.
+            ' Releasing the COM cursor frees it before the caller continues editing.
+            If pFCursor IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFCursor)
             pFCursor = Nothing
             GC.Collect()
         End Try
@@ -675,6 +678,7 @@ Partial Public Module mdlShared
                     pEditor.StopOperation("Split Area Event")
                 End If
             End If
+            If pFCursor IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFCursor)
         End Try
     End Sub
 
@@ -716,6 +720,7 @@ Partial Public Module mdlShared
         Finally
             pWBFClass = Nothing
             pWBFLayer = Nothing
+            If pWBFCursor IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pWBFCursor)
             pWBFCursor = Nothing
             pFeature = Nothing
             ' The return value is already set before Finally runs, so clearing pFeature here does
@@ -794,6 +799,7 @@ Partial Public Module mdlShared
             showErrorMessage(True, eArgExcept, "HEM Error", Nothing)
             Return Nothing
         Finally
+            If pWBFCursor IsNot Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pWBFCursor)
         End Try
     End Function
 #End Region
