@@ -301,6 +301,7 @@ Partial Public Module mdlShared
         If pEvtFC.FeatureCount(Nothing) > 0 Then
           pCursor = pEvtFC.Search(Nothing, False)
           pFeature = pCursor.NextFeature
+          ComReleaser.ReleaseCOMObject(pCursor)
           sTargetRes = pFeature.Value(pFeature.Fields.FindField("ReachResolution"))
         End If
       End If
@@ -315,6 +316,7 @@ Partial Public Module mdlShared
       ' "ReachResolution".
       pFlowlineFSel.SelectionSet.Search(Nothing, False, pCursor)
       pFeature = pCursor.NextFeature
+      ComReleaser.ReleaseCOMObject(pCursor)
       If pFeature.Fields.FindField("Resolution") > -1 Then
         sSourceRes = pFeature.Value(pFeature.Fields.FindField("Resolution"))
       End If
