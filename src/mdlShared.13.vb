@@ -118,7 +118,8 @@ Partial Public Module mdlShared
                     System.IO.Directory.CreateDirectory(sUserAppData & "\HEM")
                 Catch ex As Exception
                     'In case of error will be using the default location file from install dir
-                    Return False
+                    UseDefaultConfig = True
+                    Return System.IO.File.Exists(My.Application.Info.DirectoryPath & "\HEMConfig.xml")
                 End Try
 
             End If
@@ -447,7 +448,7 @@ Partial Public Module mdlShared
         Dim pPolyline As IPolyline
         Dim dDistFromCurve As Double
         Dim bRightSide As Boolean
-        Dim pTempPoint As IPoint = Nothing
+        Dim pTempPoint As IPoint = New PointClass
         Try
             ' A complex feature can span several edges, so the edge is found from the point. A
             ' simple edge feature has a single EID.
@@ -479,7 +480,11 @@ Partial Public Module mdlShared
             Else
                 pPolyline = pRtGeom
                 pPolyline.QueryPoint(esriSegmentExtension.esriNoExtension, pInMeas / 100, True, pOutPoint)
-                pPolyline = CType(pComplexEdge.GeometryForEID(CInt(lEID)), IPolyline)
+                If TypeOf pNF Is IComplexNetworkFeature Then
+                    pPolyline = CType(pComplexEdge.GeometryForEID(CInt(lEID)), IPolyline)
+                Else
+                    pPolyline = CType(pEdgeFeat.GeometryForEdgeElement(CInt(lSubID)), IPolyline)
+                End If
                 pPolyline.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pOutPoint, True, pTempPoint, dPercent, dDistFromCurve, bRightSide)
             End If
         Catch ex As System.Runtime.InteropServices.COMException
