@@ -63,7 +63,7 @@ Partial Public Module mdlShared
                     Loop
                     ' Only the owner part of the qualified name is kept. The database and table
                     ' parts are discarded by passing Nothing.
-                    Call CType(pVWksDS.Workspace, ISQLSyntax).ParseTableName(pVWksDS.Name, Nothing, sUser, Nothing)
+                    If Not pLayer Is Nothing Then Call CType(pVWksDS.Workspace, ISQLSyntax).ParseTableName(pVWksDS.Name, Nothing, sUser, Nothing)
                 Else
                     sUser = ""
                 End If
@@ -282,7 +282,7 @@ Partial Public Module mdlShared
         Try
 
             Dim pFields As IFieldsEdit
-            Dim pTable As ITable
+            Dim pTable As ITable = pTab
             Dim pNewTable As ITable
             Dim pOID As IFields
             Dim pID As New UID
@@ -406,7 +406,7 @@ Partial Public Module mdlShared
             If Not pTable2 Is Nothing Then
                 Dim pQryFilter As IQueryFilter
                 pQryFilter = New QueryFilter
-                Dim pCursor As ICursor
+                Dim pCursor As ICursor = Nothing
                 Dim pRow As IRow
                 Try
                     pQryFilter.WhereClause = "DUUID = -200"
@@ -414,7 +414,7 @@ Partial Public Module mdlShared
                     pRow = pCursor.NextRow
                     Do Until pRow Is Nothing
                         If pRow.Fields.FindField("DuuID") > -1 Then
-                            If Not IsDBNull(pRow.Fields.FindField("DuuID")) Then
+                            If Not IsDBNull(pRow.Value(pRow.Fields.FindField("DuuID"))) Then
                                 DUUID = -201
                             End If
                         End If
@@ -424,6 +424,7 @@ Partial Public Module mdlShared
                     DUUID = -200
                 Finally
                     pQryFilter = Nothing
+                    If Not pCursor Is Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pCursor)
                     pCursor = Nothing
                     pRow = Nothing
                     GC.Collect()
