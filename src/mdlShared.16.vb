@@ -12,6 +12,8 @@ Imports VELVATEC.EVVALIN.DORDEZO.DataObjects
 
 Partial Public Module mdlShared
 
+    Private m_bInLogError As Boolean
+
     Public Function CreateMetadataTableSet(ByVal pFWS As IFeatureWorkspace, ByVal pTab As ITable) As Boolean
         Dim fields As IFields
         Dim fieldsEdit As IFieldsEdit
@@ -158,6 +160,7 @@ Partial Public Module mdlShared
                         End If
                     End If
                 End If
+                ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pCur)
             End If
 
             ' True is reached only after every missing table was created.
@@ -412,6 +415,8 @@ Partial Public Module mdlShared
         Dim strLogFile As String
         Dim di As IO.DirectoryInfo
         Dim fi As IO.FileInfo
+        If m_bInLogError Then Exit Sub
+        m_bInLogError = True
         Try
             Dim pf As String
             pf = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
@@ -453,6 +458,7 @@ Partial Public Module mdlShared
         Finally
             di = Nothing
             fi = Nothing
+            m_bInLogError = False
         End Try
 
     End Sub
