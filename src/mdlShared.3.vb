@@ -375,7 +375,7 @@ Partial Public Module mdlShared
         ' A null fill color draws only the outline, so features under the polygon stay visible.
         pColor.NullColor = True
         pSymbol.Color = pColor
-        pSymbol.Outline = MakeLineSym(CLng(255), 2)
+        pSymbol.Outline = MakeLineSym(iColor, 2)
 
         pMarkerElement.Geometry = pGeom
         pEleProps.Name = "NHD_EVENT_ELEMENT"
