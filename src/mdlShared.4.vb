@@ -36,7 +36,7 @@ Partial Public Module mdlShared
             lArray = Coll2Array(c)
             ' Recycling is off so that every feature stored in the collection is its own object. A
             ' recycling cursor would hand back one reused feature for every row.
-            fcur = pFC.GetFeatures(lArray, False)
+            fcur = pFC.GetFeatures(System.Array.ConvertAll(Of Long, Integer)(lArray, Function(x) CInt(x)), False)
             cFeatDict = New Collection
 
             feature = fcur.NextFeature
@@ -291,7 +291,7 @@ Partial Public Module mdlShared
         Dim sPerm As String
         Dim sRouteS As String
         Dim sRouteE As String
-        Dim msg As String
+        Dim msg As String = ""
 
         Try
             'Get Editor reference to check if we're in an edit operation.
@@ -366,6 +366,8 @@ Partial Public Module mdlShared
                             Dialog_RepairCont.RemoveErrFromGrid()
                         End If
 
+                        sRouteS = pEMFlag_Start.Route
+                        sRouteE = If(pEMFlag_End Is Nothing, "", pEMFlag_End.Route)
                         pApplication.StatusBar.Message(0) = String.Format("Create Line Event for Start Route ID: {0} and End Route ID: {1}", sRouteS, sRouteE)
                         msg = String.Format("{0} = '{1}'", DataObjects.ehem_FieldName.PERMANENT_IDENTIFIER.ToString, sPerm)
                     Else
@@ -431,10 +433,10 @@ Partial Public Module mdlShared
             ' Each bound moves outward by 0.01% of its own coordinate value before the 150%
             ' expansion. For example, XMin 1000 becomes 999.9 and XMax 2000 becomes 2000.2. The
             ' width 1000.3 then grows to about 1500.45 around the same centre.
-            pZoomEnv.XMin = pZoomEnv.XMin - (pZoomEnv.XMin * 0.0001)
-            pZoomEnv.YMin = pZoomEnv.YMin - (pZoomEnv.YMin * 0.0001)
-            pZoomEnv.XMax = pZoomEnv.XMax + (pZoomEnv.XMax * 0.0001)
-            pZoomEnv.YMax = pZoomEnv.YMax + (pZoomEnv.YMax * 0.0001)
+            pZoomEnv.XMin = pZoomEnv.XMin - Math.Abs(pZoomEnv.XMin * 0.0001)
+            pZoomEnv.YMin = pZoomEnv.YMin - Math.Abs(pZoomEnv.YMin * 0.0001)
+            pZoomEnv.XMax = pZoomEnv.XMax + Math.Abs(pZoomEnv.XMax * 0.0001)
+            pZoomEnv.YMax = pZoomEnv.YMax + Math.Abs(pZoomEnv.YMax * 0.0001)
             pZoomEnv.Expand(1.5, 1.5, True)
 
             pActiveView = GetAV()
@@ -810,6 +812,7 @@ Partial Public Module mdlShared
             showErrorMessage(True, myException, "HEM Error", Nothing)
             CreateMultipleEvents = CStr(0)
         Finally
+            SetHourglass(False)
 
         End Try
     End Function
