@@ -279,12 +279,13 @@ Partial Public Module mdlShared
             End If
           End If
           Dim iCnt As Integer = 0
+          Dim pFCursFtrIns As IFeatureCursor = Nothing
           Try
             If Not pWKEd.IsInEditOperation Then
               pEditor.StartOperation()
               isOpStarted = True
             End If
-            Dim pFCursFtrIns As IFeatureCursor = pFeatureClass_Event.Insert(True)
+            pFCursFtrIns = pFeatureClass_Event.Insert(True)
             For i As Integer = 1 To pFinalRchColl.Count
               Dim pReach As clsReach = pFinalRchColl(i)
               Dim pLineOrig As ESRI.ArcGIS.Geometry.IPolyline = pReach.Geometry
@@ -377,6 +378,7 @@ Partial Public Module mdlShared
             If isOpStarted = True Then pEditor.AbortOperation()
             Throw
           Finally
+            If Not pFCursFtrIns Is Nothing Then ESRI.ArcGIS.ADF.ComReleaser.ReleaseCOMObject(pFCursFtrIns)
             If isOpStarted = True AndAlso pWKEd.IsInEditOperation Then pEditor.StopOperation("Update HEM Line Event")
           End Try
           Dim pEvtTools As New PointEvents
