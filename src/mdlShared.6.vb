@@ -342,7 +342,7 @@ Partial Public Module mdlShared
                             Dim pFeatLyr As IFeatureLayer = TryCast(pLayer, IFeatureLayer)
 
                             'Match featureclass alias name to string
-                            If String.Equals(pFeatLyr.FeatureClass.AliasName.Trim, sLayerName.Trim, StringComparison.OrdinalIgnoreCase) Then
+                            If pFeatLyr.FeatureClass IsNot Nothing AndAlso String.Equals(pFeatLyr.FeatureClass.AliasName.Trim, sLayerName.Trim, StringComparison.OrdinalIgnoreCase) Then
                                 pLyr = pLayer
                                 Exit Do
                             End If
