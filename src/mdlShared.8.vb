@@ -115,8 +115,9 @@ Partial Public Module mdlShared
         Catch exc As Exception
             showErrorMessage(True, exc, "HEM Error", Nothing)
         Finally
-            ' Dropping the reference and forcing a collection lets the runtime release the COM
-            ' cursor now instead of at some later collection.
+            ' The COM cursor is released explicitly here so its data locks are freed now instead
+            ' of at some later collection.
+            If Not pFCursor Is Nothing Then ComReleaser.ReleaseCOMObject(pFCursor)
             pFCursor = Nothing
             GC.Collect()
         End Try
