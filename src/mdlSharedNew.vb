@@ -515,6 +515,7 @@ Public Module mdlSharedNew
 	 , Optional ByVal pFeatureDataset_Input As IFeatureDataset = Nothing) As IFeatureClass
 
 		Dim pNewFeatureClass As IFeatureClass
+		Dim pTransactions As ITransactions = Nothing
 		' Returns Nothing without any message when the application or workspace is missing. These
 		' exits come before the Try, so the Finally cleanup does not run for them.
 		If pApplication Is Nothing Then Exit Function
@@ -687,7 +688,7 @@ Public Module mdlSharedNew
 			End If
 
 			'Start a transaction
-			Dim pTransactions As ITransactions = CType(pWorkspace, ITransactions)
+			pTransactions = CType(pWorkspace, ITransactions)
 			' The transaction covers only the tracking-table row. The feature class and "_M" table
 			' created above already exist, whatever happens from here on.
 			pTransactions.StartTransaction()
@@ -733,6 +734,7 @@ Public Module mdlSharedNew
 		Finally
 			' This runs on every exit from inside the Try, including the early Exit Function paths
 			' after a cancel or a failed precision upgrade.
+			If pTransactions IsNot Nothing AndAlso pTransactions.InTransaction Then pTransactions.AbortTransaction()
 			GC.Collect()
 			Cursor.Current = Cursors.Default
 		End Try
@@ -844,14 +846,15 @@ Public Module mdlSharedNew
 	''' <returns>Boolean</returns>
 	''' <remarks></remarks>
 	Public Function CopyHEMMetadataToNHD(ByVal sPermID As String, ByVal pWksp As IWorkspace, ByVal bUpdateNHDStatusTable As Boolean) As Boolean
-		Try
-			Dim pCursor_HEM_Feature2Metadata As ICursor
-			Dim pCursor_HEM_Metadata As ICursor
-			Dim pCursor_HEM_SourceCitation As ICursor
+		Dim pCursor_HEM_Feature2Metadata As ICursor = Nothing
+		Dim pCursor_HEM_Metadata As ICursor = Nothing
+		Dim pCursor_HEM_SourceCitation As ICursor = Nothing
 
-			Dim pUpdateCursor_NHD_Feature2Metadata As ICursor
-			Dim pUpdateCursor_NHD_Metadata As ICursor
-			Dim pUpdateCursor_NHD_SourceCitation As ICursor
+		Dim pUpdateCursor_NHD_Feature2Metadata As ICursor = Nothing
+		Dim pUpdateCursor_NHD_Metadata As ICursor = Nothing
+		Dim pUpdateCursor_NHD_SourceCitation As ICursor = Nothing
+
+		Try
 
 			Dim pRow_HEM_Feature2Metadata As IRow
 			Dim pRow_HEM_Metadata As IRow
@@ -922,7 +925,7 @@ Public Module mdlSharedNew
 					' stored.
 					If cm = 0 Then
 						pRow_NHD_Metadata = pTable_NHD_Metadata.CreateRowBuffer
-						Call CopyHEMMetadataRow(pRow_HEM_Metadata, pRow_NHD_Metadata)
+						If CopyHEMMetadataRow(pRow_HEM_Metadata, pRow_NHD_Metadata) = False Then Return False
 						pUpdateCursor_NHD_Metadata.InsertRow(pRow_NHD_Metadata)
 					End If
 
@@ -954,7 +957,7 @@ Public Module mdlSharedNew
 						cm = pTable_NHD_SourceCitation.RowCount(pQueryFilter_NHD_SourceCitation)
 						If cm = 0 Then
 							pRow_NHD_SourceCitation = pTable_NHD_SourceCitation.CreateRowBuffer
-							Call CopyHEMMetadataSourceCitationRow(pRow_HEM_SourceCitation, pRow_NHD_SourceCitation)
+							If CopyHEMMetadataSourceCitationRow(pRow_HEM_SourceCitation, pRow_NHD_SourceCitation) = False Then Return False
 							pUpdateCursor_NHD_SourceCitation.InsertRow(pRow_NHD_SourceCitation)
 						End If
 
@@ -963,6 +966,8 @@ Public Module mdlSharedNew
 
 				End If
 
+				If pCursor_HEM_SourceCitation IsNot Nothing Then ComReleaser.ReleaseCOMObject(pCursor_HEM_SourceCitation) : pCursor_HEM_SourceCitation = Nothing
+				If pCursor_HEM_Metadata IsNot Nothing Then ComReleaser.ReleaseCOMObject(pCursor_HEM_Metadata) : pCursor_HEM_Metadata = Nothing
 				pRow_HEM_Feature2Metadata = pCursor_HEM_Feature2Metadata.NextRow
 			End While
 
@@ -979,6 +984,13 @@ Public Module mdlSharedNew
 		Catch ex As Exception
 			mdlShared.showErrorMessage(True, ex, "HEM Error", Nothing)
 			Return False
+		Finally
+			If pCursor_HEM_SourceCitation IsNot Nothing Then ComReleaser.ReleaseCOMObject(pCursor_HEM_SourceCitation)
+			If pCursor_HEM_Metadata IsNot Nothing Then ComReleaser.ReleaseCOMObject(pCursor_HEM_Metadata)
+			If pCursor_HEM_Feature2Metadata IsNot Nothing Then ComReleaser.ReleaseCOMObject(pCursor_HEM_Feature2Metadata)
+			If pUpdateCursor_NHD_Metadata IsNot Nothing Then ComReleaser.ReleaseCOMObject(pUpdateCursor_NHD_Metadata)
+			If pUpdateCursor_NHD_SourceCitation IsNot Nothing Then ComReleaser.ReleaseCOMObject(pUpdateCursor_NHD_SourceCitation)
+			If pUpdateCursor_NHD_Feature2Metadata IsNot Nothing Then ComReleaser.ReleaseCOMObject(pUpdateCursor_NHD_Feature2Metadata)
 		End Try
 	End Function
 
@@ -1228,7 +1240,10 @@ Public Module mdlSharedNew
 			' exactly that name. If it is missing, GetManifestResourceStream returns Nothing, the
 			' StreamReader constructor throws ArgumentNullException, and the handler below turns
 			' that into an ApplicationException.
-			Dim Configlines As String = New System.IO.StreamReader(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(ROOTASSEMBLYNAME & "." & CONFIGXML)).ReadToEnd
+			Dim Configlines As String
+			Using srConfig As New System.IO.StreamReader(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(ROOTASSEMBLYNAME & "." & CONFIGXML))
+				Configlines = srConfig.ReadToEnd
+			End Using
 			Dim xmldoc As New XmlDocument
 			xmldoc.LoadXml(Configlines)
 			Dim nList As XmlNodeList = xmldoc.GetElementsByTagName("SupportSchemaVersions")

@@ -929,6 +929,8 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface ITransactions
         Sub StartTransaction()
         Sub CommitTransaction()
+        Sub AbortTransaction()
+        ReadOnly Property InTransaction As Boolean
     End Interface
 
     Public Interface IVersionedWorkspace

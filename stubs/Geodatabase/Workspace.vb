@@ -471,11 +471,26 @@ Namespace ESRI.ArcGIS.Geodatabase
             If _editing Then RaiseEvent RowChanged(row, created)
         End Sub
 
+        Private _inTransaction As Boolean
+
         Public Sub StartTransaction() Implements ITransactions.StartTransaction
+            _inTransaction = True
         End Sub
 
         Public Sub CommitTransaction() Implements ITransactions.CommitTransaction
+            _inTransaction = False
         End Sub
+
+        ''' <summary>Ends the transaction; rows outside an edit session are written as they are stored, so none is taken back.</summary>
+        Public Sub AbortTransaction() Implements ITransactions.AbortTransaction
+            _inTransaction = False
+        End Sub
+
+        Public ReadOnly Property InTransaction As Boolean Implements ITransactions.InTransaction
+            Get
+                Return _inTransaction
+            End Get
+        End Property
 
         ' ---- ISQLSyntax, IDatabaseConnectionInfo, versions, properties ----
 
