@@ -69,6 +69,7 @@ Partial Public Module mdlShared
                             If pRelationalOperator.Touches(pLink.Polyline) Then
                                 bMerged = True
                                 pReach.Merge(pLink)
+                                Exit For
                             End If
                         End If
                     Next
