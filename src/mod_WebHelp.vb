@@ -102,9 +102,9 @@ Public Class WebHelp
 
     Try
       dtsHelpTopics = New DataSet("HelpTopics")
-      ' The name is relative, so this reads from the process's current directory. A read failure
+      ' The file is read from the folder of this assembly. A read failure
       ' or an empty table returns False.
-      dtsHelpTopics.ReadXml("HelpTopics.xml")
+      dtsHelpTopics.ReadXml(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "HelpTopics.xml"))
       Dim dtTable As DataTable = dtsHelpTopics.Tables(0)
       Return dtTable.Rows.Count > 0
     Catch
@@ -188,8 +188,8 @@ Public Class WebHelp
     Dim pBrowserKey As RegistryKey = Nothing
 
     Try
-      ' On 64-bit Windows the Wow6432Node path is used, which is the view 32-bit processes read.
-      Dim browserKeyPath As String = If(Environment.Is64BitOperatingSystem, "SOFTWARE\Wow6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION", "SOFTWARE\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
+      ' On 64-bit Windows the machine hive uses the Wow6432Node path, which is the view 32-bit processes read.
+      Dim browserKeyPath As String = If(Environment.Is64BitOperatingSystem AndAlso sRoot = "HKEY_LOCAL_MACHINE", "SOFTWARE\Wow6432Node\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION", "SOFTWARE\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION")
 
       Select Case sRoot
         Case "HKEY_LOCAL_MACHINE"
