@@ -8,9 +8,9 @@ Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
 ''' Area events sketched with the sketch tool (clsToolHEMSketcher10) after a pick with the Select tool, on a workspace
-''' the test makes, in an ArcMap stand-in with an edit session: a partial-waterbody event (M9) and its validation
-''' against the waterbody (frmValidateArea), the update of an area event (M10) and the split of one by a sketched line
-''' (M15). The edit template is the area event class (the editor's current layer). Modal windows are answered by
+''' the test makes, in an ArcMap stand-in with an edit session: a partial-waterbody event and its validation
+''' against the waterbody (frmValidateArea), the update of an area event and the split of one by a sketched line
+'''. The edit template is the area event class (the editor's current layer). Modal windows are answered by
 ''' ModalAnswers; an error box fails the test.
 ''' Waterbodies: WB1 (0 0)-(100 100) ReachCode R1, WB2 (200 0)-(300 100) ReachCode R2, WB0 (0 200)-(100 300) without
 ''' ReachCode. Area event {A1}: (10 10)-(50 50) in WB1.
@@ -140,10 +140,10 @@ Public Class AreaEventsTests
         Sketch(app, xy)
     End Sub
 
-    ' ---- M8 entire waterbody ----
+    ' ---- entire waterbody ----
 
     <Fact>
-    Public Sub M8_ADoubleClickOnAWaterbodyMakesOneEventAndTheNextClickOnEmptyMapSelectsNothing()
+    Public Sub ADoubleClickOnAWaterbodyMakesOneEventAndTheNextClickOnEmptyMapSelectsNothing()
         Run(Sub(app)
                 Using answers As New ModalAnswers()
                     UseSelect(app, "Create Area Event - Entire Waterbody")
@@ -158,10 +158,10 @@ Public Class AreaEventsTests
             End Sub)
     End Sub
 
-    ' ---- M9 partial waterbody ----
+    ' ---- partial waterbody ----
 
     <Fact>
-    Public Sub M9_APolygonSketchedInAPickedWaterbodyBecomesAnAreaEventOfThatWaterbody()
+    Public Sub APolygonSketchedInAPickedWaterbodyBecomesAnAreaEventOfThatWaterbody()
         Run(Sub(app)
                 Using answers As New ModalAnswers()
                     SketchPartial(app, 80, 80, 60, 60, 90, 60, 90, 90, 60, 90)
@@ -214,12 +214,12 @@ Public Class AreaEventsTests
             End Sub)
     End Sub
 
-    ' ---- M10 update ----
+    ' ---- update ----
 
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
-    Public Sub M10_AnUpdatedAreaEventTakesTheNewSketchAndKeepsItsIdentityInItsOrAnotherWaterbody(ByVal changeWaterbody As Boolean)
+    Public Sub AnUpdatedAreaEventTakesTheNewSketchAndKeepsItsIdentityInItsOrAnotherWaterbody(ByVal changeWaterbody As Boolean)
         Run(Sub(app)
                 Using answers As New ModalAnswers(ModalAnswers.Click(If(changeWaterbody, "Yes", "No")))
                     UseSelect(app, "Update Area Event")
@@ -244,10 +244,10 @@ Public Class AreaEventsTests
             End Sub)
     End Sub
 
-    ' ---- M15 split ----
+    ' ---- split ----
 
     <Fact>
-    Public Sub M15_AnAreaEventCutByASketchedLineBecomesTwoEventsWithNewIdentifiers()
+    Public Sub AnAreaEventCutByASketchedLineBecomesTwoEventsWithNewIdentifiers()
         Run(Sub(app)
                 ' The user picks the editor's cut task for the sketch.
                 EditorList(app, "Task").SelectedItem = ESRI.ArcGIS.Editor.Editor.CutPolygonFeaturesTask

@@ -8,8 +8,8 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' Check Continuous Events (M30) from the ArcCatalog toolbar and from Edit Tools in ArcMap, and Repair Continuous Events
-''' (M31), on a copy of the sample workspace (stubs/data) with the continuous line event class CONTLINE made as the event
+''' Check Continuous Events from the ArcCatalog toolbar and from Edit Tools in ArcMap, and Repair Continuous Events
+''', on a copy of the sample workspace (stubs/data) with the continuous line event class CONTLINE made as the event
 ''' table manager makes it: reaches ...101, ...104 (two flowlines), ...105 and ...107 are covered end to end, ...102 has
 ''' a gap from M 40 to 60, ...103 an overlap from 50 to 60 and ...106 no event. Flowline M runs from 100 upstream to 0.
 ''' Modal windows are answered by ModalAnswers; the output folder is chosen in the folder dialog.
@@ -139,7 +139,7 @@ Public Class ContinuousQCTests
         Return gdb
     End Function
 
-    ' ---- M30 in ArcCatalog ----
+    ' ---- Check Continuous Events in ArcCatalog ----
 
     Private Shared Function StartCatalog(ByVal root As String, ByVal events As Object()()) As ArcCatalogApplication
         Dim app As New ArcCatalogApplication()
@@ -168,7 +168,7 @@ Public Class ContinuousQCTests
     End Function
 
     <Fact>
-    Public Sub M30_InArcCatalogTheCheckWritesExactlyTheGapTheOverlapAndTheReachWithoutEvents()
+    Public Sub InArcCatalogTheCheckWritesExactlyTheGapTheOverlapAndTheReachWithoutEvents()
         Dim root = MakeRoot()
         Dim app = StartCatalog(root, StandardEvents)
         Try
@@ -204,7 +204,7 @@ Public Class ContinuousQCTests
         End Try
     End Sub
 
-    ' ---- M30 in ArcMap, then M31 ----
+    ' ---- Check Continuous Events in ArcMap, then Repair Continuous Events ----
 
     Private Shared Function StartMap(ByVal root As String) As ArcMapApplication
         Dim app As New ArcMapApplication()
@@ -262,11 +262,11 @@ Public Class ContinuousQCTests
     End Function
 
     <Fact>
-    Public Sub M31_TheRepairDialogListsTheCheckedErrorsShowsTheGapAndDropsItOnceALineEventFillsIt()
+    Public Sub TheRepairDialogListsTheCheckedErrorsShowsTheGapAndDropsItOnceALineEventFillsIt()
         Dim root = MakeRoot()
         Dim app = StartMap(root)
         Try
-            ' M30 in ArcMap: the workspace is selected in the table of contents, then Edit Tools item 6.
+            ' Check Continuous Events in ArcMap: the workspace is selected in the table of contents, then Edit Tools item 6.
             Dim toc = TocOf(app)
             toc.SelectedNode = toc.Nodes.Cast(Of TreeNode)().Single(Function(n) TypeOf n.Tag Is IWorkspace)
             Using answers As New ModalAnswers(TickAll(New List(Of String)), ChooseFolder(Path.Combine(root, "out")), ModalAnswers.Click("OK"))
@@ -276,7 +276,7 @@ Public Class ContinuousQCTests
             End Using
             Dim gdb = AssertStandardOutput(Path.Combine(root, "out"))
 
-            ' M31: Edit Tools item 7 lists the errors of the QC database with their measures.
+            ' Repair Continuous Events: Edit Tools item 7 lists the errors of the QC database with their measures.
             EditTool(app, "clsCmdRepairCont")
             Dim f = Application.OpenForms.OfType(Of frmRepairCont)().Single()
             Assert.Same(f, RepairDialog())

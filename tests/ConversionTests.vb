@@ -10,11 +10,11 @@ Imports ESRI.ArcGIS.Geometry
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' ArcCatalog jobs C3 (NHD to HEM), C4 (HEM to NHD) and C5 (undo C4) on a workspace the test makes: the three NHD event
+''' ArcCatalog jobs NHD to HEM, HEM to NHD and its undo on a workspace the test makes: the three NHD event
 ''' classes with features in the feature dataset Hydrography, NHDProcessingParameters (SchemaVersion 2.2) and the NHD
-''' metadata tables. The stand-in has no ArcCatalog application yet, so a small catalog application is made here (a
-''' window for hWnd, IGxApplication with the database selected); the jobs run through the commands' public entry points
-''' (CallNHD2HEM, CallHEM2NHD, CallUndoConversion) and, for C3, through OnCreate/Enabled/OnClick. A timer answers the
+''' metadata tables. A small catalog application is made here (a window for hWnd, IGxApplication with the database
+''' selected); the jobs run through the commands' public entry points
+''' (CallNHD2HEM, CallHEM2NHD, CallUndoConversion) and, for NHD to HEM, through OnCreate/Enabled/OnClick. A timer answers the
 ''' message boxes (OK, or Cancel when asked) and reads and closes the summary report.
 ''' </summary>
 Public Class ConversionTests
@@ -298,7 +298,7 @@ Public Class ConversionTests
         Return ok
     End Function
 
-    ''' <summary>HEM edits made after C3: line L1 reshaped and re-sourced, point P2 deleted, area A2 added, with HEM metadata for L1 and A2.</summary>
+    ''' <summary>HEM edits made after NHD to HEM: line L1 reshaped and re-sourced, point P2 deleted, area A2 added, with HEM metadata for L1 and A2.</summary>
     Private Shared Sub EditHem(ByVal ws As IWorkspace)
         Dim line = Fc(ws, "HEMLineEventFC")
         Dim c = line.Update(New QueryFilter With {.WhereClause = "PERMANENT_IDENTIFIER = '{L1}'"}, False)
@@ -488,7 +488,7 @@ Public Class ConversionTests
             Assert.False(Run(Function() New clsCmdConvertHEMtoNHDUndo().CallUndoConversion(ws, app), seen))
             Assert.Equal({"ERROR: The HEM_EVENT_TABLES table does not exist."}, seen.Messages.ToArray())
 
-            ' C3 by the user's click; a second click is refused
+            ' NHD to HEM by the user's click; a second click is refused
             Dim cmd As New clsCmdConvertNHDtoHEM()
             cmd.OnCreate(app)
             Assert.True(cmd.Enabled)
@@ -612,7 +612,7 @@ Public Class ConversionTests
         End Using
     End Sub
 
-    ' ---- issue 5's done-when, as a user does it in the stand-in ArcCatalog ----
+    ' ---- the three jobs as a user does them in the stand-in ArcCatalog ----
 
     <Fact>
     Public Sub InTheStandInArcCatalogTheToolbarConvertsTheSampleDataBothWaysAndUndoes()

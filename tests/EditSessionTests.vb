@@ -7,8 +7,8 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' The edit session in ArcMap (M1), the edit task and target controls (M2), Clear Graphics (M18) and the snap
-''' environment (M19), on a copy of stubs/data whose HEM event classes the project's own NHD to HEM conversion made.
+''' The edit session in ArcMap, the edit task and target controls, Clear Graphics and the snap
+''' environment, on a copy of stubs/data whose HEM event classes the project's own NHD to HEM conversion made.
 ''' </summary>
 Public Class EditSessionTests
 

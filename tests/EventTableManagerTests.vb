@@ -8,7 +8,7 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' ArcCatalog on a copy of the sample workspace: the Event Table Manager (C1) and Update to GUID (C2) run from the
+''' ArcCatalog on a copy of the sample workspace: the Event Table Manager and Update to GUID run from the
 ''' project's catalog toolbar, driven through their own windows.
 ''' </summary>
 Public Class EventTableManagerTests

@@ -8,8 +8,8 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' <summary>
 ''' The imports and source feature IDs on a copy of the sample workspace (stubs/data) with HEM event classes made by
 ''' GenerateHemLayers and source layers the test makes, in an ArcMap stand-in with an edit session: Import Selected
-''' Flowlines (M21, Edit Tools), Import Lines, Points and Areas (M22-M24, reached through the Customize menu) and
-''' Toggle SourceFeatureID (M25, Edit Tools). Modal windows are answered by ModalAnswers; the import report
+''' Flowlines (Edit Tools), Import Lines, Points and Areas (reached through the Customize menu) and
+''' Toggle SourceFeatureID (Edit Tools). Modal windows are answered by ModalAnswers; the import report
 ''' (frmTextReport) is read from its text box.
 ''' Sample flowlines (OID: reach, M 100 upstream to 0 downstream): 4 and 5 form reach ...104 (they meet at M 58.818),
 ''' 6 is ...105 from (-89.508 45.008) to (-89.496 45), 8 is ...107; the waterbody Loon Lake is reach ...4501.
@@ -187,10 +187,10 @@ Public Class ImportTests
         Return app.CommandBars.Find(NS & "clsCmdSetSrcFeatID")
     End Function
 
-    ' ---- M21 import selected flowlines ----
+    ' ---- import selected flowlines ----
 
     <Fact>
-    Public Sub M21_SelectedFlowlinesBecomeOneLineEventPerReach()
+    Public Sub SelectedFlowlinesBecomeOneLineEventPerReach()
         Run(Nothing,
             Sub(app)
                 Choose("Create Line Event", "HEMLINE")
@@ -216,7 +216,7 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub M21_AReachWhoseFlowlinesDoNotMeetGivesOneEventPerFlowlineWithMTabRows()
+    Public Sub AReachWhoseFlowlinesDoNotMeetGivesOneEventPerFlowlineWithMTabRows()
         ' Flowline 8 is given reach ...104 too: it does not touch 4 and 5, so the reach's union has two parts.
         Run(Sub(ws)
                 Dim f = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline").GetFeature(8)
@@ -248,10 +248,10 @@ Public Class ImportTests
             End Sub)
     End Sub
 
-    ' ---- M22 import lines ----
+    ' ---- import lines ----
 
     <Fact>
-    Public Sub M22_SelectedLinesWithReachCodeAndMeasuresBecomeLineEventsAndAnUnlocatableOneIsReported()
+    Public Sub SelectedLinesWithReachCodeAndMeasuresBecomeLineEventsAndAnUnlocatableOneIsReported()
         Run(Sub(ws)
                 Dim src = SourceClass(ws, "SurveyLines", esriGeometryType.esriGeometryPolyline, "ReachCode:S", "FMeasure:D", "TMeasure:D", "SiteName:S")
                 AddFeature(src, "LINESTRING (-89.506 45.007, -89.5 45.003)", "ReachCode", REACH6, "FMeasure", 20.0, "TMeasure", 60.0, "SiteName", "Upper riffle")
@@ -285,7 +285,7 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub M22_LinkFieldsListOnlyWritableTargetsAndNoLinkOrStopImportAreObeyed()
+    Public Sub LinkFieldsListOnlyWritableTargetsAndNoLinkOrStopImportAreObeyed()
         Run(Sub(ws)
                 Dim src = SourceClass(ws, "SurveyLines", esriGeometryType.esriGeometryPolyline, "ReachCode:S", "FMeasure:D", "TMeasure:D", "SiteName:S")
                 AddFeature(src, "LINESTRING (-89.506 45.007, -89.5 45.003)", "ReachCode", REACH6, "FMeasure", 20.0, "TMeasure", 60.0, "SiteName", "Upper riffle")
@@ -323,10 +323,10 @@ Public Class ImportTests
             End Sub)
     End Sub
 
-    ' ---- M23 import points ----
+    ' ---- import points ----
 
     <Fact>
-    Public Sub M23_PointsWithReachCodeAndMeasureBecomePointEventsAtThatMeasure()
+    Public Sub PointsWithReachCodeAndMeasureBecomePointEventsAtThatMeasure()
         Run(Sub(ws)
                 Dim src = SourceClass(ws, "Samples", esriGeometryType.esriGeometryPoint, "ReachCode:S", "Measure:D", "Source_Originator:S")
                 AddFeature(src, "POINT (-89.5 45.0035)", "ReachCode", REACH6, "Measure", 34.549, "Source_Originator", "State survey")
@@ -356,7 +356,7 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub M23_PointsWithoutMeasuresAreSnappedToTheNetworkAndAskForTheirSourceId()
+    Public Sub PointsWithoutMeasuresAreSnappedToTheNetworkAndAskForTheirSourceId()
         Run(Sub(ws)
                 Dim src = SourceClass(ws, "Sightings", esriGeometryType.esriGeometryPoint, "SiteName:S")
                 AddFeature(src, "POINT (-89.504 45.0051)", "SiteName", "Heron rock")
@@ -386,10 +386,10 @@ Public Class ImportTests
             End Sub)
     End Sub
 
-    ' ---- M24 import areas ----
+    ' ---- import areas ----
 
     <Fact>
-    Public Sub M24_PolygonsWithAWaterbodyReachCodeBecomePartialWaterbodyEvents()
+    Public Sub PolygonsWithAWaterbodyReachCodeBecomePartialWaterbodyEvents()
         Run(Sub(ws)
                 Dim src = SourceClass(ws, "Beds", esriGeometryType.esriGeometryPolygon, "ReachCode:S", "Source_Originator:S", "BedNo:I")
                 AddFeature(src, "POLYGON ((-89.523 45.019, -89.521 45.019, -89.521 45.021, -89.523 45.021, -89.523 45.019))", "ReachCode", LOON, "Source_Originator", "Lake survey", "BedNo", 17)
@@ -421,10 +421,10 @@ Public Class ImportTests
             End Sub)
     End Sub
 
-    ' ---- M25 source feature IDs ----
+    ' ---- source feature IDs ----
 
     <Fact>
-    Public Sub M25_ToggleReadsIdsFromATextFileAndEachNewEventAsksForOne()
+    Public Sub ToggleReadsIdsFromATextFileAndEachNewEventAsksForOne()
         Dim folder = TempFolder()
         File.WriteAllLines(Path.Combine(folder, "ids.txt"), {"SITE-1", "SITE-2", "SITE-3"})
         Run(Nothing,
@@ -455,7 +455,7 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub M25_IdsComeFromAFieldOfADbaseTableAndCancelLeavesCaptureOff()
+    Public Sub IdsComeFromAFieldOfADbaseTableAndCancelLeavesCaptureOff()
         Dim folder = TempFolder()
         Dim fields As New List(Of NetTopologySuite.IO.Esri.Dbf.Fields.DbfField) From {
             New NetTopologySuite.IO.Esri.Dbf.Fields.DbfNumericInt32Field("SEQ"),
@@ -504,7 +504,7 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub M25_StartEditingStartsCaptureOnTheEditToolsItemWhenTheOptionsAskAndStopEditingEndsIt()
+    Public Sub StartEditingStartsCaptureOnTheEditToolsItemWhenTheOptionsAskAndStopEditingEndsIt()
         Dim saved = mdlShared.ToggleSrcFtrAutoStart
         mdlShared.ToggleSrcFtrAutoStart = True
         Try

@@ -6,7 +6,7 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' Import to Events (M32): Edit Tools item 8 opens frmImportToEvents, whose Import places the features of a source
+''' Import to Events: Edit Tools item 8 opens frmImportToEvents, whose Import places the features of a source
 ''' layer as events of a target class without prompts and writes their import QC fields. On a copy of the sample
 ''' workspace (stubs/data) with the source classes SrcPoints, SrcLines and SrcAreas made by the test and the event classes
 ''' HEMPOINT, HEMLINE and HEMAREA made by GenerateHemLayers, in an ArcMap stand-in with an edit session. Sample network near the sources

@@ -9,9 +9,9 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' <summary>
 ''' The metadata menu (Edit Tools item 12, clsMetadataCmds subtypes 1-4) in ArcMap on a workspace the test makes: an
 ''' event class with three events (Permanent_Identifier {E1}..{E3}), a class without EventDate, and the tracking and
-''' metadata tables as GetHEMTrackTable creates them. Start/stop a session and select its records (M34), create and
-''' edit records and their source citations (M35), assign the session to the selected events (M36) and display their
-''' metadata (M37). The dialogs are modeless: the test clicks their buttons; message boxes are answered by ModalAnswers.
+''' metadata tables as GetHEMTrackTable creates them. Start/stop a session and select its records, create and
+''' edit records and their source citations, assign the session to the selected events and display their
+''' metadata. The dialogs are modeless: the test clicks their buttons; message boxes are answered by ModalAnswers.
 ''' </summary>
 Public Class MetadataTests
 
@@ -186,7 +186,7 @@ Public Class MetadataTests
         mdlShared.ReadConfigProperties()
     End Sub
 
-    ' ---- M34 session ----
+    ' ---- session ----
 
     <Fact>
     Public Sub StartSessionListsTheRecordsSelectPicksOneAndStopEndsTheSession()
@@ -225,7 +225,7 @@ Public Class MetadataTests
                                  End Sub)
     End Sub
 
-    ' ---- M35 records and citations ----
+    ' ---- records and citations ----
 
     <Fact>
     Public Sub CreateWritesTheRecordAndLinksItsNewCitationToIt()
@@ -342,7 +342,7 @@ Public Class MetadataTests
         End Try
     End Sub
 
-    ' ---- M36 assign ----
+    ' ---- assign ----
 
     <Fact>
     Public Sub AssignLinksTheSessionRecordToTheTwoSelectedEvents()
@@ -372,7 +372,7 @@ Public Class MetadataTests
                                                  End Sub)
     End Sub
 
-    ' ---- M37 display ----
+    ' ---- display ----
 
     <Fact>
     Public Sub DisplayReportsTheRecordAndCitationOfEachSelectedEvent()

@@ -4,7 +4,7 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' Options and default contact info (M38), online help (M39), about (M40) and local help (M41), run from ArcMap as
+''' Options and default contact info, online help, about and local help, run from ArcMap as
 ''' a user clicks them. The user's HEMConfig.xml lives under the ApplicationData folder (tests/run points it at a
 ''' temporary folder) and is copied from the one beside the dll when it is missing.
 ''' </summary>

@@ -7,8 +7,8 @@ Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
 ''' The event engine (PointEvents) and the candidate picker (frmCandidates) on a workspace the test makes: events
-''' picked as the Select tool hands them to SelEvents (M3), then deleted (M13), copied (M12), merged (M14) or turned
-''' into an entire-waterbody area event (M8), in an ArcMap stand-in with an edit session. The picker and the other
+''' picked as the Select tool hands them to SelEvents, then deleted, copied, merged or turned
+''' into an entire-waterbody area event, in an ArcMap stand-in with an edit session. The picker and the other
 ''' modal windows are answered by ModalAnswers. The jobs that need the geometric network (point and line events,
 ''' split, measure, Go X) are in SketchToolTests.
 ''' </summary>
@@ -137,7 +137,7 @@ Public Class PointEventsTests
         End Try
     End Sub
 
-    ' ---- M13 delete ----
+    ' ---- delete ----
 
     <Fact>
     Public Sub DeleteOfSeveralEventsDeletesThePickedOnesInThePicker()
@@ -168,7 +168,7 @@ Public Class PointEventsTests
             End Sub)
     End Sub
 
-    ' ---- M12 copy ----
+    ' ---- copy ----
 
     <Fact>
     Public Sub CopyPutsThePickedEventsIntoTheTargetWithNewIdentifiers()
@@ -189,7 +189,7 @@ Public Class PointEventsTests
             End Sub)
     End Sub
 
-    ' ---- M5 and M6 from a selection ----
+    ' ---- update point and create line events from a selection ----
 
     <Fact>
     Public Sub UpdateWithSeveralEventsSelectedTakesThePickedOneForTheSketchTool()
@@ -222,7 +222,7 @@ Public Class PointEventsTests
             End Sub)
     End Sub
 
-    ' ---- M14 merge ----
+    ' ---- merge ----
 
     <Fact>
     Public Sub MergeOfTwoTouchingLineEventsKeepsTheChosenIdentifierAndSpansBothMeasures()
@@ -257,7 +257,7 @@ Public Class PointEventsTests
             End Sub)
     End Sub
 
-    ' ---- M8 entire waterbody ----
+    ' ---- entire waterbody ----
 
     <Fact>
     Public Sub EntireWaterbodyBecomesAnAreaEventWithItsShapeAndReachCode()

@@ -9,9 +9,9 @@ Imports VELVATEC.EVVALIN.DORDEZO
 ''' <summary>
 ''' The sketch tool (clsToolHEMSketcher10) and the Select tool driven through their mouse events, as a user clicks, on a
 ''' copy of the sample workspace (stubs/data) with HEM event classes made by GenerateHemLayers, in an ArcMap stand-in with
-''' an edit session: point events by a click or from a selected NHD point (M4) and their update (M5), line events on a
-''' single- and a multi-route class (M6), a whole reach (M6) and their update (M7), events upstream and downstream (M11),
-''' split (M15), measure (M16), Go X distance (M17), Select by Selected (M26), points to flags (M27) and a point event by
+''' an edit session: point events by a click or from a selected NHD point and their update, line events on a
+''' single- and a multi-route class, a whole reach and their update, events upstream and downstream,
+''' split, measure, Go X distance, Select by Selected, points to flags and a point event by
 ''' the older sketch tool from the Customize menu; rules: the route location candidate options at a junction and a path
 ''' cut by barriers. Modal windows are answered by ModalAnswers; an error box fails the test.
 ''' Sample network (flowline OID: reach; flow = digitized direction, M 100 upstream to 0 downstream): 1: ...101 -> 2:
@@ -86,10 +86,10 @@ Public Class SketchToolTests
         Return near.M
     End Function
 
-    ' ---- M4 create point event ----
+    ' ---- create point event ----
 
     <Fact>
-    Public Sub M4_AClickOnAFlowlineCreatesAPointEventAtItsMeasure()
+    Public Sub AClickOnAFlowlineCreatesAPointEventAtItsMeasure()
         Run(Sub(app)
                 ZoomTo(app, -89.506, 45.0065, 0.002)
                 UseSketch(app, "Create Point Event", "HEMPOINT")
@@ -107,10 +107,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M4 from selected NHD points ----
+    ' ---- from selected NHD points ----
 
     <Fact>
-    Public Sub M4_ASelectedNHDPointBecomesAPointEventThroughThePicker()
+    Public Sub ASelectedNHDPointBecomesAPointEventThroughThePicker()
         Run(Sub(app)
                 ZoomTo(app, -89.514, 45.0124, 0.02)
                 UseTool(app, "HEM_Event_Select", "Create Point Event", "HEMPOINT")
@@ -133,10 +133,10 @@ Public Class SketchToolTests
     End Sub
 
 
-    ' ---- M5 update point event ----
+    ' ---- update point event ----
 
     <Fact>
-    Public Sub M5_SelectingAPointEventAndClickingElsewhereMovesIt()
+    Public Sub SelectingAPointEventAndClickingElsewhereMovesIt()
         Run(Sub(app)
                 ZoomTo(app, -89.504, 45.005, 0.004)
                 UseSketch(app, "Create Point Event", "HEMPOINT")
@@ -165,7 +165,7 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M6 create line event ----
+    ' ---- create line event ----
 
     ''' <summary>The rows of the line class as "reach F-T" with the measures to 2 decimals, ordered.</summary>
     Private Shared Function LineRows(ByVal app As ArcMapApplication) As String()
@@ -177,7 +177,7 @@ Public Class SketchToolTests
     End Function
 
     <Fact>
-    Public Sub M6_AClickAndAShiftClickCreateALineEventPerReachAlongThePath()
+    Public Sub AClickAndAShiftClickCreateALineEventPerReachAlongThePath()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Create Line Event", "HEMLINE")
@@ -204,10 +204,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M6 on a multi-route class ----
+    ' ---- on a multi-route class ----
 
     <Fact>
-    Public Sub M6_AMultiRouteLineEventIsOneFeatureWithARowPerReachInItsMTable()
+    Public Sub AMultiRouteLineEventIsOneFeatureWithARowPerReachInItsMTable()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Create Line Event", "HEMLINEM")
@@ -239,10 +239,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M7 update line event ----
+    ' ---- update line event ----
 
     <Fact>
-    Public Sub M7_CtrlClickBeyondTheSelectedLineEventMovesItsNearerEnd()
+    Public Sub CtrlClickBeyondTheSelectedLineEventMovesItsNearerEnd()
         Run(Sub(app)
                 ZoomTo(app, -89.502, 45.004, 0.007)
                 UseSketch(app, "Create Line Event", "HEMLINE")
@@ -279,10 +279,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M6 whole reach ----
+    ' ---- whole reach ----
 
     <Fact>
-    Public Sub M6_AShiftCtrlClickCreatesALineEventOverTheWholeReach()
+    Public Sub AShiftCtrlClickCreatesALineEventOverTheWholeReach()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Create Line Event", "HEMLINE")
@@ -299,10 +299,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M11 multiple events upstream ----
+    ' ---- multiple events upstream ----
 
     <Fact>
-    Public Sub M11_AClickWithCreateMultipleEventsUpstreamWritesAnEventPerReachAboveIt()
+    Public Sub AClickWithCreateMultipleEventsUpstreamWritesAnEventPerReachAboveIt()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Create Multiple Events Upstream", "HEMLINE")
@@ -317,10 +317,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M11 multiple events downstream ----
+    ' ---- multiple events downstream ----
 
     <Fact>
-    Public Sub M11_AClickWithCreateMultipleEventsDownstreamWritesAnEventPerReachBelowIt()
+    Public Sub AClickWithCreateMultipleEventsDownstreamWritesAnEventPerReachBelowIt()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Create Multiple Events Downstream", "HEMLINE")
@@ -334,10 +334,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M15 split a line event ----
+    ' ---- split a line event ----
 
     <Fact>
-    Public Sub M15_AClickOnTheSelectedLineEventSplitsItInTwo()
+    Public Sub AClickOnTheSelectedLineEventSplitsItInTwo()
         Run(Sub(app)
                 ZoomTo(app, -89.504, 45.005, 0.004)
                 UseSketch(app, "Create Line Event", "HEMLINE")
@@ -366,10 +366,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M16 measure ----
+    ' ---- measure ----
 
     <Fact>
-    Public Sub M16_MeasureShowsTheLengthAlongTheNetworkAndNoConvertsNothing()
+    Public Sub MeasureShowsTheLengthAlongTheNetworkAndNoConvertsNothing()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Measure Linear Distance", "HEMLINE")
@@ -392,10 +392,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M17 go X distance ----
+    ' ---- go X distance ----
 
     <Fact>
-    Public Sub M17_GoXDistanceMarksThePointThatFarAlongThePath()
+    Public Sub GoXDistanceMarksThePointThatFarAlongThePath()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 UseSketch(app, "Go X Distance", "HEMLINE")
@@ -423,7 +423,7 @@ Public Class SketchToolTests
     ' ---- rule: the path between the clicks cannot be found ----
 
     <Fact>
-    Public Sub M6_NoLineEventIsWrittenWhenBarriersCutThePathBetweenTheClicks()
+    Public Sub NoLineEventIsWrittenWhenBarriersCutThePathBetweenTheClicks()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 ' The NHD points (on flowlines 3 and 7) become barriers.
@@ -448,7 +448,7 @@ Public Class SketchToolTests
     ' ---- rule: route location candidate options ----
 
     <Fact>
-    Public Sub M4_AtAJunctionTheCandidateOptionsPickTheReachOrAskForIt()
+    Public Sub AtAJunctionTheCandidateOptionsPickTheReachOrAskForIt()
         Try
             Run(Sub(app)
                     ZoomTo(app, -89.519, 45.017, 0.004)
@@ -505,10 +505,10 @@ Public Class SketchToolTests
         End Try
     End Sub
 
-    ' ---- M26 select by selected ----
+    ' ---- select by selected ----
 
     <Fact>
-    Public Sub M26_SelectBySelectedHandsTheSelectedEventToTheSketchToolForUpdate()
+    Public Sub SelectBySelectedHandsTheSelectedEventToTheSketchToolForUpdate()
         Run(Sub(app)
                 ZoomTo(app, -89.504, 45.005, 0.004)
                 UseSketch(app, "Create Point Event", "HEMPOINT")
@@ -538,10 +538,10 @@ Public Class SketchToolTests
             End Sub)
     End Sub
 
-    ' ---- M27 points to flags ----
+    ' ---- points to flags ----
 
     <Fact>
-    Public Sub M27_ThePointsOfTheLayerChosenInTheTOCBecomeFlagsOnTheirFlowlines()
+    Public Sub ThePointsOfTheLayerChosenInTheTOCBecomeFlagsOnTheirFlowlines()
         Run(Sub(app)
                 app.Map.ZoomToFullExtent()
                 app.MxDocument.SelectedItem = LayerOf(app, "NHDPoint")

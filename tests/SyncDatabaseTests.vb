@@ -9,8 +9,8 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' Batch Synchronize Events (M28, ArcCatalog toolbar and Edit Tools item 4), its QA/QC review (M29, Edit Tools item 5)
-''' and the Import QC review (M33, Edit Tools item 9) on a copy of stubs/data, whose reach 07070003000105 was last
+''' Batch Synchronize Events (ArcCatalog toolbar and Edit Tools item 4), its QA/QC review (Edit Tools item 5)
+''' and the Import QC review (Edit Tools item 9) on a copy of stubs/data, whose reach 07070003000105 was last
 ''' maintained 2016-04-18 and Loon Lake's reach 07070003004501 2012-06-14. The HEM classes come from GenerateHemLayers;
 ''' the events are written with the stand-in's calls, stale ones dated 2009. Modal windows are answered by ModalAnswers.
 ''' </summary>
@@ -131,10 +131,10 @@ Public Class SyncDatabaseTests
         End Using
     End Sub
 
-    ' ---- M28 ----
+    ' ---- batch synchronize ----
 
     <Fact>
-    Public Sub M28_BatchSyncOnTheArcCatalogToolbarReplacesTheStaleEventsAndWritesTheirSyncFields()
+    Public Sub BatchSyncOnTheArcCatalogToolbarReplacesTheStaleEventsAndWritesTheirSyncFields()
         Using app As New ArcCatalogApplication()
             app.OpenWorkspace(SampleCopy("syncdb_"), selectIt:=True)
             app.LoadAddIn(GetType(clsEditEvents).Assembly)
@@ -319,10 +319,10 @@ Public Class SyncDatabaseTests
                   End Sub)
     End Sub
 
-    ' ---- M29 ----
+    ' ---- QA/QC review ----
 
     <Fact>
-    Public Sub M29_TheQAQCDialogListsTheSynchronizedEventsForReviewAndApproval()
+    Public Sub TheQAQCDialogListsTheSynchronizedEventsForReviewAndApproval()
         RunArcMap(Sub(app, classes)
                       Dim events = MakeStaleEvents(classes)
                       StartEditing(app)
@@ -410,10 +410,10 @@ Public Class SyncDatabaseTests
                   End Sub)
     End Sub
 
-    ' ---- M33 ----
+    ' ---- import QC review ----
 
     <Fact>
-    Public Sub M33_TheImportQCDialogListsTheImportedEventsWithTheirQCValuesForApproval()
+    Public Sub TheImportQCDialogListsTheImportedEventsWithTheirQCValuesForApproval()
         RunArcMap(Sub(app, classes)
                       ' Two imported points as Import to Events leaves them, and one event made by hand.
                       Dim points = classes("HEMPOINT")

@@ -7,7 +7,7 @@ Imports StandIn.Hosts
 Imports VELVATEC.EVVALIN.DORDEZO
 
 ''' <summary>
-''' Interactive Synchronize Events (M20): the Sync tool (Edit Tools item 3) on a copy of stubs/data, whose reach
+''' Interactive Synchronize Events: the Sync tool (Edit Tools item 3) on a copy of stubs/data, whose reach
 ''' 07070003000105 was last maintained 2016-04-18 (and once before, 2009-11-02) and Loon Lake's reach 07070003004501
 ''' 2012-06-14. Events made on them in 2009 are out of date. The HEM classes come from GenerateHemLayers as the event
 ''' table manager makes them; point and line events are made by sketch tool clicks, area events are written directly.
@@ -151,7 +151,7 @@ Public Class SyncEventsTests
     ' ---- the job ----
 
     <Fact>
-    Public Sub M20_TheSyncToolListsTheStaleSelectedEventsAndAutoMatchAndAcceptBringThemUpToDate()
+    Public Sub TheSyncToolListsTheStaleSelectedEventsAndAutoMatchAndAcceptBringThemUpToDate()
         Run(Sub(app)
                 MakeLineAndPointEvents(app)
                 ' Events made in 2009: those on reach ...105 (the _M row for it on the multi-route event) and an area
@@ -252,7 +252,7 @@ Public Class SyncEventsTests
     ''' not stop the search. A list of one event opens with its row drawn. Edit Points of a listed area event writes the
     ''' polygon drawn in its place.</summary>
     <Fact>
-    Public Sub M20_NullDatesAndEachMultiRouteRowAreComparedWithTheLatestReachDate()
+    Public Sub NullDatesAndEachMultiRouteRowAreComparedWithTheLatestReachDate()
         Run(Sub(app)
                 MakeLineAndPointEvents(app)
                 Dim points = Rows(CType(ClassOf(app, "HEMPOINT"), ITable))
