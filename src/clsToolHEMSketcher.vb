@@ -243,7 +243,7 @@ Public Class clsToolHEMSketcher
                         ' A rejected split is rolled back with UndoOperation and its temporary
                         ' graphics cleared. Neither UpdateSplitAreaEvents nor any further step
                         ' runs.
-                        If AcceptAreaSpit(_pEditor2) = False Then
+                        If AcceptAreaSplit(_pEditor2) = False Then
                             _pEditor2.UndoOperation()
                             ClearElements()
                             Exit Sub

@@ -240,7 +240,7 @@ ProgId("VELVATEC.EVVALIN.DORDEZO.clsToolHEMSketcher10")> Public NotInheritable C
                 Case "Split Event"
                     If CurrTargetShapeType = esriGeometryType.esriGeometryPolygon Then
                         'messagebox to accept or reject split
-                        If Not AcceptAreaSpit(_pEditor3) Then
+                        If Not AcceptAreaSplit(_pEditor3) Then
                             ' On rejection the split is undone and nothing else is processed for
                             ' this sketch.
                             _pEditor3.UndoOperation()

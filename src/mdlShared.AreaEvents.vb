@@ -526,7 +526,7 @@ Partial Public Module mdlShared
     ''' query therefore finds all pieces and outlines each in red for the user to accept. Any error
     ''' counts as rejection.
     ''' </summary>
-    Public Function AcceptAreaSpit(pEditor As ESRI.ArcGIS.Editor.IEditor) As Boolean
+    Public Function AcceptAreaSplit(pEditor As ESRI.ArcGIS.Editor.IEditor) As Boolean
         'Purpose: Checks to see if user agrees with split result
         Dim pQFilt As ESRI.ArcGIS.Geodatabase.IQueryFilter = New ESRI.ArcGIS.Geodatabase.QueryFilter
         Dim sRte As String
