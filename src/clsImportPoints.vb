@@ -436,13 +436,11 @@ Public Class clsImportPoints
                 pEditor.StopOperation("HEM: import point(s) from generic dataset")
             Catch ex0 As Exception
                 pEditor.AbortOperation()
+                Throw New ApplicationException("error during point import from gemeric dataset...", ex0)
+            Finally
                 ClearElements()
                 SetHourglass(False)
-                Throw New ApplicationException("error during point import from gemeric dataset...", ex0)
             End Try
-
-            ClearElements()
-            SetHourglass(False)
 
             sResults = sResults & String.Format("{0}Successfully imported: {1}{0}{0}Failed to import: {2}{0}{3}", _
                                                 vbCr, iCountFeatures, iCountNoCreate, "")
@@ -553,13 +551,11 @@ Public Class clsImportPoints
                 pEditor.StopOperation("HEM: import point(s) from HEM dataset")
             Catch ex0 As Exception
                 pEditor.AbortOperation()
+                Throw New ApplicationException("error during point import from HEM dataset...", ex0)
+            Finally
                 ClearElements()
                 SetHourglass(False)
-                Throw New ApplicationException("error during point import from HEM dataset...", ex0)
             End Try
-
-            ClearElements()
-            SetHourglass(False)
             sResults = sResults & String.Format("{0}Successfully imported: {1}{0}{0}Failed to import: {2}{0}{3}", _
                                                 vbCr, iCountFeatures, iCountNoCreate, "")
             Dim frmTXT As New frmTextReport
