@@ -291,6 +291,7 @@ Public Class clsSyncPolyline
 			Dim iBegComID As Long
 			Dim iEndComID As Long
 			Dim sBegPermID As String
+			Dim sCurPermID As String
             Dim sEndPermID As String
             Dim sBegReach As String
             Dim sGnisID As String
@@ -322,6 +323,7 @@ Public Class clsSyncPolyline
                     m_pSyncPolylineColl.Clear()
                     dCurrentLength = 0
                     iCurComID = iBegComID
+                    sCurPermID = sBegPermID
                     sBegReach = GetReachForPermID(sBegPermID)
                     pNewPolyline = GetGeomForPermID(sBegPermID)
                     pNewPoint = pNewPolyline.ToPoint
@@ -356,7 +358,7 @@ Public Class clsSyncPolyline
                 ' Query NHDFlow using From_Permanent_Identifier since it is faster.
                 ' Handles no rule but does not help if multione
 				'  - will also need to group COMIDs into a collection of strings that can be reset. Cursor  is local to this instance of recursion
-                pQF.WhereClause = "From_Permanent_Identifier = '" & Replace(sBegPermID, "'", "''") & "'"
+                pQF.WhereClause = "From_Permanent_Identifier = '" & Replace(sCurPermID, "'", "''") & "'"
                 ' The row count picks the branch. Zero rows is a dead end, one row is followed
                 ' directly, and several rows go to PickDownstreamID.
                 iNumRows = Me.Table_NhdFlow.RowCount(pQF)
@@ -400,7 +402,7 @@ Public Class clsSyncPolyline
                             ' 13 11 12 9
                             'flow will be 1, 8, with a test at 12 >> using GNIS ID
 
-                            sNextPermID = PickDownstreamID(pNetFlowTabCur, sGnisID, sEndPermID)
+                            sNextPermID = PickDownstreamID(pNetFlowTabCur, sGnisID, sEndPermID, pQF)
                             'Add COMID for rule to coll to check it was not used previously
                             m_pUsedPermIDColl.Add(sNextPermID)
                     End Select
@@ -475,26 +477,23 @@ Public Class clsSyncPolyline
                             'instantiate a new synch polyline and set new polyline 
                             pNewSyncPolyline = New clsSyncPolyline
                             pNewSyncPolyline.NewPolyline = pNewPolyline
-                            If bReverse = False Then
-                                pNewSyncPolyline.NewReach = ToSyncPoint.NewReach
-                                pNewSyncPolyline.FromM = ToSyncPoint.NewMeasure
-                                pNewSyncPolyline.ToM = FromSyncPoint.NewMeasure
-                            Else
-                                pNewSyncPolyline.NewReach = FromSyncPoint.NewReach
-                                pNewSyncPolyline.FromM = FromSyncPoint.NewMeasure
-                                pNewSyncPolyline.ToM = ToSyncPoint.NewMeasure
-                            End If
+                            ' An intermediate piece covers its whole flowline, in its own reach.
+                            pNewSyncPolyline.NewReach = sEndRch
+                            pNewSyncPolyline.FromM = pNewPolyline.ToPoint.M
+                            pNewSyncPolyline.ToM = pNewPolyline.FromPoint.M
 
                         Else
                             pNewSyncPolyline.NewPolyline = UnionPolylines(pNewPolyline, pNewSyncPolyline.NewPolyline)
                             'SET FROM M HERE. NORMALLY IT IS SET PRIOR TO ADDING IT TO THE COLLECTION
-                            pNewSyncPolyline.FromM = ToSyncPoint.NewMeasure
+                            pNewSyncPolyline.FromM = pNewPolyline.ToPoint.M
                         End If
 
                         'compare line length to orig
                         dCurrentLength += pNewPolyline.Length
                         'set the current id to the dwn line end node
                         iCurComID = iNETF
+                        sCurPermID = sNextPermID
+                        sBegReach = sEndRch
                     End If
                 End If
                 ' The counter is only ever reset to 0 by the length limit, which restarts the
@@ -608,8 +607,9 @@ Public Class clsSyncPolyline
 	''' Reads rows from the NHDFlow cursor already positioned by the caller and returns a
 	''' To_Permanent_Identifier. A match on sEndPermID wins at once. Otherwise, with a GNIS ID the
 	''' first target of the same name wins, and without one the first target not already used wins.
+	''' pQF is the caller's filter, used to read the rows again without the GNIS ID.
 	''' </summary>
-	Private Function PickDownstreamID(ByVal pCursor As ICursor, ByVal sOrigGNIS As String, ByVal sEndPermID As String) As String
+	Private Function PickDownstreamID(ByVal pCursor As ICursor, ByVal sOrigGNIS As String, ByVal sEndPermID As String, ByVal pQF As IQueryFilter) As String
 		Dim pRow As IRow
         Dim dMetaDistance As Long
 
@@ -649,7 +649,7 @@ Public Class clsSyncPolyline
             'Trace did not intersect end point and is not on the same line with the same name.
             'run the trace again with the GNIS ID reset to empty string.
             If Not String.IsNullOrEmpty(sOrigGNIS) Then
-                sTargetPermID = PickDownstreamID(pCursor, String.Empty, sEndPermID)
+                sTargetPermID = PickDownstreamID(Me.Table_NhdFlow.Search(pQF, False), String.Empty, sEndPermID, pQF)
                 Return sTargetPermID
             Else
                 Return String.Empty

@@ -257,7 +257,9 @@ Public Class SyncDatabaseTests
     End Sub
 
     ''' <summary>A multi-route line whose ends lie on two reaches is traced through NHDFlow: of the two rows leaving its
-    ''' first flowline the trace takes the one that reaches its end, and the event gets one "_M" row per reach.</summary>
+    ''' first flowline the trace takes the one that reaches its end, and the event gets one "_M" row per reach. A second
+    ''' line runs from flowline 4 through 5 (same reach) and 6 to 8: where no row of 5's leads to its end or to its
+    ''' stream's name, the trace takes the first row again; each reach passed gets its own row and measures.</summary>
     <Fact>
     Public Sub AMultiRouteLineAcrossReachesIsTracedThroughNHDFlow()
         RunArcMap(Sub(app, classes)
@@ -268,13 +270,14 @@ Public Class SyncDatabaseTests
                           lineM = mdlSharedNew.GenerateHemLayers(app, ws, "HEMLINEM", "LINE", True, False, CType(flowlines, IGeoDataset).SpatialReference, flowlines.FeatureDataset)
                       End Using
                       app.Map.AddLayer(New FeatureLayer With {.FeatureClass = lineM})
-                      ' NHDFlow: flowline 3 flows into 6; a second row from 3 (to 5, another stream) comes first.
+                      ' NHDFlow: flowline 3 flows into 6; a second row from 3 (to 5, another stream) comes first. 5 flows
+                      ' into 6 and, in a second row, into 7 (other names both).
                       Dim fields As IFields = New Fields
                       CType(fields, IFieldsEdit).AddField(mdlShared.MakeField("OBJECTID", esriFieldType.esriFieldTypeOID, False))
                       CType(fields, IFieldsEdit).AddField(mdlShared.MakeField("From_Permanent_Identifier", esriFieldType.esriFieldTypeString, True, 40))
                       CType(fields, IFieldsEdit).AddField(mdlShared.MakeField("To_Permanent_Identifier", esriFieldType.esriFieldTypeString, True, 40))
                       Dim flow = CType(ws, IFeatureWorkspace).CreateTable("NHDFlow", fields, Nothing, Nothing, "")
-                      For Each pair In {"3:5", "3:6", "5:6", "6:8"}
+                      For Each pair In {"3:5", "3:6", "4:5", "5:6", "5:7", "6:8"}
                           Dim r = flow.CreateRow()
                           r.Value(1) = "{F1000000-0000-4000-8000-00000000000" & pair.Split(":"c)(0) & "}"
                           r.Value(2) = "{F1000000-0000-4000-8000-00000000000" & pair.Split(":"c)(1) & "}"
@@ -288,19 +291,27 @@ Public Class SyncDatabaseTests
                       f.Value(f.Fields.FindField("TReachCode")) = REACH6
                       f.Value(f.Fields.FindField("EventType")) = 1
                       f.Store()
+                      Dim f2 = lineM.CreateFeature()
+                      f2.Shape = GeometryConvert.FromWkt("LINESTRING (-89.53 45.0035, -89.512 45.007, -89.496 45, -89.493 44.9965)")
+                      Dim pid2 = "{" & Guid.NewGuid().ToString().ToUpper() & "}"
+                      f2.Value(f2.Fields.FindField("Permanent_Identifier")) = pid2
+                      f2.Value(f2.Fields.FindField("FReachCode")) = "07070003000104"
+                      f2.Value(f2.Fields.FindField("TReachCode")) = "07070003000107"
+                      f2.Value(f2.Fields.FindField("EventType")) = 1
+                      f2.Store()
                       Dim tableM = CType(ws, IFeatureWorkspace).OpenTable("HEMLINEM_M")
-                      For Each spec In {Tuple.Create("07070003000103", LOON_DATE, 33.044, 0.0), Tuple.Create(REACH6, OLD, 100.0, 65.451)}
+                      For Each spec In {Tuple.Create("07070003000103", LOON_DATE, 33.044, 0.0, pid), Tuple.Create(REACH6, OLD, 100.0, 65.451, pid), Tuple.Create(REACH6, OLD, 100.0, 0.0, pid2)}
                           Dim r = tableM.CreateRow()
                           r.Value(r.Fields.FindField("ReachCode")) = spec.Item1
                           r.Value(r.Fields.FindField("ReachSMDate")) = spec.Item2
                           r.Value(r.Fields.FindField("FMeasure")) = spec.Item3
                           r.Value(r.Fields.FindField("TMeasure")) = spec.Item4
-                          r.Value(r.Fields.FindField("Permanent_Identifier")) = pid
+                          r.Value(r.Fields.FindField("Permanent_Identifier")) = spec.Item5
                           r.Store()
                       Next
                       StartEditing(app)
                       ' No error box: BatchSync sees only the two pickers.
-                      Assert.Contains("HEMLINEM: 1 stale event(s), 1 matched", BatchSync(app.CommandBars))
+                      Assert.Contains("HEMLINEM: 2 stale event(s), 2 matched", BatchSync(app.CommandBars))
 
                       Dim synced = Again(f)
                       Assert.Equal("MULTIPLE REACHES", CStr(Value(synced, "SYNCCLASS")))
@@ -316,6 +327,16 @@ Public Class SyncDatabaseTests
                       Assert.Equal(REACH6_DATE, CDate(Value(rowsM.Single(Function(x) CStr(Value(x, "ReachCode")) = REACH6), "ReachSMDate")))
                       ' The traced line follows flowlines 3 and 6 between the two snapped ends.
                       Assert.InRange(CDbl(Value(synced, "SYNCPERCCHANGE")), 0.0, 1.0)
+                      ' Reach ...104 from its end to flowline 4's vertex at 81.15, all of ...105, ...107 from 8's vertex at 70.663.
+                      cursor = tableM.Search(New QueryFilter With {.WhereClause = "Permanent_Identifier = '" & pid2 & "'"}, False)
+                      Dim pieces As New List(Of String)
+                      row = cursor.NextRow()
+                      Do Until row Is Nothing
+                          pieces.Add(String.Format("{0} {1:0.###}-{2:0.###}", Value(row, "ReachCode"), Value(row, "FMeasure"), Value(row, "TMeasure")))
+                          row = cursor.NextRow()
+                      Loop
+                      pieces.Sort()
+                      Assert.Equal({"07070003000104 0-81.15", REACH6 & " 0-100", "07070003000107 70.663-100"}, pieces.ToArray())
                   End Sub)
     End Sub
 
