@@ -356,7 +356,7 @@ Public NotInheritable Class clsImportAreas
 								sReachCode = String.Empty
 
 								If Not pATTabWB Is Nothing AndAlso pATTabWB.FieldIndex(ehem_FieldName.REACHCODE) > -1 Then
-									sReachCode = CStr(pFeatWB.Value(pATTabWB.FieldIndex(ehem_FieldName.REACHCODE)))
+									sReachCode = Convert.ToString(pFeatWB.Value(pATTabWB.FieldIndex(ehem_FieldName.REACHCODE)))
 								End If
 
 								If String.IsNullOrEmpty(Trim(sReachCode)) Then
@@ -437,7 +437,7 @@ Public NotInheritable Class clsImportAreas
 
 							' The field index is valid here because this branch runs only when the
 							' source has a REACHCODE field.
-							sReachCode = CStr(pFeatSrc.Value(pAtTabSrc.FieldIndex(ehem_FieldName.REACHCODE)))
+							sReachCode = Convert.ToString(pFeatSrc.Value(pAtTabSrc.FieldIndex(ehem_FieldName.REACHCODE)))
 
 							pFeatWB = GetWBFeatByReach(sReachCode)
 

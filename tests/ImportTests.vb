@@ -394,6 +394,7 @@ Public Class ImportTests
                 Dim src = SourceClass(ws, "Beds", esriGeometryType.esriGeometryPolygon, "ReachCode:S", "Source_Originator:S", "BedNo:I")
                 AddFeature(src, "POLYGON ((-89.523 45.019, -89.521 45.019, -89.521 45.021, -89.523 45.021, -89.523 45.019))", "ReachCode", LOON, "Source_Originator", "Lake survey", "BedNo", 17)
                 AddFeature(src, "POLYGON ((-89.503 45.004, -89.502 45.004, -89.502 45.005, -89.503 45.004))", "ReachCode", REACH6, "Source_Originator", "Lake survey", "BedNo", 18)
+                AddFeature(src, "POLYGON ((-89.523 45.019, -89.522 45.019, -89.522 45.02, -89.523 45.019))", "BedNo", 19)
             End Sub,
             Sub(app)
                 AddLayer(app, "Beds")
@@ -403,13 +404,15 @@ Public Class ImportTests
                 End Using
                 SelectIn(app, "Beds", "OBJECTID > 0")
                 Dim report As New List(Of String), listed As New List(Of String)
-                Using answers As New ModalAnswers(Link("BedNo", "Source_DataDesc"), PickId("BED-17", listed), PickId("BED-18", listed), ReadReport(report))
+                Using answers As New ModalAnswers(Link("BedNo", "Source_DataDesc"), PickId("BED-17", listed), PickId("BED-18", listed), PickId("BED-19", listed), ReadReport(report))
                     ClickCustomize(app, "clsImportAreas")
                     NoError(answers)
                 End Using
                 Assert.Contains("Import Method: Source has Reachcodes", report.Single())
                 Assert.Contains("Successfully imported: 1", report.Single())
                 Assert.Contains("From OID: 2  No Waterbody feature found for ReachCode: " & REACH6, report.Single())
+                ' A null reach code is reported like a code that finds no waterbody.
+                Assert.Contains("From OID: 3  No Waterbody feature found for ReachCode: ", report.Single())
                 Dim ev = Rows(app, "HEMAREA").Single()
                 Assert.Equal(LOON, CStr(Value(ev, "ReachCode")))
                 Assert.Equal("Lake survey", CStr(Value(ev, "Source_Originator")))
@@ -418,6 +421,35 @@ Public Class ImportTests
                 Assert.Equal("BED-17", CStr(Value(ev, "Source_FeatureID")))
                 Assert.Matches("^\{[0-9A-F-]{36}\}$", CStr(Value(ev, "Permanent_Identifier")))
                 Assert.Equal(0.000004, CType(CType(ev, IFeature).Shape, IArea).Area, 9)
+            End Sub)
+    End Sub
+
+    ''' <summary>Without a ReachCode field each polygon takes the waterbody it lies in: one in Mud Pond, whose reach code
+    ''' is null here, is reported and the next, in Loon Lake, is imported.</summary>
+    <Fact>
+    Public Sub PolygonsWithoutReachCodesTakeTheWaterbodyTheyLieIn()
+        Run(Sub(ws)
+                Dim src = SourceClass(ws, "Patches", esriGeometryType.esriGeometryPolygon, "PatchNo:I")
+                AddFeature(src, "POLYGON ((-89.505 45.022, -89.503 45.022, -89.503 45.023, -89.505 45.023, -89.505 45.022))", "PatchNo", 1)
+                AddFeature(src, "POLYGON ((-89.523 45.019, -89.521 45.019, -89.521 45.021, -89.523 45.021, -89.523 45.019))", "PatchNo", 2)
+                Dim pond = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDWaterbody").GetFeature(2)
+                pond.Value(pond.Fields.FindField("ReachCode")) = DBNull.Value
+                pond.Store()
+            End Sub,
+            Sub(app)
+                AddLayer(app, "Patches")
+                Choose("Create Area Event - Partial Waterbody", "HEMAREA")
+                mdlShared.ValidateAreaEvents = True
+                mdlShared.AllowNullBlankReach = False
+                SelectIn(app, "Patches", "OBJECTID > 0")
+                Dim report As New List(Of String)
+                Using answers As New ModalAnswers(Link(Nothing, Nothing), ReadReport(report))
+                    ClickCustomize(app, "clsImportAreas")
+                    NoError(answers)
+                End Using
+                Assert.Contains("Import Method: Source has no Reachcodes", report.Single())
+                Assert.Contains("From OID: 1  Null reachcode", report.Single())
+                Assert.Equal(LOON, CStr(Value(Rows(app, "HEMAREA").Single(), "ReachCode")))
             End Sub)
     End Sub
 
