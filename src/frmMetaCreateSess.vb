@@ -310,13 +310,13 @@ Public Class frmMetaCreateSess
 
             Catch ex As System.Runtime.InteropServices.COMException
                 showErrorMessage(True, ex, "COM Error.", Nothing)
-                ' The operation started above is stopped in both handlers, so a failure while
-                ' filling or storing does not leave it open. An error from StopOperation itself
+                ' The operation started above is aborted in both handlers, so a failure while
+                ' filling or storing leaves no row behind. An error from AbortOperation itself
                 ' goes to the outer handlers.
-                Editor.StopOperation("Create Metadata")
+                Editor.AbortOperation()
             Catch ex As Exception
                 showErrorMessage(True, ex, "HEM Error", Nothing)
-                Editor.StopOperation("Create Metadata")
+                Editor.AbortOperation()
             Finally
             End Try
 

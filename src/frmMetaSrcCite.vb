@@ -78,9 +78,9 @@ Public Class frmMetaSrcCite
         Try
             If Not VerifyInputs() Then Exit Sub
 
-            ' The two Catch blocks also call StopOperation, so the operation is closed even when a
-            ' step fails. The early Exit Sub happens before the operation starts, so it needs no
-            ' StopOperation.
+            ' The two Catch blocks call AbortOperation, so a step that fails leaves no row behind.
+            ' The early Exit Sub happens before the operation starts, so it needs no
+            ' AbortOperation.
             Editor.StartOperation()
             Dim vValues() As Object
             Dim pRow As IRow
@@ -138,10 +138,10 @@ Public Class frmMetaSrcCite
 
         Catch pCom As System.Runtime.InteropServices.COMException
             showErrorMessage(True, pCom, "COM Error.", Nothing)
-            Editor.StopOperation("Create SourceCitation")
+            Editor.AbortOperation()
         Catch ex As Exception
             showErrorMessage(True, ex, "HEM Error", Nothing)
-            Editor.StopOperation("Create SourceCitation")
+            Editor.AbortOperation()
         Finally
         End Try
     End Sub
