@@ -1122,6 +1122,7 @@ Public Class frmSyncEvents
         Dim pDataSet As IDataset
         Dim pEnv As IEnvelope = Nothing
         Dim pSyncPolygon As clsSyncPolygon
+        Dim bOperation As Boolean = False
 
         Dim pUID As ESRI.ArcGIS.esriSystem.IUID = New ESRI.ArcGIS.esriSystem.UID
         Try
@@ -1188,6 +1189,7 @@ Public Class frmSyncEvents
 
             'Update the feature
             pHEMEdit.StartOperation()
+            bOperation = True
 
             'Get the new ReachSMDate
             'Used in either case.
@@ -1224,6 +1226,7 @@ Public Class frmSyncEvents
 
             pEvtFeature.Store()
             pHEMEdit.StopOperation("HEM: Auto Match")
+            bOperation = False
 
 
             Dim UM_Symbol As ESRI.ArcGIS.Display.ISymbol
@@ -1244,10 +1247,10 @@ Public Class frmSyncEvents
             RefreshGridRow()
 
         Catch ex1 As System.Runtime.InteropServices.COMException
-            pHEMEdit.StopOperation("HEM: Auto Match Error")
+            If bOperation Then pHEMEdit.AbortOperation()
             showErrorMessage(True, ex1, "COM Error.", Nothing)
         Catch ex As Exception
-            pHEMEdit.StopOperation("HEM: Auto Match Error")
+            If bOperation Then pHEMEdit.AbortOperation()
             showErrorMessage(True, ex, "HEM Error", Nothing)
         Finally
             System.GC.Collect()
@@ -1352,7 +1355,7 @@ Public Class frmSyncEvents
                 Dim strTable1 As String = ""
 
                 pSyntaxOp.ParseTableName(strTableName, strOwner, strTable, strTable1)
-                m_pTabReachCodeComID = GetTableByName2("NHDReachCodeMaintenance", pHEMFeatCls.FeatureDataset.Workspace, strTable, True)
+                m_pTabReachCodeComID = GetTableByName2("NHDReachCodeMaintenance", pDS.Workspace, strTable, True)
             End If
 
             pQuerFilter = New QueryFilter

@@ -23,11 +23,15 @@ Public Class SyncEventsTests
 
     ' ---- the workspace and the host ----
 
-    ''' <summary>The host on a sample copy with HEMPOINT, HEMLINE, HEMLINEM (multi-route) and HEMAREA, editing.</summary>
-    Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication))
+    ''' <summary>The host on a sample copy with HEMPOINT, HEMLINE, HEMLINEM (multi-route) and HEMAREA, editing; with
+    ''' flowlinesAtRoot its NHDFlowline is outside the feature dataset.</summary>
+    Private Shared Sub Run(ByVal test As Action(Of ArcMapApplication), Optional ByVal flowlinesAtRoot As Boolean = False)
         Dim app As New ArcMapApplication()
         Try
-            Dim ws = app.OpenWorkspace(SampleCopy("sync_"))
+            Dim folder = SampleCopy("sync_")
+            Dim xml = Path.Combine(folder, "NHDFlowline.xml")
+            If flowlinesAtRoot Then File.WriteAllText(xml, File.ReadAllText(xml).Replace(" msprop:FeatureDataset=""Hydrography""", ""))
+            Dim ws = app.OpenWorkspace(folder)
             app.LoadAddIn(GetType(clsEditEvents).Assembly)
             Dim flowlines = CType(ws, IFeatureWorkspace).OpenFeatureClass("NHDFlowline")
             Using New ModalAnswers()
@@ -251,6 +255,17 @@ Public Class SyncEventsTests
     ''' date is not. A multi-route event goes by its _M rows, and one null or earlier row is enough. A null date does
     ''' not stop the search. A list of one event opens with its row drawn. Edit Points of a listed area event writes the
     ''' polygon drawn in its place.</summary>
+    ''' <summary>With the flowlines outside a feature dataset the reach dates come from their workspace all the same.</summary>
+    <Fact>
+    Public Sub FlowlinesOutsideAFeatureDatasetStillGiveTheReachDates()
+        Run(Sub(app)
+                Dim area = AddArea(app, "POLYGON ((-89.506 45.023, -89.5035 45.024, -89.5015 45.0228, -89.502 45.0208, -89.5045 45.0202, -89.5062 45.0212, -89.506 45.023))", "07070003004502", OLD)
+                SelectAllEvents(app)
+                ' OpenSync sees the class picker alone: no error box.
+                Assert.Equal({PID(area)}, Listed(OpenSync(app)))
+            End Sub, True)
+    End Sub
+
     <Fact>
     Public Sub NullDatesAndEachMultiRouteRowAreComparedWithTheLatestReachDate()
         Run(Sub(app)
