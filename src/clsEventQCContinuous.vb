@@ -1380,8 +1380,9 @@ Public Class clsEventQCContinuous
                 Do While Not pRow Is Nothing
                     'Get the REACHCODE and MEASURES for the event table
                     pReachCode = pRow.Value(pRow.Fields.FindField("REACHCODE"))
-                    pToMP = pRow.Value(pRow.Fields.FindField("FMEASURE"))
-                    pFromMp = pRow.Value(pRow.Fields.FindField("TMEASURE"))
+                    ' A null measure is read as NaN, which the NULL branch below reports.
+                    pToMP = If(IsDBNull(pRow.Value(pRow.Fields.FindField("FMEASURE"))), Double.NaN, pRow.Value(pRow.Fields.FindField("FMEASURE")))
+                    pFromMp = If(IsDBNull(pRow.Value(pRow.Fields.FindField("TMEASURE"))), Double.NaN, pRow.Value(pRow.Fields.FindField("TMEASURE")))
                     pID = pRow.Value(pRow.Fields.FindField("Permanent_Identifier"))
                     pEvtName = ""
                     ' For multi events, the source feature ID lives on the event feature class

@@ -186,19 +186,23 @@ Public Class ContinuousQCTests
     ' ---- rules of the check ----
 
     <Fact>
-    Public Sub GapsAtBothEndsOverlapsInsideAnotherEventAndReversedMeasuresAreReportedAsTheyAre()
+    Public Sub GapsAtBothEndsOverlapsInsideAnotherEventReversedAndNullMeasuresAreReportedAsTheyAre()
         Dim root = MakeRoot()
         ' ...102: uncovered 0-10, 40-60 and 90-100; ...103: 20-30 lies inside 0-100; ...105 given as 100 to 0;
-        ' ...101 has no events either.
+        ' ...101's one event has lost its from measure.
         Dim app = StartCatalog(root, {New Object() {GAP_REACH, 10.0, 40.0, "B1"}, New Object() {GAP_REACH, 60.0, 90.0, "B2"},
                                       New Object() {OVERLAP_REACH, 0.0, 100.0, "C1"}, New Object() {OVERLAP_REACH, 20.0, 30.0, "C2"},
                                       New Object() {"07070003000104", 0.0, 100.0, "D1"}, New Object() {"07070003000105", 100.0, 0.0, "E1"},
-                                      New Object() {EMPTY_REACH, 0.0, 100.0, "F1"}, New Object() {"07070003000107", 0.0, 100.0, "G1"}})
+                                      New Object() {EMPTY_REACH, 0.0, 100.0, "F1"}, New Object() {"07070003000107", 0.0, 100.0, "G1"},
+                                      New Object() {"07070003000101", 0.0, 100.0, "A1"}})
         Try
+            Dim a1 = CType(CType(app.SelectedObject, IGxDatabase).Workspace, IFeatureWorkspace).OpenFeatureClass("CONTLINE").GetFeature(9)
+            a1.Value(a1.Fields.FindField("FMeasure")) = DBNull.Value
+            a1.Store()
             RunCatalogCheck(app, root, New List(Of String))
             Dim reported As String() = Nothing
             Dim gdb = Output(Path.Combine(root, "out"), reported)
-            Assert.Equal({"07070003000101 NOEVENTS |  | 0", GAP_REACH & " GAPS (0-10) (40-60) (90-100) |  | 0", OVERLAP_REACH & " OVERLAPS | C1, C2 | 0"}, ErrRows(gdb))
+            Assert.Equal({"07070003000101 GAPS NaN MEASURES |  | 0", GAP_REACH & " GAPS (0-10) (40-60) (90-100) |  | 0", OVERLAP_REACH & " OVERLAPS | C1, C2 | 0"}, ErrRows(gdb))
         Finally
             app.Close()
         End Try
