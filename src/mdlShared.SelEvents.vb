@@ -179,6 +179,9 @@ Partial Public Module mdlShared
                                               "  |  FCode: " & pFeature.Value(pFeature.Fields.FindField("FCode"))
                             pListOfCandidates.Add(pCEvent)
                         End If
+                    ElseIf pFeature.Fields.FindField("Permanent_Identifier") = -1 Or _
+                            pFeature.Fields.FindField("ReachCode") = -1 Then
+                        'leave Desc empty
                     Else
                         pCEvent.Desc = "FC: " & pFClass.AliasName & strDispFldValue & _
                                       "  |  ReachCode: " & pFeature.Value(pFeature.Fields.FindField("ReachCode")) & _

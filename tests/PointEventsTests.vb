@@ -155,8 +155,14 @@ Public Class PointEventsTests
     Public Sub DeleteOfOneEventIsDoneAtOnceAndCancelOfThePickerDeletesNothing()
         Run(Sub(app)
                 Dim points = ClassOf(app, "PointEvt")
+                ' A polygon of a class without ReachCode and Permanent_Identifier is no candidate, so it is left out.
+                Dim fields As IFieldsEdit = New Fields()
+                AddField(fields, "OBJECTID", esriFieldType.esriFieldTypeOID)
+                AddField(fields, "Shape", esriFieldType.esriFieldTypeGeometry, esriGeometryType.esriGeometryPolygon)
+                Dim parcels = CType(app.Editor.EditWorkspace, IFeatureWorkspace).CreateFeatureClass("Parcels", fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+                Dim parcel = AddFeature(parcels, "POLYGON ((0 0, 10 0, 10 10, 0 0))")
                 Using answers As New ModalAnswers()
-                    SelectFeatures("Delete Event", "PointEvt", Rows(points).Take(1))
+                    SelectFeatures("Delete Event", "PointEvt", Rows(points).Take(1).Concat({parcel}))
                     Assert.Empty(answers.Shown)
                 End Using
                 Assert.Equal(2, Rows(points).Count)
