@@ -158,9 +158,8 @@ Partial Public Module mdlShared
                     If Not ValidateAreaEvent(pFeature, Candidate.Feature) Then
                         If metadataSessionOn = True Then
                             'update metadata dictionary to delete feature from stack
-                            If pFeature.Fields.FindField("COMID") > 0 Then
-                                vOID = pFeature.Value(pFeature.Fields.FindField("COMID"))
-                                RemoveIDFromFeat2Meta(vOID)
+                            If pFeature.Fields.FindField("Permanent_Identifier") > -1 Then
+                                RemoveIDFromFeat2Meta(CStr(pFeature.Value(pFeature.Fields.FindField("Permanent_Identifier")) & ""))
                             End If
                         End If
                         'Delete feature if user chooses to delete
@@ -190,9 +189,8 @@ Partial Public Module mdlShared
                         'delete new feature and select original event in map
                         If metadataSessionOn = True Then
                             'update metadata dictionary to delete feature from stack
-                            If pFeature.Fields.FindField("COMID") > 0 Then
-                                vOID = pFeature.Value(pFeature.Fields.FindField("COMID"))
-                                RemoveIDFromFeat2Meta(vOID)
+                            If pFeature.Fields.FindField("Permanent_Identifier") > -1 Then
+                                RemoveIDFromFeat2Meta(CStr(pFeature.Value(pFeature.Fields.FindField("Permanent_Identifier")) & ""))
                             End If
                         End If
                         'Delete feature if user chooses to delete

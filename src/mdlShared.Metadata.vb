@@ -117,7 +117,7 @@ Partial Public Module mdlShared
 
     '************************ Functions for Metadata **************************
 
-    Sub RemoveIDFromFeat2Meta(lComID As Int64)
+    Sub RemoveIDFromFeat2Meta(sPermID As String)
         Dim i As Long = 0
         Dim qfFeatToMeta As ESRI.ArcGIS.Geodatabase.IQueryFilter = New ESRI.ArcGIS.Geodatabase.QueryFilter
         Try
@@ -126,8 +126,8 @@ Partial Public Module mdlShared
             If metadataSessionOn = False Then Exit Sub
             If Table_FeatureToMetadata Is Nothing Then Exit Sub
 
-            ' COMID is numeric, so it is not quoted. Every link row for that ID is deleted.
-            qfFeatToMeta.WhereClause = "COMID = " & lComID
+            ' Link rows are keyed by permanent identifier. Every link row for that ID is deleted.
+            qfFeatToMeta.WhereClause = "PERMANENT_IDENTIFIER = '" & Replace(sPermID, "'", "''") & "'"
             Table_FeatureToMetadata.DeleteSearchedRows(qfFeatToMeta)
         Catch ex As System.Runtime.InteropServices.COMException
             showErrorMessage(True, ex, "COM Error.", Nothing)

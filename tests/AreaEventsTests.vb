@@ -186,12 +186,29 @@ Public Class AreaEventsTests
     <InlineData("Delete", 0.0)>
     Public Sub APolygonOutsideItsWaterbodyIsKeptClippedOrDeletedAsAnswered(ByVal button As String, ByVal expectedArea As Double)
         Run(Sub(app)
-                Using answers As New ModalAnswers(Validate(button))
-                    ' 40 x 30, of which 40 x 20 lies in WB1.
-                    SketchPartial(app, 80, 80, 40, 80, 80, 80, 80, 110, 40, 110)
-                    Assert.StartsWith("HEM: Validate Area Event |", answers.Shown.Single())
-                End Using
-                AssertArea(expectedArea, NewEvents(app).Sum(Function(f) Area(f)))
+                ' A metadata session on record {M1}: the new event is linked to it when stored.
+                Dim fields As IFieldsEdit = New Fields()
+                AddField(fields, "OBJECTID", esriFieldType.esriFieldTypeOID)
+                AddField(fields, "PERMANENT_IDENTIFIER", esriFieldType.esriFieldTypeString)
+                AddField(fields, "META_PROCESSID", esriFieldType.esriFieldTypeString)
+                Dim links = CType(app.Editor.EditWorkspace, IFeatureWorkspace).CreateTable("HEMFeatureToMetadata", fields, Nothing, Nothing, "")
+                mdlShared.Table_FeatureToMetadata = links
+                mdlShared.CurrentMetaProcIDList.Add("{M1}")
+                mdlShared.metadataSessionOn = True
+                Try
+                    Using answers As New ModalAnswers(Validate(button))
+                        ' 40 x 30, of which 40 x 20 lies in WB1.
+                        SketchPartial(app, 80, 80, 40, 80, 80, 80, 80, 110, 40, 110)
+                        Assert.StartsWith("HEM: Validate Area Event |", answers.Shown.Single())
+                    End Using
+                    AssertArea(expectedArea, NewEvents(app).Sum(Function(f) Area(f)))
+                    ' A deleted event's link goes with it.
+                    Assert.Equal(If(button = "Delete", 0, 1), links.RowCount(Nothing))
+                Finally
+                    mdlShared.metadataSessionOn = False
+                    mdlShared.CurrentMetaProcIDList.Clear()
+                    mdlShared.Table_FeatureToMetadata = Nothing
+                End Try
             End Sub)
     End Sub
 
