@@ -318,8 +318,8 @@ Public NotInheritable Class ESRIProgressBar
     ''' Reset cancel
     ''' </summary>
     Public Sub ResetCancel()
-        ' Needs a created dialog: _pCancelTracker is Nothing before the first Show and after Hide.
-        Call _pCancelTracker.Reset()
+        ' _pCancelTracker is Nothing before the first Show and after Hide; then only the flag is cleared.
+        If _pCancelTracker IsNot Nothing Then _pCancelTracker.Reset()
         _bCanceled = False
     End Sub
 
