@@ -49,14 +49,12 @@ Partial Public Module mdlShared
         Dim pAV As IActiveView
         Dim pWBFeat As IFeature = Nothing
         Dim pCmdItem As ICommandItem
-        Dim vOID As Long
 
         Dim pWBFClass As IFeatureClass
         Dim pWBDSet As IDataset
         Dim pWE As IWorkspaceEdit2
 
         bStartEdit = False
-        vOID = 0
         pWE = pEditor2.EditWorkspace
         Try
             'Get activeview for map document
